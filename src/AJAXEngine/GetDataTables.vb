@@ -1000,31 +1000,6 @@ Public Class GetDataTables
         Return dt
     End Function
 
-    Private Function gf_GetDataTable(ByRef pcnGlobal As OleDbConnection, ByVal SQL As String, ByVal pCurrentPage As Short, ByVal pPageSize As Short, ByVal maxRecords As Integer, Optional ByVal GetAllRows As Boolean = False) As DataTable
-        Dim adaptor As New OleDb.OleDbDataAdapter(SQL, pcnGlobal)
-        Dim ds As New DataSet()
-        Dim datatable As New DataTable()
-        Dim lStartRow As Int16 = CType(pCurrentPage * pPageSize, Int16)
-
-        Try
-
-            ds.EnforceConstraints = False
-            If GetAllRows Then
-                adaptor.Fill(ds, 0, maxRecords, "WS")
-                datatable = ds.Tables("WS")
-            Else
-                adaptor.Fill(ds, lStartRow, pPageSize, "WS")
-                datatable = ds.Tables("WS")
-            End If
-            Return datatable
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            datatable.Dispose()
-            ds.Dispose()
-            adaptor.Dispose()
-        End Try
-    End Function
 #End Region
 
 #Region "Public Methods"

@@ -99,5 +99,6 @@ Public Enum DORVEDOR_CallingPage
     SimpleTimeCardPage = 2
     ProjectControl = 3
     EmployeeConrol = 4
+    NotApplicable = -1
 End Enum
 End Namespace
