@@ -2,7 +2,7 @@
 # Builds WebSuite and serves it on this machine: PostgreSQL (the database behind the OleDb
 # stand-in), fastcgi-mono-server4 (the ASP.NET host) and nginx in front, all on loopback.
 #   ./site.sh start   build, start everything, print the login URL (data is kept between starts)
-#   ./site.sh test    build, start on a fresh database, run the tests, stop
+#   ./site.sh test    build, start on a fresh database, run the tests, stop (stops a started site)
 #   ./site.sh stop    stop what start started
 set -euo pipefail
 ROOT=$(cd "$(dirname "$0")" && pwd)
@@ -112,6 +112,8 @@ stop)
 test)
     install_packages; build
     RUN=$ROOT/.run-test
+    # The database port comes from the settings file, so a site started by "start" is stopped first.
+    stop_all "$ROOT/.run"
     stop_all "$RUN"
     # The helper that begins behind the licence check is served only while the tests run.
     dotnet build "$ROOT/tests/TestLogin/TestLogin.vbproj" -nologo -v q

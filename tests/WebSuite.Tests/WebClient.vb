@@ -1,0 +1,102 @@
+Imports System.Net
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+Imports Npgsql
+
+''' <summary>A browser session against the running site (WEBSUITE_URL), and its database (WEBSUITE_DB).</summary>
+Public Class WebSession
+    Implements IDisposable
+
+    Public Shared ReadOnly BaseUrl As New Uri(Environment.GetEnvironmentVariable("WEBSUITE_URL"))
+    Private ReadOnly _client As HttpClient
+    Public Property LastUrl As Uri
+    Public Property LastPage As String = ""
+    Public Property LastStatus As HttpStatusCode
+
+    Public Sub New()
+        _client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = False})
+    End Sub
+
+    ''' <summary>GET a page, following redirects; the final page is kept for the next post.</summary>
+    Public Function [Get](ByVal url As String) As String
+        Return Send(New HttpRequestMessage(HttpMethod.Get, New Uri(If(LastUrl, BaseUrl), url)))
+    End Function
+
+    ''' <summary>Posts the last page's form back with its view state and the given fields.</summary>
+    Public Function Post(ByVal ParamArray fields() As String) As String
+        Dim lo_Form As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(LastPage, "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
+            lo_Form(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
+        Next
+        For i As Integer = 0 To fields.Length - 1 Step 2
+            lo_Form(fields(i)) = fields(i + 1)
+        Next
+        Dim lo_Request As New HttpRequestMessage(HttpMethod.Post, LastUrl) With {.Content = New FormUrlEncodedContent(lo_Form)}
+        Return Send(lo_Request)
+    End Function
+
+    ''' <summary>Clicks a LinkButton (a __doPostBack link).</summary>
+    Public Function Click(ByVal linkId As String) As String
+        Return Post("__EVENTTARGET", linkId, "__EVENTARGUMENT", "")
+    End Function
+
+    ''' <summary>Where the last response (before any redirect) sent the browser, or Nothing.</summary>
+    Public Property RedirectedTo As Uri
+
+    Private Function Send(ByVal request As HttpRequestMessage) As String
+        RedirectedTo = Nothing
+        Do
+            Dim lo_Response As HttpResponseMessage = _client.SendAsync(request).Result
+            LastStatus = lo_Response.StatusCode
+            If lo_Response.Headers.Location IsNot Nothing Then
+                Dim lo_Next As New Uri(request.RequestUri, lo_Response.Headers.Location)
+                If RedirectedTo Is Nothing Then RedirectedTo = lo_Next
+                request = New HttpRequestMessage(HttpMethod.Get, lo_Next)
+                Continue Do
+            End If
+            LastUrl = request.RequestUri
+            LastPage = lo_Response.Content.ReadAsStringAsync().Result
+            Return LastPage
+        Loop
+    End Function
+
+    ''' <summary>The text of the element with this id (a Label renders as a span).</summary>
+    Public Function Text(ByVal id As String) As String
+        Dim m As Match = Regex.Match(LastPage, "id=""" & id & """[^>]*>([^<]*)<")
+        Return If(m.Success, WebUtility.HtmlDecode(m.Groups(1).Value), Nothing)
+    End Function
+
+    ''' <summary>
+    ''' Brings the session to the state a successful login leaves: the login page's own steps after
+    ''' the licence check (tests/TestLogin), then the main page, as after the login's redirect.
+    ''' </summary>
+    Public Sub LogIn(ByVal user As String, ByVal password As String)
+        Dim ls_Result As String = [Get]("/Mobile/TestLogin.aspx?user=" & user & "&password=" & password)
+        If Not ls_Result.StartsWith("Logged in") Then Throw New InvalidOperationException(ls_Result)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _client.Dispose()
+    End Sub
+End Class
+
+''' <summary>Direct access to the site's database, to set up and check data.</summary>
+Public Module Db
+    Public Function Execute(ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using cn As New NpgsqlConnection(Environment.GetEnvironmentVariable("WEBSUITE_DB"))
+            cn.Open()
+            Using cmd As New NpgsqlCommand(sql, cn)
+                For i As Integer = 0 To values.Length - 1
+                    cmd.Parameters.AddWithValue("p" & i, values(i))
+                Next
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>A web user with this ID and password (added once).</summary>
+    Public Sub AddWebUser(ByVal user As String, ByVal password As String)
+        Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpPassword) VALUES (@p0, @p0, @p1) ON CONFLICT DO NOTHING", user, password)
+        Execute("INSERT INTO WebUsers (EmployeeID, Misc1) VALUES (@p0, '') ON CONFLICT DO NOTHING", user)
+    End Sub
+End Module
