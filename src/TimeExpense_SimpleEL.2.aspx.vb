@@ -6,10 +6,6 @@ Partial Class TimeExpense_SimpleEL
 
 #Region " Web Form Designer Generated Code "
 
-    Dim fs_deletedGUIDArray As String
-    Dim fs_notdeletedGUIDArray As String
-    Dim fs_updatedGUIDArray As String
-    Dim fs_notupdatedGUIDArray As String
 #End Region
 
     Private Sub fp_Refresh()
