@@ -417,6 +417,17 @@ Namespace Global.System.Data.OleDb
             Me.SelectCommand = New OleDbCommand(selectCommandText, selectConnection)
         End Sub
 
+        Public Sub New(ByVal selectCommandText As String, ByVal selectConnectionString As String)
+            Me.SelectCommand = New OleDbCommand(selectCommandText, New OleDbConnection(selectConnectionString))
+        End Sub
+
+        ' An OleDbCommandBuilder builds the commands that Update runs as each row comes up.
+        Public Event RowUpdating As EventHandler(Of RowUpdatingEventArgs)
+
+        Protected Overrides Sub OnRowUpdating(ByVal value As RowUpdatingEventArgs)
+            RaiseEvent RowUpdating(Me, value)
+        End Sub
+
         Public Shadows Property SelectCommand As OleDbCommand
             Get
                 Return CType(MyBase.SelectCommand, OleDbCommand)
@@ -425,6 +436,53 @@ Namespace Global.System.Data.OleDb
                 MyBase.SelectCommand = value
             End Set
         End Property
+    End Class
+
+    ''' <summary>
+    ''' Builds the INSERT, UPDATE and DELETE of a single-table SELECT from the key columns that
+    ''' PostgreSQL reports, with "?" markers, as the OLE DB builder does.
+    ''' </summary>
+    Public NotInheritable Class OleDbCommandBuilder
+        Inherits DbCommandBuilder
+
+        Public Sub New(ByVal adapter As OleDbDataAdapter)
+            DataAdapter = adapter
+        End Sub
+
+        Public Shadows Function GetInsertCommand() As OleDbCommand
+            Return CType(MyBase.GetInsertCommand(), OleDbCommand)
+        End Function
+
+        Public Shadows Function GetUpdateCommand() As OleDbCommand
+            Return CType(MyBase.GetUpdateCommand(), OleDbCommand)
+        End Function
+
+        Protected Overrides Sub ApplyParameterInfo(ByVal parameter As DbParameter, ByVal row As DataRow, ByVal statementType As StatementType, ByVal whereClause As Boolean)
+        End Sub
+
+        Protected Overrides Function GetParameterName(ByVal parameterOrdinal As Integer) As String
+            Return "p" & parameterOrdinal
+        End Function
+
+        Protected Overrides Function GetParameterName(ByVal parameterName As String) As String
+            Return parameterName
+        End Function
+
+        Protected Overrides Function GetParameterPlaceholder(ByVal parameterOrdinal As Integer) As String
+            Return "?"
+        End Function
+
+        Protected Overrides Sub SetRowUpdatingHandler(ByVal adapter As DbDataAdapter)
+            If adapter Is DataAdapter Then
+                RemoveHandler CType(adapter, OleDbDataAdapter).RowUpdating, AddressOf fp_RowUpdating
+            Else
+                AddHandler CType(adapter, OleDbDataAdapter).RowUpdating, AddressOf fp_RowUpdating
+            End If
+        End Sub
+
+        Private Sub fp_RowUpdating(ByVal sender As Object, ByVal e As RowUpdatingEventArgs)
+            RowUpdatingHandler(e)
+        End Sub
     End Class
 
     ''' <summary>
