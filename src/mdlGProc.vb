@@ -521,6 +521,43 @@ Public Module mdlGProc
 
 #End Region
 
+#Region "Reports"
+
+    ''' <summary>
+    ''' Opens the report viewer (WebiReports/Report_View.aspx) in a window for the report named
+    ''' pTitle in ReportList, found under the Reports folder. "BR" and "IR" are the bill and
+    ''' invoice reviews, whose files the viewer picks itself. With pUseSelection the report keeps
+    ''' only the records of Session("ls_SelFormula").
+    ''' </summary>
+    Public Sub gp_OpenReport(ByVal pTitle As String, ByVal pSession As HttpSessionState, ByVal pPage As Page, ByVal pUseSelection As Boolean, ByVal pExport As Boolean)
+        If pTitle = "BR" OrElse pTitle = "IR" Then
+            pSession("Report_Name") = pTitle
+        Else
+            Dim ls_File As String
+            Using lcmd As New OleDbCommand("SELECT ReportFileName FROM ReportList WHERE ReportName = ?", CType(pSession("cnGlobal"), OleDbConnection))
+                lcmd.Parameters.AddWithValue("?", pTitle)
+                ls_File = lcmd.ExecuteScalar() & ""
+            End Using
+            Dim ls_Found() As String = If(ls_File = "", New String() {}, _
+                Directory.GetFiles(Path.Combine(HttpRuntime.AppDomainAppPath, "Reports"), ls_File, SearchOption.AllDirectories))
+            pSession("Report_Name") = If(ls_Found.Length > 0, ls_Found(0), Path.Combine(HttpRuntime.AppDomainAppPath, "Reports", ls_File))
+        End If
+        pSession("ReportSelFormula") = If(pUseSelection, pSession("ls_SelFormula") & "", "")
+        pSession("ReportFilters") = Nothing
+        pSession("ReportFromNavigator") = True
+        pSession("currentReport") = Nothing
+        pPage.ClientScript.RegisterStartupScript(pPage.GetType(), "OpenReport", "var RptWnd=window.open('" & pPage.ResolveUrl("~/WebiReports/Report_View.aspx") & _
+            "','Report','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1,width=900');", True)
+    End Sub
+
+    ''' <summary>Opens the report selector (WebiReports/MoreReports.aspx), which lists every report group.</summary>
+    Public Sub gp_OpenReportSelection(ByVal pListKey As String, ByVal pSession As HttpSessionState, ByVal pPage As Page)
+        pPage.ClientScript.RegisterStartupScript(pPage.GetType(), "OpenReportSelection", "var SelWnd=window.open('" & pPage.ResolveUrl("~/WebiReports/MoreReports.aspx") & _
+            "','MoreReports','status=0,toolbar=0,height=700,scrollbars=1,resizable=1,width=900');", True)
+    End Sub
+
+#End Region
+
 #Region "Connection and queries"
 
     ''' <summary>
