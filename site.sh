@@ -78,6 +78,11 @@ http {
     }
 }
 CONF
+    # The SMTP server that the mail settings point at: it prints each message it receives.
+    local smtpport
+    smtpport=$(psql -h localhost -p "$PGPORT" -U "$DBUSER" -d "$DB" -tAc "SELECT ParamValue FROM BQSTable WHERE ParamName = 'SMTPPORTNO' AND UserID = ''")
+    setsid python3 -u -W ignore -m smtpd -n -c DebuggingServer "127.0.0.1:$smtpport" >"$run/smtp.log" 2>&1 < /dev/null &
+    echo $! > "$run/smtp.pid"
     setsid fastcgi-mono-server4 "/applications=/:$ROOT/src/" "/socket=tcp:127.0.0.1:$FCGIPORT" \
         >"$run/fastcgi.log" 2>&1 < /dev/null &
     echo $! > "$run/fastcgi.pid"
@@ -94,7 +99,9 @@ CONF
 stop_all() {  # $1: run folder
     local run=$1
     [ -f "$run/nginx.pid" ] && nginx -c "$run/nginx.conf" -s stop 2>/dev/null || true
-    if [ -f "$run/fastcgi.pid" ]; then kill -- -"$(cat "$run/fastcgi.pid")" 2>/dev/null || kill "$(cat "$run/fastcgi.pid")" 2>/dev/null || true; rm -f "$run/fastcgi.pid"; fi
+    for p in smtp fastcgi; do
+        if [ -f "$run/$p.pid" ]; then kill -- -"$(cat "$run/$p.pid")" 2>/dev/null || kill "$(cat "$run/$p.pid")" 2>/dev/null || true; rm -f "$run/$p.pid"; fi
+    done
     [ -d "$run/pgdata" ] && runuser -u postgres -- "$PGBIN/pg_ctl" -D "$run/pgdata" -m fast stop >/dev/null 2>&1 || true
 }
 
@@ -122,7 +129,7 @@ test)
     trap 'stop_all "$RUN"; rm -f "$ROOT/src/bin/WebSuite.TestLogin.dll" "$ROOT/src/Mobile/TestLogin.aspx"' EXIT
     start_db "$RUN" fresh
     start_web "$RUN"
-    WEBSUITE_URL=http://127.0.0.1:$WEBPORT/ WEBSUITE_DB="Host=localhost;Port=$PGPORT;Database=$DB;Username=$DBUSER" \
+    WEBSUITE_URL=http://127.0.0.1:$WEBPORT/ WEBSUITE_SMTP_LOG=$RUN/smtp.log WEBSUITE_DB="Host=localhost;Port=$PGPORT;Database=$DB;Username=$DBUSER" \
         dotnet test "$ROOT/tests/WebSuite.Tests/WebSuite.Tests.vbproj" -nologo
     ;;
 *)

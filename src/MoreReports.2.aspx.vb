@@ -142,8 +142,8 @@ Partial Public Class MoreReports
                     ' This keeps the text after the last backslash, e.g. "Billing" from
                     ' "...\Reports\Billing". The populate handler joins this value back onto the
                     ' report folder.
-                    StrSub.Text = strReportSubDir.Substring((strReportSubDir.LastIndexOf("\") + 1), strReportSubDir.Length - (strReportSubDir.LastIndexOf("\") + 1))
-                    StrSub.Value = strReportSubDir.Substring((strReportSubDir.LastIndexOf("\") + 1), strReportSubDir.Length - (strReportSubDir.LastIndexOf("\") + 1))
+                    StrSub.Text = strReportSubDir.Substring((strReportSubDir.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1), strReportSubDir.Length - (strReportSubDir.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1))
+                    StrSub.Value = strReportSubDir.Substring((strReportSubDir.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1), strReportSubDir.Length - (strReportSubDir.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1))
                     StrSub.Expanded = False
                     ' Report files are listed only when the folder is first expanded, through
                     ' tv_TreeNodePopulate.

@@ -372,7 +372,7 @@ Partial Public Class Report_View
     ' Build HTML formatted error message
     Public Function gf_BuildHTMLErrMsg(ByVal pErrMessage As String) As String
 
-        Dim lSBuilder As New Text.StringBuilder
+        Dim lSBuilder As New System.Text.StringBuilder
 
         lSBuilder.Append("<style type=""text/css"">")
         lSBuilder.Append("<!--")

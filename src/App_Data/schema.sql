@@ -295,3 +295,31 @@ CREATE TABLE EmployeeProjectControl (
     ControlUnits numeric(19,4),
     PRIMARY KEY (LineID)
 );
+
+-- The reports: their names and template files (under Reports); system reports are the standard ones.
+CREATE TABLE ReportList (
+    ReportName citext NOT NULL,
+    ReportFileName citext NOT NULL,
+    IsSystemReport smallint,
+    PRIMARY KEY (ReportFileName, ReportName)
+);
+INSERT INTO ReportList (ReportName, ReportFileName, IsSystemReport) VALUES
+    ('Terms', 'Terms.rpt', -1),
+    ('Project Master File (List)', 'Project Master File (List).rpt', -1),
+    ('Service Fee Schedule Report', 'Service Fee Schedule.rpt', -1),
+    ('Expense Fee Schedule Report', 'Expense Fee Schedule.rpt', -1),
+    ('Staff Performance by Project', 'Staff Performance by Project.rpt', -1),
+    ('Billing Schedule', 'Billing Schedule.rpt', -1),
+    ('Manual Invoice', 'Manual Invoice.rpt', -1),
+    ('VendorBills', 'Vendor Bills.rpt', -1),
+    ('Purchase Order List', 'Purchase Order List.rpt', -1),
+    ('Open Purchase Orders', 'Open Purchase Orders.rpt', -1),
+    ('Purchase Orders Received Details', 'Purchase Orders Received Details.rpt', -1),
+    ('Bill Review Details', 'Bill Review Details(sql).rpl', -1);
+
+-- Mail settings: reports are e-mailed through the SMTP server on this machine that the scripts start.
+INSERT INTO BQSTable (ParamName, ParamValue, UserID) VALUES
+    ('SMTPOUTGOINGMAILSERVER', 'localhost', ''),
+    ('SMTPPORTNO', '2525', ''),
+    ('SMTPOUTGOINGEMAILADD', 'websuite@localhost', ''),
+    ('SMTPUSESSL', 'False', '');

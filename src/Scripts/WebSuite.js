@@ -6,3 +6,24 @@ function showNavigator(link, url) {
     document.getElementById('objiframe').src = url.replace(/\\/g, '/').replace(/^\//, '');
     return false;
 }
+
+// Report viewer: prints the report window.
+function PrintReport() {
+    window.print();
+}
+
+// Report viewer: shows or hides the e-mail format list.
+function ShowObject(id) {
+    document.getElementById(id).style.display = '';
+}
+function HideObject(id) {
+    document.getElementById(id).style.display = 'none';
+}
+
+// Report viewer: opens the e-mail page for the report in the format chosen in the list.
+function OpenEmail(id, title, fileName) {
+    var list = document.getElementById(id);
+    window.open('frmGlobalEmail.aspx?EasyName=' + encodeURIComponent(title) + '&EmailType=' + list.value +
+        '&FileName=' + encodeURIComponent(fileName), 'Email', 'status=1,resizable=1,width=600,height=500');
+    HideObject(id);
+}
