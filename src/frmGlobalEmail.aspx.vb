@@ -349,7 +349,7 @@ Partial Public Class WebiReports_frmGlobalEmail
             ' This forces exactly one trailing "\". Without it, "C:\App\ReportExports2\x.pdf"
             ' would start with "C:\App\ReportExports". The length test also rejects a path equal
             ' to the folder itself.
-            Dim l_Base As String = System.IO.Path.GetFullPath(p_Folder).TrimEnd("\"c) & "\"
+            Dim l_Base As String = System.IO.Path.GetFullPath(p_Folder).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
             Dim l_Full As String = System.IO.Path.GetFullPath(p_Path)
             Return l_Full.Length > l_Base.Length AndAlso l_Full.StartsWith(l_Base, StringComparison.OrdinalIgnoreCase)
         Catch ex As Exception

@@ -538,9 +538,11 @@ Public Module mdlGProc
                 lcmd.Parameters.AddWithValue("?", pTitle)
                 ls_File = lcmd.ExecuteScalar() & ""
             End Using
-            Dim ls_Found() As String = If(ls_File = "", New String() {}, _
-                Directory.GetFiles(Path.Combine(HttpRuntime.AppDomainAppPath, "Reports"), ls_File, SearchOption.AllDirectories))
-            pSession("Report_Name") = If(ls_Found.Length > 0, ls_Found(0), Path.Combine(HttpRuntime.AppDomainAppPath, "Reports", ls_File))
+            ' The path is written with backslashes, as the viewer takes it apart by them.
+            Dim ls_Reports As String = Path.Combine(HttpRuntime.AppDomainAppPath, "Reports")
+            Dim ls_Found() As String = If(ls_File = "", New String() {}, Directory.GetFiles(ls_Reports, ls_File, SearchOption.AllDirectories))
+            pSession("Report_Name") = HttpRuntime.AppDomainAppPath.TrimEnd("/"c, "\"c) & "\Reports\" & _
+                If(ls_Found.Length > 0, ls_Found(0).Substring(ls_Reports.Length + 1), ls_File).Replace("/", "\")
         End If
         pSession("ReportSelFormula") = If(pUseSelection, pSession("ls_SelFormula") & "", "")
         pSession("ReportFilters") = Nothing

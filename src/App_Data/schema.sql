@@ -322,4 +322,5 @@ INSERT INTO BQSTable (ParamName, ParamValue, UserID) VALUES
     ('SMTPOUTGOINGMAILSERVER', 'localhost', ''),
     ('SMTPPORTNO', '2525', ''),
     ('SMTPOUTGOINGEMAILADD', 'websuite@localhost', ''),
-    ('SMTPUSESSL', 'False', '');
+    ('SMTPUSESSL', 'False', ''),
+    ('CUST_EMAIL_BODY', 'Please find the report attached.', '');

@@ -27,3 +27,12 @@ function OpenEmail(id, title, fileName) {
         '&FileName=' + encodeURIComponent(fileName), 'Email', 'status=1,resizable=1,width=600,height=500');
     HideObject(id);
 }
+
+// E-mail page: nothing to check before sending; after sending, says so and closes the window.
+function CheckBeforeSend() {
+    return true;
+}
+function CheckAfterSend(win) {
+    alert('The e-mail has been sent.');
+    win.close();
+}
