@@ -691,7 +691,11 @@ Public Module mdlGProc
         Session("gs_ClosingDate") = gf_GetSettings(cn, "CLOSINGDATE", "")
         Session("TurnOffSaveUpdateMsgAlerts") = gf_GetSettings(cn, "TURNOFFSAVEUPDATEMSGALERTS", "0")
         Session("LastInvNum") = gf_GetSettings(cn, "LASTINVNUM", "{0000}")
+        Session("MaximumRecords") = CInt(gf_GetSettings(cn, "MAX_RECORDS", "1000"))
         Session("ExportFolder") = Path.Combine(HttpRuntime.AppDomainAppPath, "App_Data", "Export", Session.SessionID)
+        ' Attached files are kept in this folder (ending in a backslash, as the pages join it).
+        Session("LinkedFilePath") = gf_GetSettings(cn, "LINKEDFILEPATH", HttpRuntime.AppDomainAppPath & "App_Data\LinkedFiles\")
+        Directory.CreateDirectory(Session("LinkedFilePath"))
     End Sub
 
     ''' <summary>The number of decimal places that amounts are rounded to.</summary>

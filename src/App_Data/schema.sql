@@ -324,3 +324,487 @@ INSERT INTO BQSTable (ParamName, ParamValue, UserID) VALUES
     ('SMTPOUTGOINGEMAILADD', 'websuite@localhost', ''),
     ('SMTPUSESSL', 'False', ''),
     ('CUST_EMAIL_BODY', 'Please find the report attached.', '');
+
+-- Lists, groups, fees, billing, purchasing and the other records the pages read and write.
+CREATE TABLE Activity (
+    ActivityID citext NOT NULL,
+    ActivityDescription citext,
+    ActivityBillable smallint,
+    AC_BillRate numeric(19,4),
+    AC_CostRate numeric(19,4),
+    AC_MinHours numeric(19,4),
+    IsInActive smallint,
+    Tax1_Rate numeric(19,4),
+    Tax2_Rate numeric(19,4),
+    Tax3_Rate numeric(19,4),
+    Other1 citext,
+    Other2 citext,
+    Other3 citext,
+    PRIMARY KEY (ActivityID)
+);
+
+CREATE TABLE ActivityGroup (
+    AGID citext NOT NULL,
+    AGDesc citext,
+    IsInActive smallint,
+    PRIMARY KEY (AGID)
+);
+
+CREATE TABLE ActivityGroupDetail (
+    AGID citext NOT NULL,
+    ActivityID citext NOT NULL,
+    PRIMARY KEY (AGID, ActivityID)
+);
+
+CREATE TABLE BillingScheduleDetail (
+    BSDCounter uuid NOT NULL,
+    ProjectID citext,
+    BSDBillNum integer,
+    BSDDate timestamp(3),
+    BSDAmount numeric(19,4),
+    BSDPercent numeric(19,4),
+    BSDBillSchedAmtPerc numeric(19,4),
+    BSDRetainerAppliedAmt numeric(19,4),
+    BSDRetainerAppliedPerc numeric(19,4),
+    BSDInclExp smallint,
+    BSDInclExtra smallint,
+    BSShowNotesonInv smallint,
+    BSDNotes citext,
+    calc_BSDNetBill numeric(19,4),
+    BSDStatus citext,
+    TransactionID uuid,
+    TransNumOld citext,
+    LastUpdated timestamp(3),
+    PRIMARY KEY (BSDCounter)
+);
+
+CREATE TABLE Budget (
+    BudgetID citext NOT NULL,
+    BudgetGroupDesc citext,
+    BudgetMiscAmt numeric(19,4),
+    IsEstimate smallint,
+    Status citext,
+    PRIMARY KEY (BudgetID)
+);
+
+CREATE TABLE BudgetActivity (
+    BudgetID citext,
+    ActivityID citext,
+    AGID citext,
+    EmployeeID citext,
+    EGID citext,
+    BADescription citext,
+    BAHours numeric(19,4),
+    BARate numeric(19,4),
+    PercentComplete numeric(19,4)
+);
+
+CREATE TABLE BudgetExpense (
+    BudgetID citext,
+    ExpID citext,
+    XGID citext,
+    EmployeeID citext,
+    EGID citext,
+    BEDescription citext,
+    BEUnits numeric(19,4),
+    BEMarkUp numeric(19,4),
+    BEAmt numeric(19,4),
+    BETax1_Rate numeric(19,4),
+    BETax2_Rate numeric(19,4),
+    BETax3_Rate numeric(19,4),
+    PercentComplete numeric(19,4)
+);
+
+CREATE TABLE Client (
+    ClientID citext NOT NULL,
+    ClientCompany citext,
+    ClientMainSalt citext,
+    ClientFName citext,
+    ClientMI citext,
+    ClientLName citext,
+    ClientStreet citext,
+    ClientStreet2 citext,
+    ClientCity citext,
+    ClientState citext,
+    ClientZip citext,
+    ClientMainPhone citext,
+    ClientMainFax citext,
+    ClientEmail citext,
+    EmployeeID citext,
+    Status citext,
+    METNoItemTax smallint,
+    ClientOther1 citext,
+    ClientOther2 citext,
+    ClientOther3 citext,
+    ClientOther4 citext,
+    ClientOther5 citext,
+    PRIMARY KEY (ClientID)
+);
+
+CREATE TABLE ClientContact (
+    CliConID citext NOT NULL,
+    ClientID citext,
+    CliConSalt citext,
+    CliConFName citext,
+    CliConMI citext,
+    CliConLName citext,
+    CliConCompany citext,
+    CliConStreet citext,
+    CliConStreet2 citext,
+    CliConCity citext,
+    CliConState citext,
+    CliConZip citext,
+    PRIMARY KEY (CliConID)
+);
+
+CREATE TABLE ClientGroup (
+    CGID citext NOT NULL,
+    CGName citext,
+    PRIMARY KEY (CGID)
+);
+
+CREATE TABLE ClientGroupDetail (
+    CGID citext NOT NULL,
+    ClientID citext NOT NULL,
+    PRIMARY KEY (CGID, ClientID)
+);
+
+CREATE TABLE CurrencyMultiplier (
+    CurrencyID uuid NOT NULL,
+    CurrentMultiplier numeric(19,6),
+    CurrencySymbol citext,
+    SeparatorChar citext,
+    DecimalChar citext,
+    PRIMARY KEY (CurrencyID)
+);
+
+CREATE TABLE EmployeeControl (
+    EmployeeID citext NOT NULL,
+    ControlType integer NOT NULL,
+    ControlID citext NOT NULL,
+    Billable smallint,
+    PRIMARY KEY (EmployeeID, ControlType, ControlID)
+);
+
+CREATE TABLE EmployeeGroup (
+    EGID citext NOT NULL,
+    EGName citext,
+    IsVendorGroup smallint,
+    IsInActive smallint,
+    PRIMARY KEY (EGID)
+);
+
+CREATE TABLE EmployeeGroupDetail (
+    EGDetailID uuid NOT NULL,
+    EGID citext,
+    EmployeeID citext,
+    PRIMARY KEY (EGDetailID)
+);
+
+CREATE TABLE EmpSecurityTemplate (
+    ModuleID integer NOT NULL,
+    SettingName citext NOT NULL,
+    Settings citext,
+    PRIMARY KEY (SettingName, ModuleID)
+);
+
+CREATE TABLE Expense (
+    ExpID citext NOT NULL,
+    ExpDescription citext,
+    ExpBillable smallint,
+    ExpCost numeric(19,4),
+    ExpMarkup numeric(19,4),
+    ExpType integer,
+    Exp_Memo citext,
+    Reimbursable smallint,
+    IsInActive smallint,
+    Tax1_Rate numeric(19,4),
+    Tax2_Rate numeric(19,4),
+    Tax3_Rate numeric(19,4),
+    Other1 citext,
+    Other2 citext,
+    Other3 citext,
+    PRIMARY KEY (ExpID)
+);
+
+CREATE TABLE ExpenseGroup (
+    XGID citext NOT NULL,
+    XGName citext,
+    PRIMARY KEY (XGID)
+);
+
+CREATE TABLE ExpenseGroupDetail (
+    XGID citext NOT NULL,
+    ExpID citext NOT NULL,
+    PRIMARY KEY (XGID, ExpID)
+);
+
+CREATE TABLE FeeSchedule (
+    FSID citext NOT NULL,
+    FSName citext,
+    Status citext,
+    PRIMARY KEY (FSID)
+);
+
+CREATE TABLE FeeScheduleDetail (
+    FSID citext,
+    ActivityID citext,
+    AGID citext,
+    EmployeeID citext,
+    EGID citext,
+    FSBillRate numeric(19,4),
+    FSCostRate numeric(19,4),
+    FSOTMulti numeric(19,4),
+    FSDirectMulti numeric(19,4),
+    FSBRMarkup numeric(19,4),
+    FSMinHours numeric(19,4),
+    FSMemo citext
+);
+
+CREATE TABLE FeeScheduleExp (
+    FSExpID citext NOT NULL,
+    FSName citext,
+    Status citext,
+    PRIMARY KEY (FSExpID)
+);
+
+CREATE TABLE FeeScheduleDetailExp (
+    FSExpID citext,
+    ExpID citext,
+    XGID citext,
+    EmployeeID citext,
+    EGID citext,
+    ExpCost numeric(19,4),
+    Amount numeric(19,4),
+    FSExpMarkup numeric(19,4),
+    Reimbursable smallint,
+    Tax1_Rate numeric(19,4),
+    Tax2_Rate numeric(19,4),
+    Tax3_Rate numeric(19,4)
+);
+
+CREATE TABLE LinkedFiles (
+    LinkedFileID uuid NOT NULL,
+    LinkedRecordID citext,
+    EntryType integer,
+    FileURL citext,
+    Description citext,
+    LastUpdated timestamp(3),
+    PRIMARY KEY (LinkedFileID)
+);
+
+CREATE TABLE ManInvDetail (
+    ManInvDetailID uuid NOT NULL,
+    TransactionID uuid,
+    ManInvLineNum integer,
+    ManInvItemID citext,
+    ManInvItemType citext,
+    ManInvDetailDesc citext,
+    ManInvDetailAmt numeric(19,4),
+    PercentComplete numeric(19,4),
+    ManInvDetailTaxPerc numeric(19,4),
+    ManInvDetailTaxAmt numeric(19,4),
+    ManInvDetailTot numeric(19,4),
+    ExpFlag smallint,
+    LastUpdated timestamp(3),
+    PRIMARY KEY (ManInvDetailID)
+);
+
+CREATE TABLE Payment (
+    PayID uuid NOT NULL,
+    ClientID citext,
+    PayDate timestamp(3),
+    PayAmt numeric(19,4),
+    PayMethod citext,
+    PayRetainer smallint,
+    PayMemo citext,
+    PayLastModifiedOn timestamp(3),
+    LastUpdated timestamp(3),
+    PRIMARY KEY (PayID)
+);
+
+CREATE TABLE ProjectControl (
+    ProjectID citext NOT NULL,
+    ControlType integer NOT NULL,
+    ControlID citext NOT NULL,
+    Billable smallint,
+    PRIMARY KEY (ProjectID, ControlType, ControlID)
+);
+
+CREATE TABLE ProjectGroup (
+    PGID citext NOT NULL,
+    PGName citext,
+    IsInActive smallint,
+    PRIMARY KEY (PGID)
+);
+
+CREATE TABLE ProjectGroupDetail (
+    PGID citext NOT NULL,
+    ProjectID citext NOT NULL,
+    PRIMARY KEY (PGID, ProjectID)
+);
+
+CREATE TABLE ProjectJournal (
+    JournalID uuid NOT NULL,
+    ProjectID citext,
+    JDate timestamp(3),
+    EmployeeID citext,
+    Notes citext,
+    Status smallint,
+    JType integer,
+    LinkID citext,
+    LastUpdated timestamp(3),
+    PRIMARY KEY (JournalID)
+);
+
+CREATE TABLE PurchaseOrder (
+    POID uuid NOT NULL,
+    PONumber citext,
+    PODate timestamp(3),
+    VendorID citext,
+    ClientID citext,
+    CliConID citext,
+    ProjectID citext,
+    ShipToType integer,
+    ShipToAddress citext,
+    TermID uuid,
+    POMemo citext,
+    IsInActive smallint,
+    LastUpdated timestamp(3),
+    PRIMARY KEY (POID),
+    UNIQUE (PONumber)
+);
+
+CREATE TABLE PurchaseOrderDetail (
+    PODetailID uuid NOT NULL,
+    POID uuid,
+    ProjectID citext,
+    ClientID citext,
+    ItemID citext,
+    ItemType integer,
+    Description citext,
+    Units numeric(19,4),
+    Rate numeric(19,4),
+    PRIMARY KEY (PODetailID)
+);
+
+CREATE TABLE PurchaseOrderReceived (
+    POReceiveID uuid NOT NULL,
+    PODetailID uuid,
+    UnitsReceived numeric(19,4),
+    DateReceived timestamp(3),
+    VendorBillID uuid,
+    LastUpdated timestamp(3),
+    PRIMARY KEY (POReceiveID)
+);
+
+CREATE TABLE TermsTable (
+    TermID uuid NOT NULL,
+    Name citext,
+    GraceDays integer,
+    LastUpdated timestamp(3),
+    PRIMARY KEY (TermID)
+);
+
+CREATE TABLE TransactionTable (
+    TransactionID uuid NOT NULL,
+    TransactionDate timestamp(3),
+    TransactionInvNum citext,
+    InvoiceDate timestamp(3),
+    ProjectID citext,
+    ClientID citext,
+    CliConID citext,
+    EmployeeID citext,
+    PayID uuid,
+    TermID uuid,
+    TransactionInvBillAmt numeric(19,4),
+    TransactionPayAmtApplied numeric(19,4),
+    TransactionInvDiscount numeric(19,4),
+    TransactionInvSendBillFlag citext,
+    InvSendStatementFlag citext,
+    IsDraft smallint,
+    TransactionManInv smallint,
+    TransactionManInvMiscAmt numeric(19,4),
+    TransactionManInvPaidToday numeric(19,4),
+    TransactionJointInv smallint,
+    TransactionPayLateFeeRecd numeric(19,4),
+    TransactionInvDateFrom timestamp(3),
+    TransactionInvDateTo timestamp(3),
+    TransactionInvPPNum integer,
+    TransactionMemo citext,
+    TransactionMemo2 citext,
+    MessageOnInvoice citext,
+    ServiceAmt numeric(19,4),
+    ServiceTaxAmt numeric(19,4),
+    ExpAmt numeric(19,4),
+    ExpTaxAmt numeric(19,4),
+    MainServiceTaxAmt numeric(19,4),
+    MainExpenseTaxAmt numeric(19,4),
+    ExtraAmount numeric(19,4),
+    ExtraTaxAmount numeric(19,4),
+    ExtraExpAmount numeric(19,4),
+    ExtraExpTaxAmount numeric(19,4),
+    VendorServiceAmt numeric(19,4),
+    VendorServiceTaxAmt numeric(19,4),
+    VendorExpenseAmt numeric(19,4),
+    VendorExpenseTaxAmt numeric(19,4),
+    FixedFee numeric(19,4),
+    RetainageAmount numeric(19,4),
+    RetainagePayAmt numeric(19,4),
+    InvRetainerAmtApplied numeric(19,4),
+    CRA numeric(19,4),
+    PRA numeric(19,4),
+    PercentComplete numeric(19,4),
+    UsedWUD integer,
+    CurrentMultiplier numeric(19,6),
+    CurrencyDataFormat citext,
+    CalcRetainageAmtToDate numeric(19,4),
+    calcHoursWorked numeric(19,4),
+    calcAmtBillabletoDate numeric(19,4),
+    calcServiceAmtBilledtoDate numeric(19,4),
+    calcExpAmtBilledtoDate numeric(19,4),
+    calcServiceTaxAmtBilledtoDate numeric(19,4),
+    calcMSTBilledtoDate numeric(19,4),
+    calcExpTaxAmtBilledToDate numeric(19,4),
+    calcMETBilledtoDate numeric(19,4),
+    calcExtraAmountBilledtoDate numeric(19,4),
+    calcExtraTaxAmtBilledToDate numeric(19,4),
+    calcExtraExpAmountBilledToDate numeric(19,4),
+    calcExtraExpTaxAmtBilledToDate numeric(19,4),
+    calcAmtPaidtoDate numeric(19,4),
+    calcAmtBilledtoDate numeric(19,4),
+    calcAmtCreditedtoDate numeric(19,4),
+    calcAmtWriteOfftoDate numeric(19,4),
+    calcAmtOwedtoDate numeric(19,4),
+    calcTotRetAmtApplied numeric(19,4),
+    calcLastBillAmt numeric(19,4),
+    calcLastBillPayAmt numeric(19,4),
+    calcLastBillDate timestamp(3),
+    calcLastBillInvNum citext,
+    LastUpdated timestamp(3),
+    PRIMARY KEY (TransactionID)
+);
+
+CREATE TABLE VendorBill (
+    VendorBillID uuid NOT NULL,
+    BillNumber citext,
+    BillDate timestamp(3),
+    BillDueDate timestamp(3),
+    VendorID citext,
+    BillMemo citext,
+    BillRef citext,
+    LastUpdated timestamp(3),
+    PRIMARY KEY (VendorBillID),
+    UNIQUE (BillNumber)
+);
+
+CREATE VIEW TimeExpense AS
+  SELECT TEID AS ID, 'T'::varchar AS EntryKind, EmployeeID, ProjectID, ActivityID AS ItemID, TEDate AS EntryDate,
+         TEBillRate, TECostRate, TEBill, TEBillStatus, TEPosted, TEOT, TEXtraWork, TEFlag1, TEFlag2, TEFlag3,
+         isSub AS IsSub, ApprovalStatus, VendorBillID, TransactionID
+    FROM TimeEntry
+  UNION ALL
+  SELECT ELID, 'E', EmployeeID, ProjectID, ExpID, ELDate,
+         ELCost, ELCost, ELBillable, ELBilled, ELPosted, 0::smallint, ELXtra, ELFlag1, ELFlag2, ELFlag3,
+         isSub, ApprovalStatus, VendorBillID, TransactionID
+    FROM ExpenseLog;

@@ -1,4 +1,11 @@
-// Client script of the site's pages: frame and tab navigation.
+// Client script of the site's pages: frame and tab navigation, pick lists, printing.
+
+// The site's root, taken from where this script was loaded (root/Scripts/WebSuite.js).
+var gs_Root = (function () {
+    var scripts = document.getElementsByTagName('script');
+    var src = scripts[scripts.length - 1].src;
+    return src.substring(0, src.lastIndexOf('/Scripts/') + 1);
+})();
 
 // Opens a module navigator in the main page's work area. Returning false keeps the link from
 // posting back.
@@ -35,4 +42,60 @@ function CheckBeforeSend() {
 function CheckAfterSend(win) {
     alert('The e-mail has been sent.');
     win.close();
+}
+
+// A navigator opens its explorer page on a tab: the explorer loads the tab's page itself.
+function OpenTabbedPage(url, tab, panel) {
+    window.location.href = gs_Root + url + '?tabname=' + encodeURIComponent(panel);
+}
+
+// An explorer shows a tab's page in its work area. Returning false keeps the link from posting back.
+function showPage(link, url) {
+    document.getElementById('objiframe').src = url;
+    return false;
+}
+var showTEPages = showPage, showListExplorerPages = showPage, showBillingPages = showPage,
+    showManagementExpPages = showPage, showAccExplorerPages = showPage;
+
+// Pop-up windows.
+function OpenPage(url, name) {
+    window.open(url, name, 'status=1,resizable=1,scrollbars=1,width=800,height=600');
+}
+function OpenPageFixed(url, name, width, height, scroll) {
+    window.open(url, name, 'status=1,resizable=0,scrollbars=' + scroll + ',width=' + width + ',height=' + height);
+}
+function OpenCustomizedPage(url, name, features) {
+    window.open(url, name, features);
+}
+
+// Close buttons return to the main page; Logout ends the session.
+function LogoutNavigator() {
+    top.location.href = gs_Root + 'wbFrmMain.aspx';
+}
+function Logout() {
+    top.location.href = gs_Root + 'Mobile/Default.aspx?Action=Logout';
+}
+
+// Pick list: puts the chosen ID into the opener's box (which posts back on change) and closes.
+function updateWin(value, txtBox, viewBy, boxName, link) {
+    var doc = window.opener.document;
+    var box = doc.getElementById(boxName) || doc.getElementById(txtBox);
+    box.value = value;
+    if (box.onchange) box.onchange();
+    window.close();
+}
+
+// A pop-up that changed the opener's data asks it to show it again.
+function RefreshOpener() {
+    window.location.reload();
+}
+
+// Printouts: the time card prints itself; the expense log opens its printout.
+function PrintTEReport(view, source) {
+    window.print();
+    return false;
+}
+function PrintELReport(source) {
+    window.open('wbfrmPrintEL.aspx?Source=' + encodeURIComponent(source), 'PrintEL', 'status=1,resizable=1,scrollbars=1,width=900,height=700');
+    return false;
 }

@@ -109,7 +109,7 @@ Public Module Db
 
     ''' <summary>A web user with this ID and password (added once).</summary>
     Public Sub AddWebUser(ByVal user As String, ByVal password As String)
-        Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpPassword) VALUES (@p0, @p0, @p1) ON CONFLICT DO NOTHING", user, password)
+        Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, EmpPassword, Status, IsSub) VALUES (@p0, @p0, 'Tester', @p1, 'Active', 0) ON CONFLICT DO NOTHING", user, password)
         Execute("INSERT INTO WebUsers (EmployeeID, Misc1) VALUES (@p0, '') ON CONFLICT DO NOTHING", user)
     End Sub
 End Module
