@@ -63,6 +63,7 @@ Partial Class FileAttach_FileAttach
                     ctx.Response.ContentType = fp_GetContentType(strDocUrl)
                     If File.Exists(strDocUrl) Then
                         ctx.Response.TransmitFile(strDocUrl)
+                        ctx.Response.End()
                     Else
                         Page.ClientScript.RegisterClientScriptBlock(GetType(FileAttach_FileAttach), "File Not Found", _
                                                                     "<script language=Javascript> alert('The web server cannot locate this file.' ); </script>")

@@ -48,6 +48,19 @@ Public Class WebSession
         Return ls_Answer.Substring(li_Bar + 1 + li_Length)
     End Function
 
+    ''' <summary>Posts the last page's form with a file, as a file input sends it.</summary>
+    Public Function Upload(ByVal fileField As String, ByVal fileName As String, ByVal content As String, ByVal ParamArray fields() As String) As String
+        Dim lo_Form As New MultipartFormDataContent()
+        For Each m As Match In Regex.Matches(LastPage, "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
+            lo_Form.Add(New StringContent(WebUtility.HtmlDecode(m.Groups(2).Value)), m.Groups(1).Value)
+        Next
+        For i As Integer = 0 To fields.Length - 1 Step 2
+            lo_Form.Add(New StringContent(fields(i + 1)), fields(i))
+        Next
+        lo_Form.Add(New ByteArrayContent(System.Text.Encoding.UTF8.GetBytes(content)), fileField, fileName)
+        Return Send(New HttpRequestMessage(HttpMethod.Post, LastUrl) With {.Content = lo_Form})
+    End Function
+
     ''' <summary>Clicks a LinkButton (a __doPostBack link).</summary>
     Public Function Click(ByVal linkId As String) As String
         Return Post("__EVENTTARGET", linkId, "__EVENTARGUMENT", "")

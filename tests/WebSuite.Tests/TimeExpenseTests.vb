@@ -1,0 +1,61 @@
+Imports System.Net
+Imports Xunit
+
+''' <summary>The time and expense navigator and frame, the pick list and file attachments.</summary>
+Public Class TimeExpenseTests
+
+    Public Sub New()
+        AddWebUser("TUSER", "Pass1")
+        AddWebUser("TUSER2", "Pass2")
+    End Sub
+
+    <Fact>
+    Public Sub NavigatorOpensTheFrameTabsAndTheFrameShowsTheAskedView()
+        Using web As New WebSession()
+            web.LogIn("TUSER", "Pass1")
+            Dim page As String = WebUtility.HtmlDecode(web.Get("/TENavigator.aspx"))
+            Assert.Contains("OpenTabbedPage('TimeExpense/TimeandExpense.aspx','CalView','pnlTabCalView')", page)
+            Assert.Contains("OpenTabbedPage('TimeExpense/TimeandExpense.aspx','EL1', 'pnlTabEL')", page)
+            Assert.Contains("OpenCustomizedPage('Wbfrm_Find.aspx'", page)
+            Assert.Contains("showTEPages('lnkEL','EL1.aspx');", web.Get("/TimeExpense/TimeandExpense.aspx?tabname=pnlTabEL"))
+            Assert.Contains("showTEPages('lnkReviewer','Reviewer.aspx');", web.Get("/TimeExpense/TimeandExpense.aspx?tabname=pnlTabReviewer"))
+            Assert.Contains("function OpenTabbedPage", web.Get("/Scripts/WebSuite.js"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PickListReturnsTheChosenIdToTheOpenerBox()
+        Using web As New WebSession()
+            web.LogIn("TUSER", "Pass1")
+            Dim page As String = WebUtility.HtmlDecode(web.Get("/TimeExpense/frmList.aspx?txtBx=1&ReqObj=0&reqtextbxName=txtEmpProj"))
+            Assert.Contains("updateWin('TUSER','1','0', 'txtEmpProj',this)", page)
+            Assert.Contains("updateWin('TUSER2'", page)
+            ' Without the right to see others' entries, the list holds the user alone.
+            page = WebUtility.HtmlDecode(web.Get("/TimeExpense/frmList.aspx?txtBx=1&ReqObj=0&TERUDNUrTEs=False&EmpMNGR=False&reqtextbxName=txtEmpProj"))
+            Assert.Contains("updateWin('TUSER'", page)
+            Assert.DoesNotContain("updateWin('TUSER2'", page)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FilesAreAttachedListedOpenedAndDeleted()
+        Dim record As String = "REC" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Using web As New WebSession()
+            web.LogIn("TUSER", "Pass1")
+            web.Get("/FileAttach/FileAttach.aspx?ID=" & record & "&Type=2")
+            Assert.Contains("UploadFile.aspx?ID=" & record & "&amp;Type=2", WebUtility.HtmlEncode(WebUtility.HtmlDecode(web.LastPage)))
+            web.Get("/FileAttach/UploadFile.aspx?ID=" & record & "&Type=2")
+            web.Upload("myFile", "minutes.txt", "minutes of the meeting", "cmdAttach", "Attach")
+            Assert.Equal(1L, Db.Execute("SELECT COUNT(*) FROM LinkedFiles WHERE LinkedRecordID = @p0", record))
+            Dim page As String = web.Get("/FileAttach/FileAttach.aspx?ID=" & record & "&Type=2")
+            Dim link As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(page, "FileAttach.aspx\?FID=([0-9a-f-]+)"">minutes[0-9]*\.txt<")
+            Assert.True(link.Success)
+            Using opener As New WebSession()
+                opener.LogIn("TUSER", "Pass1")
+                Assert.Equal("minutes of the meeting", opener.Get("/FileAttach/FileAttach.aspx?FID=" & link.Groups(1).Value))
+            End Using
+            web.Post("__EVENTTARGET", "gridFileAttach", "__EVENTARGUMENT", "Delete$0")
+            Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM LinkedFiles WHERE LinkedRecordID = @p0", record))
+        End Using
+    End Sub
+End Class
