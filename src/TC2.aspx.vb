@@ -48,7 +48,7 @@ Partial Public Class TimeEntryPage
         Dim i_DateGreater As Integer
         d_DateX = CType(DateX, Date)
         d_DateNow = Now()
-        i_DateConditionX = DateDiff(i_Days, d_DateX, CType(d_DateNow.ToShortDateString, Date), vbSunday, vbFirstJan1)
+        i_DateConditionX = DateDiff(CType(i_Days, DateInterval), d_DateX, CType(d_DateNow.ToShortDateString, Date), vbSunday, vbFirstJan1)
 
         If Session("giTEAdjustDateBeyondSystemSettings") = False Then   'bypass rule if system setting = true
             i_DateOlder = Session("DATE_ENT_OLDER")

@@ -50,7 +50,7 @@ Partial Class TimeEntryPage
         End If
 
         'START CODE: For Security Measures to ensure user defined dates for entry are allowed.
-        Dim intDiff As Integer = DateDiff(DateInterval.Day, CDate(TEDate), Now.ToShortDateString)
+        Dim intDiff As Integer = DateDiff(DateInterval.Day, CDate(TEDate), CDate(Now.ToShortDateString))
         If Session("giTEAdjustDateBeyondSystemSettings") = False Then
             Dim iOlder As Integer = CInt(Session("DATE_ENT_OLDER"))
             Dim iGreater As Integer = CInt(Session("DATE_ENT_GREATER"))

@@ -23,13 +23,13 @@ Partial Public Class TimeEntryPage
                 If Weekday(datDateS) <> CInt(Session("FirstDayOfWeek")) Then
                     'Find beginning of the week, from selected day!
                     iAdjust = (-1) * (Weekday(datDateS) - CInt(Session("FirstDayOfWeek")))
-                    datDateS = DateAdd(DateInterval.Day, iAdjust, datDateS)
+                    datDateS = DateAdd(DateInterval.Day, iAdjust, CDate(datDateS))
                     ' A positive step means the chosen day falls before the first weekday, so the
                     ' step moved forward. For example, with a first day of 4 and a Monday (2), the
                     ' step is +2. Going back 7 days lands on the Wednesday that starts the week
                     ' holding the chosen day.
                     If iAdjust > 0 Then
-                        datDateS = DateAdd(DateInterval.Day, (-7), datDateS)
+                        datDateS = DateAdd(DateInterval.Day, (-7), CDate(datDateS))
                     End If
                 End If
                 ' The range is inclusive, start plus six days, so BETWEEN covers exactly seven

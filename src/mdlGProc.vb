@@ -297,18 +297,17 @@ Public Module mdlGProc
 #Region "Page helpers"
 
     ''' <summary>
-    ''' Puts the day list before the month list where the culture's short dates begin with the
-    ''' day (e.g. dd/MM/yyyy); US order keeps the month first.
+    ''' Shows the day list before the month list where the culture's short dates begin with the
+    ''' day (e.g. dd/MM/yyyy), and after it otherwise, by ordering them in the browser.
     ''' </summary>
     Public Sub gp_SetDDmonthDDdayLocation(ByVal ddMonth As DropDownList, ByVal ddDay As DropDownList)
         Dim ls_Pattern As String = CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern
-        Dim lo_Parent As Control = ddMonth.Parent
-        If lo_Parent Is Nothing OrElse ddDay.Parent IsNot lo_Parent Then Exit Sub
         Dim lb_DayFirst As Boolean = ls_Pattern.IndexOf("d"c) < ls_Pattern.IndexOf("M"c)
-        If lb_DayFirst <> (lo_Parent.Controls.IndexOf(ddDay) < lo_Parent.Controls.IndexOf(ddMonth)) Then
-            lo_Parent.Controls.Remove(ddDay)
-            lo_Parent.Controls.AddAt(lo_Parent.Controls.IndexOf(ddMonth) + If(lb_DayFirst, 0, 1), ddDay)
-        End If
+        Dim ls_First As String = If(lb_DayFirst, ddDay.ClientID, ddMonth.ClientID)
+        Dim ls_Second As String = If(lb_DayFirst, ddMonth.ClientID, ddDay.ClientID)
+        ddMonth.Page.ClientScript.RegisterStartupScript(GetType(mdlGProc), "DayMonthOrder" & ddMonth.ClientID, _
+            "(function(){var a=document.getElementById('" & ls_First & "'),b=document.getElementById('" & ls_Second & "');" & _
+            "if(a&&b&&a.parentNode===b.parentNode)b.parentNode.insertBefore(a,b);})();", True)
     End Sub
 
     ''' <summary>Gives the page's client script the session ID and the data provider.</summary>
@@ -688,7 +687,8 @@ Public Module mdlGProc
             Session("gs_" & ls_Field) = If(dt.Rows.Count > 0, dt.Rows(0)(ls_Field) & "", "")
         Next
         Session("CoName") = Session("gs_CoName")
-        Session("gs_ClosingDate") = gf_GetSettings(cn, "CLOSINGDATE", "")
+        ' Entries dated on or before the closing date may not change; with none set, no date is closed.
+        Session("gs_ClosingDate") = CDate(gf_GetSettings(cn, "CLOSINGDATE", "1/1/1900"))
         Session("TurnOffSaveUpdateMsgAlerts") = gf_GetSettings(cn, "TURNOFFSAVEUPDATEMSGALERTS", "0")
         Session("LastInvNum") = gf_GetSettings(cn, "LASTINVNUM", "{0000}")
         Session("MaximumRecords") = CInt(gf_GetSettings(cn, "MAX_RECORDS", "1000"))

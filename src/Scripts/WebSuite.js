@@ -99,3 +99,8 @@ function PrintELReport(source) {
     window.open('wbfrmPrintEL.aspx?Source=' + encodeURIComponent(source), 'PrintEL', 'status=1,resizable=1,scrollbars=1,width=900,height=700');
     return false;
 }
+
+// Time card: choosing the employee, project or vendor posts the box back.
+function cmbEmpProj_onchange() {
+    __doPostBack('txtEmpProj', '');
+}
