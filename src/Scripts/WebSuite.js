@@ -104,3 +104,8 @@ function PrintELReport(source) {
 function cmbEmpProj_onchange() {
     __doPostBack('txtEmpProj', '');
 }
+
+// Submit page: the person list applies only to "submit to".
+function EnableRB() {
+    document.getElementById('cmbEmp').disabled = !document.getElementById('rbSubmitTo').checked;
+}

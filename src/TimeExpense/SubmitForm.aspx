@@ -4,14 +4,14 @@
 <head><title>Submit</title><script type="text/javascript" src="../Scripts/WebSuite.js"></script></head>
 <body>
 <form id="Form1" runat="server">
-<asp:RadioButton ID="rbReject" runat="server" />
+<asp:RadioButton ID="rbReject" runat="server" GroupName="SubmitAction" />
 <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
-<asp:RadioButton ID="rbApprove" runat="server" />
-<asp:RadioButton ID="rbUnSubmit" runat="server" />
-<asp:RadioButton ID="rbSubmitTo" runat="server" AutoPostBack="true" />
-<asp:RadioButton ID="rbEmpManager" runat="server" />
-<asp:RadioButton ID="rbClientmanager" runat="server" />
-<asp:RadioButton ID="rbProjManager" runat="server" />
+<asp:RadioButton ID="rbApprove" runat="server" GroupName="SubmitAction" />
+<asp:RadioButton ID="rbUnSubmit" runat="server" GroupName="SubmitAction" />
+<asp:RadioButton ID="rbSubmitTo" runat="server" GroupName="SubmitAction" AutoPostBack="true" />
+<asp:RadioButton ID="rbEmpManager" runat="server" GroupName="SubmitAction" />
+<asp:RadioButton ID="rbClientmanager" runat="server" GroupName="SubmitAction" />
+<asp:RadioButton ID="rbProjManager" runat="server" GroupName="SubmitAction" />
 <asp:ImageButton ID="imgbtnOK" runat="server" AlternateText="imgbtnOK" />
 <asp:ImageButton ID="imgbtnCancel" runat="server" AlternateText="imgbtnCancel" />
 <asp:DropDownList ID="cmbEmp" runat="server" />

@@ -1,0 +1,67 @@
+Imports Xunit
+
+''' <summary>The time card (TimeExpense/TC2.aspx) and the submit page it hands on to.</summary>
+Public Class TimeCardTests
+
+    Private Const User As String = "TCARD"
+
+    Public Sub New()
+        AddWebUser(User, "Pass1")
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('TCP1', 'Time card project', 'Active') ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO Activity (ActivityID, ActivityDescription, ActivityBillable, AC_BillRate, AC_CostRate, IsInActive) VALUES ('TCDESIGN', 'Design', -1, 120, 60, 0) ON CONFLICT DO NOTHING")
+    End Sub
+
+    ' The time card in add mode for the user, as after choosing the user in the box.
+    Private Shared Function OpenTimeCard(ByVal web As WebSession) As String
+        web.LogIn(User, "Pass1")
+        web.Get("/TimeExpense/TC2.aspx")
+        Return web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", User)
+    End Function
+
+    Private Shared Function Entry(ByVal web As WebSession, ByVal target As String, ByVal hours As String, ByVal description As String) As String
+        Return web.Post("__EVENTTARGET", target, "__EVENTARGUMENT", "", "txtEmpProj", User, "txtEmpProj2", "TCP1", "txtActivity", "TCDESIGN",
+                        "txtTEDescription", description, "txtaHours", hours, "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026")
+    End Function
+
+    <Fact>
+    Public Sub AddUpdateAndDeleteATimeEntry()
+        Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", User)
+        Using web As New WebSession()
+            OpenTimeCard(web)
+            Entry(web, "lnkSave", "2.5", "")
+            Assert.Contains("alert('Please enter required fields.')", web.LastPage)
+            Entry(web, "lnkSave", "2.5", "Drawings")
+            Assert.Contains("alert('Data Saved Successfully.')", web.LastPage)
+            Assert.Equal(120D, CDec(Db.Execute("SELECT TEBillRate FROM TimeEntry WHERE EmployeeID = @p0 AND ActivityID = 'TCDESIGN' AND TEDate = '2026-12-14'", User)))
+            ' The week grid shows the entry; its day cell opens it for editing.
+            Assert.Contains(">TCDESIGN<", web.LastPage)
+            web.Post("__EVENTTARGET", "gridTE$ctl01$ctl01", "__EVENTARGUMENT", "")
+            Entry(web, "lnkUpdate", "4", "Drawings v2")
+            Assert.Contains("alert('Data Updated Successfully.')", web.LastPage)
+            Assert.Equal("Drawings v2", Db.Execute("SELECT TEDescription FROM TimeEntry WHERE EmployeeID = @p0", User))
+            Assert.Equal(4D, CDec(Db.Execute("SELECT aHours FROM TimeEntry WHERE EmployeeID = @p0", User)))
+            web.Post("__EVENTTARGET", "gridTE$ctl01$ctl01", "__EVENTARGUMENT", "")
+            web.Click("lnkDelete")
+            Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM TimeEntry WHERE EmployeeID = @p0", User))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SubmitTheWeekToAPersonAndReturnToTheTimeCard()
+        Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", User & "S")
+        AddWebUser(User & "S", "Pass1")
+        Using web As New WebSession()
+            web.LogIn(User & "S", "Pass1")
+            web.Get("/TimeExpense/TC2.aspx")
+            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", User & "S")
+            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User & "S", "txtEmpProj2", "TCP1", "txtActivity", "TCDESIGN",
+                     "txtTEDescription", "Review", "txtaHours", "1", "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026")
+            web.Click("lnkSubmit")
+            Assert.Equal("/TimeExpense/SubmitForm.aspx", web.RedirectedTo.AbsolutePath)
+            Dim person As String = System.Text.RegularExpressions.Regex.Match(web.LastPage, "<option[^>]*value=""(" & User & "S \|\.[^""]*)""").Groups(1).Value
+            web.Post("__EVENTTARGET", "lnkOK", "__EVENTARGUMENT", "", "SubmitAction", "rbSubmitTo", "cmbEmp", person)
+            Assert.Equal("/TimeExpense/TC2.aspx", web.RedirectedTo.AbsolutePath)
+            Assert.Equal(1, Db.Execute("SELECT ApprovalStatus FROM TimeEntry WHERE EmployeeID = @p0", User & "S"))
+        End Using
+    End Sub
+End Class
