@@ -170,7 +170,8 @@ Namespace Global.System.Data.OleDb
 
         ' Builds the command PostgreSQL runs: the rewritten text, and the parameters renamed
         ' p1..pn in the order they were added. Strings go as untyped values, so that PostgreSQL
-        ' reads them as the column's type (uuid, smallint, citext, timestamp).
+        ' reads them as the column's type (uuid, smallint, citext, timestamp), and without
+        ' trailing blanks, which SQL Server's comparisons ignore and PostgreSQL's do not.
         Private Function fp_PgCommand() As NpgsqlCommand
             Dim lo_Cmd As New NpgsqlCommand(SqlRewriter.Rewrite(CommandText), _connection.Pg)
             lo_Cmd.CommandTimeout = CommandTimeout
@@ -181,7 +182,7 @@ Namespace Global.System.Data.OleDb
                 Dim lo_New As New NpgsqlParameter("p" & li_Index, If(lo_Value, DBNull.Value))
                 If TypeOf lo_Value Is String OrElse TypeOf lo_Value Is Guid Then
                     lo_New.NpgsqlDbType = NpgsqlDbType.Unknown
-                    lo_New.Value = lo_Value.ToString()
+                    lo_New.Value = lo_Value.ToString().TrimEnd(" "c)
                 ElseIf TypeOf lo_Value Is Boolean Then
                     ' Yes/No columns hold -1 for True, as the SQL text writes them.
                     lo_New.Value = If(CBool(lo_Value), CShort(-1), CShort(0))

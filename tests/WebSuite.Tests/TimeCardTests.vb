@@ -62,6 +62,12 @@ Public Class TimeCardTests
             web.Post("__EVENTTARGET", "lnkOK", "__EVENTARGUMENT", "", "SubmitAction", "rbSubmitTo", "cmbEmp", person)
             Assert.Equal("/TimeExpense/TC2.aspx", web.RedirectedTo.AbsolutePath)
             Assert.Equal(1, Db.Execute("SELECT ApprovalStatus FROM TimeEntry WHERE EmployeeID = @p0", User & "S"))
+            ' The person it went to sees the entries awaiting approval on the navigator and opens them.
+            Dim navigator As String = web.Get("/TENavigator.aspx")
+            Dim waiting As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(navigator, "<option value=""(" & User & "S \|\.[^""]*TE)"">[^<]*1 Time Entries\.</option>")
+            Assert.True(waiting.Success)
+            web.Post("TEList", waiting.Groups(1).Value)
+            Assert.Contains("OpenTabbedPage('TimeExpense/TimeandExpense.aspx','SheetView','pnlTabSheetView')", web.LastPage)
         End Using
     End Sub
 End Class
