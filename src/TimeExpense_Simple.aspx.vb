@@ -51,7 +51,7 @@ Partial Class TimeExpense_SimpleTE
         Call fp_NextWeek()
     End Sub
 
-    Protected Sub lnkPrevious_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrevious.Click
+    Protected Sub lnkPrevious_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrevious.Click, cmdPrevious.Click
         If Request(postEventArgumentID) = "Save" Then
             Call fp_Save()
         End If
@@ -64,7 +64,7 @@ Partial Class TimeExpense_SimpleTE
         Response.Redirect("../FilterPageEmployee.aspx", True)
     End Sub
 
-    Protected Sub lnkRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkRefresh.Click
+    Protected Sub lnkRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkRefresh.Click, cmdRefresh.Click
         If Request.Browser.Browser.ToString().ToUpper() <> "IE" Then
             If Request(postEventArgumentID) = "Save" Then
                 Call fp_Save()

@@ -172,7 +172,7 @@ Partial Public Class TimeExpense_SimpleTE
 
         l_dt_ELEntryDate = pELEntrydate
         l_dt_now = Now()
-        l_si_datediff = DateDiff(l_by_part, l_dt_ELEntryDate, l_dt_now.ToShortDateString)
+        l_si_datediff = DateDiff(CType(l_by_part, DateInterval), l_dt_ELEntryDate, CDate(l_dt_now.ToShortDateString))
 
         If Session("giTEAdjustDateBeyondSystemSettings") = False Then
             l_si_DaysOld = Session("DATE_ENT_GREATER")

@@ -1,0 +1,38 @@
+Imports Xunit
+
+''' <summary>The simple time card (TimeExpense/SimpleTE.aspx): a week of time in a grid.</summary>
+Public Class SimpleTimeCardTests
+
+    Private Const User As String = "STCARD"
+
+    Public Sub New()
+        AddWebUser(User, "Pass1")
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('STP1', 'Simple project', 'Active') ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO Activity (ActivityID, ActivityDescription, ActivityBillable, AC_BillRate, IsInActive) VALUES ('STDRAW', 'Drawing', -1, 90, 0) ON CONFLICT DO NOTHING")
+        Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", User)
+    End Sub
+
+    <Fact>
+    Public Sub EnterAWeekMoveBetweenWeeksAndSubmit()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            Dim page As String = web.Get("/TimeExpense/SimpleTE.aspx")
+            Dim sunday As Date = Date.Today.AddDays(-CInt(Date.Today.DayOfWeek))
+            Assert.Contains("Sun<BR>" & sunday.Day, page)
+            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User,
+                     "gridTESimple$ctl02$txtProjectID", "STP1", "gridTESimple$ctl02$txtActivityID", "STDRAW",
+                     "gridTESimple$ctl02$txtTEDescription", "Plans", "gridTESimple$ctl02$H1", "3")
+            Assert.Equal(3D, CDec(Db.Execute("SELECT aHours FROM TimeEntry WHERE EmployeeID = @p0 AND TEDate = @p1", User, sunday.AddDays(1))))
+            web.Click("lnkNext")
+            Assert.Contains("Sun<BR>" & sunday.AddDays(7).Day, web.LastPage)
+            Assert.DoesNotContain("value=""3.0000""", web.LastPage)
+            web.Post("cmdPrevious.x", "1", "cmdPrevious.y", "1")
+            Assert.Contains("Sun<BR>" & sunday.Day, web.LastPage)
+            Assert.Contains("value=""3.0000""", web.LastPage)
+            web.Post("cmdRefresh.x", "1", "cmdRefresh.y", "1")
+            Assert.Contains("value=""3.0000""", web.LastPage)
+            web.Click("lnkSubmit")
+            Assert.Equal("/TimeExpense/SubmitForm.aspx", web.RedirectedTo.AbsolutePath)
+        End Using
+    End Sub
+End Class
