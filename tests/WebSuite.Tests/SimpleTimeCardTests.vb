@@ -31,6 +31,11 @@ Public Class SimpleTimeCardTests
             Assert.Contains("value=""3.0000""", web.LastPage)
             web.Post("cmdRefresh.x", "1", "cmdRefresh.y", "1")
             Assert.Contains("value=""3.0000""", web.LastPage)
+            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", User)
+            Assert.Contains("value=""3.0000""", web.LastPage)
+            web.Click("lnkClose")
+            Assert.Contains("top.close();", web.LastPage)
+            web.Get("/TimeExpense/SimpleTE.aspx")
             web.Click("lnkSubmit")
             Assert.Equal("/TimeExpense/SubmitForm.aspx", web.RedirectedTo.AbsolutePath)
         End Using
