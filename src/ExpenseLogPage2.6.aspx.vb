@@ -93,7 +93,7 @@ Partial Public Class ExpenseLogPage2
         'Get Date from Textboxes
         lcELDate = gf_ConvertDateToString(ddDay2.SelectedValue, ddMonth2.SelectedValue, ddYear2.SelectedValue)
 
-        Dim lcDateFlag As Integer = DateDiff(DateInterval.Day, CDate(lcELDate), Now.ToShortDateString)
+        Dim lcDateFlag As Integer = DateDiff(DateInterval.Day, CDate(lcELDate), CDate(Now.ToShortDateString))
 
         'check for date restrictions
         If Session("giTEAdjustDateBeyondSystemSettings") = False Then

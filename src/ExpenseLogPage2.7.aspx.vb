@@ -386,7 +386,7 @@ Partial Public Class ExpenseLogPage2
                         End If
                     End If
                     Dim date_diff As Integer
-                    date_diff = DateDiff(DateInterval.Day, l_date, (Now.ToShortDateString))
+                    date_diff = DateDiff(DateInterval.Day, l_date, CDate(Now.ToShortDateString))
 
                     If Session("giTEAdjustDateBeyondSystemSettings") = False Then
                         Dim date_ent_older_exp As Integer = CInt(Session("DATE_ENT_OLDER_EXP"))

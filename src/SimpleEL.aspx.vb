@@ -330,11 +330,11 @@ Partial Public Class TimeExpense_SimpleEL
         Dim iWkDay As Int16
         ' Weekday with Sunday first gives 1 to 7, and Session("FirstDayOfWeek") is compared on
         ' that same scale.
-        If Weekday(CDate(sTemp), FirstDayOfWeek.Sunday) = CInt(Session("FirstDayOfWeek")) Then
+        If Weekday(CDate(sTemp), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) = CInt(Session("FirstDayOfWeek")) Then
             '1. Time Card is on correct day.
         Else
             'Subtract to get to first day of the week
-            iWkDay = -1 * (Weekday(CDate(sTemp), FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
+            iWkDay = -1 * (Weekday(CDate(sTemp), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
             sTemp = DateAdd(DateInterval.Day, iWkDay, CDate(sTemp))
             If iWkDay > 0 Then
                 sTemp = DateAdd(DateInterval.Day, -7, CDate(sTemp))

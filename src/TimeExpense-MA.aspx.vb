@@ -52,7 +52,7 @@ Partial Public Class TimeExpense_SimpleEL
         Dim lnDaysDiff As Integer
         ' A positive value means the entry is in the past. For example, an entry three days old
         ' gives 3, and one dated two days ahead gives -2.
-        lnDaysDiff = DateDiff(DateInterval.Day, CDate(pDate), Now.ToShortDateString)
+        lnDaysDiff = DateDiff(DateInterval.Day, CDate(pDate), CDate(Now.ToShortDateString))
 
         ' When the session flag is True, the age and advance limits are skipped entirely.
         If Session("giELAdjustDateBeyondSystemSettings") = False Then

@@ -39,7 +39,7 @@ Partial Class TimeExpense_SimpleEL
         ' DateDiff with interval 4 (DateInterval.Day) counts whole days from the entry date to
         ' today, so the value is in days, positive for past dates and negative for future ones. An
         ' entry dated 10 days ago gives 10, and one dated 3 days ahead gives -3.
-        Dim pyearDiff As Integer = DateDiff(pyear, EntryDate, CDate(Now.ToShortDateString))  'Security Calculation
+        Dim pyearDiff As Integer = DateDiff(CType(pyear, DateInterval), EntryDate, CDate(Now.ToShortDateString))  'Security Calculation
 
         ' The day limits apply only to users who may not adjust dates beyond the system settings.
         If Session("giTEAdjustDateBeyondSystemSettings") = False Then

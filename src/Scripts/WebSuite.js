@@ -109,3 +109,23 @@ function cmbEmpProj_onchange() {
 function EnableRB() {
     document.getElementById('cmbEmp').disabled = !document.getElementById('rbSubmitTo').checked;
 }
+
+// Simple time card and expense log: a changed cell marks the grid dirty; a button then posts
+// back asking the page to save the changes first ("Save").
+function SimpleTEOnChange(box) {
+    document.getElementById('txtHiddenIsDirty').value = '1';
+}
+function BeforePostBack(button) {
+    var dirty = document.getElementById('txtHiddenIsDirty');
+    __doPostBack(button.name || button.id, dirty && dirty.value == '1' ? 'Save' : '');
+    return false;
+}
+function DisableSave() {
+    return true;
+}
+
+// Expense log: the server's answer to the expense code check (RaiseCallbackEvent) says whether
+// the expense code asks for a memo.
+function ReceiveServerData(result, context) {
+    if (result == 'true') alert('This expense code requires a memo.');
+}
