@@ -125,7 +125,7 @@ function DisableSave() {
 }
 
 // Expense log: the server's answer to the expense code check (RaiseCallbackEvent) says whether
-// the expense code asks for a memo.
+// the expense code carries a memo.
 function ReceiveServerData(result, context) {
-    if (result == 'true') alert('This expense code requires a memo.');
+    if (result == 'true') alert('This expense code has a memo.');
 }

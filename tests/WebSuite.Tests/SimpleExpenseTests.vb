@@ -1,0 +1,36 @@
+Imports Xunit
+
+''' <summary>The simple expense log (TimeExpense/SimpleEL.aspx): a week of expenses in a grid.</summary>
+Public Class SimpleExpenseTests
+
+    Private Const User As String = "SELOG"
+
+    Public Sub New()
+        AddWebUser(User, "Pass1")
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType) VALUES ('SEP1', 'Expense project', 'Active', 'Hourly') ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO Expense (ExpID, ExpDescription, ExpCost, ExpBillable) VALUES ('SEMILES', 'Mileage', 0.5, -1) ON CONFLICT DO NOTHING")
+        Db.Execute("DELETE FROM ExpenseLog WHERE EmployeeID = @p0", User)
+    End Sub
+
+    <Fact>
+    Public Sub EnterAWeekOfExpensesAndMoveBetweenWeeks()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/TimeExpense/SimpleEL.aspx")
+            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits")
+            Dim sunday As Date = Date.Today.AddDays(-CInt(Date.Today.DayOfWeek))
+            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits",
+                     "gridELSimple$ctl02$txtProjectID", "SEP1", "gridELSimple$ctl02$txtExpID", "SEMILES",
+                     "gridELSimple$ctl02$txtELDescription", "Trip", "gridELSimple$ctl02$H1", "10")
+            Assert.Contains("alert('Data saved successfully.')", web.LastPage)
+            ' Ten miles at the expense code's cost of 0.50 charge 5.00.
+            Assert.Equal(5D, CDec(Db.Execute("SELECT ELChgAmt FROM ExpenseLog WHERE EmployeeID = @p0 AND ELDate = @p1", User, sunday.AddDays(1))))
+            web.Post("__EVENTTARGET", "lnkNext", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits")
+            Assert.DoesNotContain("value=""10.0000""", web.LastPage)
+            web.Post("__EVENTTARGET", "lnkPrevious", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits")
+            Assert.Contains("value=""10.0000""", web.LastPage)
+            web.Post("__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits")
+            Assert.Equal("/TimeExpense/SubmitForm.aspx", web.RedirectedTo.AbsolutePath)
+        End Using
+    End Sub
+End Class
