@@ -1,0 +1,43 @@
+Imports Xunit
+
+''' <summary>The expense log (TimeExpense/EL1.aspx) and its printouts.</summary>
+Public Class ExpenseLogTests
+
+    Private Const User As String = "ELOG"
+
+    Public Sub New()
+        AddWebUser(User, "Pass1")
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType) VALUES ('ELP1', 'Expense log project', 'Active', 'Hourly') ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO Expense (ExpID, ExpDescription, ExpCost, ExpBillable) VALUES ('ELMILES', 'Mileage', 0.5, -1) ON CONFLICT DO NOTHING")
+        Db.Execute("DELETE FROM ExpenseLog WHERE EmployeeID = @p0", User)
+    End Sub
+
+    Private Shared Function Entry(ByVal web As WebSession, ByVal target As String, ByVal expense As String, ByVal units As String, ByVal ParamArray more() As String) As String
+        Return web.Post(New String() {"__EVENTTARGET", target, "__EVENTARGUMENT", "", "ViewByGroup", "rViewBy", "txtEmpProj", User, "txtEmpProj2", "ELP1",
+                                      "txtExpense", expense, "txtUnits", units, "txtELDescription", "Site visit", "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026"}.Concat(more).ToArray())
+    End Function
+
+    <Fact>
+    Public Sub AddOpenUpdateAndPrintAnExpense()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/TimeExpense/EL1.aspx")
+            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", User, "ViewByGroup", "rViewBy")
+            Entry(web, "lnkSave", "", "12")
+            Assert.Contains("alert('Please enter required fields.')", web.LastPage)
+            web.Post("__EVENTTARGET", "lnkNew", "__EVENTARGUMENT", "", "ViewByGroup", "rViewBy", "txtEmpProj", User)
+            Entry(web, "lnkSave", "ELMILES", "12")
+            Assert.Contains("alert('Data Saved Successfully')", web.LastPage)
+            Assert.Equal(6D, CDec(Db.Execute("SELECT ELChgAmt FROM ExpenseLog WHERE EmployeeID = @p0", User)))
+            ' The list shows the entry; opening it fills the form, and the form updates it.
+            web.Post("__EVENTTARGET", "gridEL$ctl02$ctl00", "__EVENTARGUMENT", "", "ViewByGroup", "rViewBy", "txtEmpProj", User)
+            Dim id As String = Db.Execute("SELECT ELID FROM ExpenseLog WHERE EmployeeID = @p0", User).ToString()
+            Assert.Contains("value=""" & id & """", web.LastPage)
+            Entry(web, "lnkUpdate", "ELMILES", "20", "txtELID", id)
+            Assert.Contains("alert('Data Updated Successfully')", web.LastPage)
+            Assert.Equal(10D, CDec(Db.Execute("SELECT ELChgAmt FROM ExpenseLog WHERE EmployeeID = @p0", User)))
+            Assert.Contains("<td>Site visit</td>", web.Get("/TimeExpense/wbfrmPrintEL.aspx?Source=EL1"))
+            Assert.Contains("<td>Site visit</td>", web.Get("/TimeExpense/wbfrmPrintEL2.aspx?Source=EL1"))
+        End Using
+    End Sub
+End Class
