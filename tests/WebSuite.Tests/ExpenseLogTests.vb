@@ -36,8 +36,16 @@ Public Class ExpenseLogTests
             Entry(web, "lnkUpdate", "ELMILES", "20", "txtELID", id)
             Assert.Contains("alert('Data Updated Successfully')", web.LastPage)
             Assert.Equal(10D, CDec(Db.Execute("SELECT ELChgAmt FROM ExpenseLog WHERE EmployeeID = @p0", User)))
+            web.Post("__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", "", "ViewByGroup", "rViewBy", "txtEmpProj", User, "gridEL$ctl02$chkSelected", "on")
+            Assert.Equal("/TimeExpense/SubmitForm.aspx", web.RedirectedTo.AbsolutePath)
             Assert.Contains("<td>Site visit</td>", web.Get("/TimeExpense/wbfrmPrintEL.aspx?Source=EL1"))
             Assert.Contains("<td>Site visit</td>", web.Get("/TimeExpense/wbfrmPrintEL2.aspx?Source=EL1"))
+            ' A checked entry is deleted.
+            web.Get("/TimeExpense/EL1.aspx")
+            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", User, "ViewByGroup", "rViewBy")
+            web.Post("__EVENTTARGET", "gridEL$ctl02$ctl00", "__EVENTARGUMENT", "", "ViewByGroup", "rViewBy", "txtEmpProj", User)
+            web.Post("__EVENTTARGET", "lnkDelete", "__EVENTARGUMENT", "", "ViewByGroup", "rViewBy", "txtEmpProj", User, "gridEL$ctl02$chkSelected", "on")
+            Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = @p0", User))
         End Using
     End Sub
 End Class
