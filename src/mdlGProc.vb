@@ -858,7 +858,7 @@ Public Module mdlGProc
     End Sub
 
     ''' <summary>
-    ''' The "|"-separated flags of a module's security row, from the first "|" on: the segment
+    ''' The "|"-separated flags of a module's security row, after the first "|": the segment
     ''' before it holds the encoded user ID. "" when the user has no row for the module.
     ''' </summary>
     Public Function gf_GetSecuritySettings(ByVal pModuleID As Integer, ByVal pUserID As String, ByVal pConnection As OleDbConnection, ByVal pSkipID As Boolean) As String
@@ -868,7 +868,7 @@ Public Module mdlGProc
             lcmd.Parameters.AddWithValue("?", pUserID)
             ls_Settings = lcmd.ExecuteScalar() & ""
         End Using
-        If pSkipID AndAlso ls_Settings.Contains("|") Then ls_Settings = ls_Settings.Substring(ls_Settings.IndexOf("|"c))
+        If pSkipID AndAlso ls_Settings.Contains("|") Then ls_Settings = ls_Settings.Substring(ls_Settings.IndexOf("|"c) + 1)
         Return ls_Settings
     End Function
 
