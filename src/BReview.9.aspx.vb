@@ -794,31 +794,16 @@ Partial Public Class BReview
         'rowID starts with 0
         'controlName = txtTEHrs; txtTEUnits
         If isCheckBox = True Then
-            Dim strIDStart As String
-            ' rowID 0 maps to "gridBr$ctl03$" followed by controlName; rowID 7 maps to ctl10.
-            If rowID <= 6 Then
-                strIDStart = "0" & rowID + 3
-            Else
-                strIDStart = rowID + 3
-            End If
-
             Dim oChk As CheckBox
-            oChk = CType(FindControl("gridBr$ctl" & strIDStart & "$" & controlName), CheckBox)
+            oChk = CType(gridBR.Items(rowID).FindControl(controlName), CheckBox)
             If Not oChk Is Nothing Then
                 ff_GetTemplateCellValue = oChk.Checked
                 Exit Function
             End If
 
         Else
-            Dim strIDStart As String
-            If rowID <= 6 Then
-                strIDStart = "0" & rowID + 3
-            Else
-                strIDStart = rowID + 3
-            End If
-
             Dim oText As TextBox
-            oText = CType(FindControl("gridBr$ctl" & strIDStart & "$" & controlName), TextBox)
+            oText = CType(gridBR.Items(rowID).FindControl(controlName), TextBox)
             If Not oText Is Nothing Then
                 ff_GetTemplateCellValue = oText.Text.Trim
                 Exit Function

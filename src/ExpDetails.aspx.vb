@@ -309,19 +309,11 @@ Public Class ExpDetails
 
         'By default set the value 0.
         Dim oValue As Object = "0"
-        Dim tempID As String
-
-        'Loop thru each row 
-        If rowID + 2 <= 9 Then
-            tempID = "0" & (rowID + 2).ToString
-        Else
-            tempID = (rowID + 2).ToString
-        End If
 
         If Not IsTextBox Then
 
             'Look for the checkbox control
-            Dim boxControl As CheckBox = CType(FindControl("gridED$ctl" & tempID & "$" & controlName), CheckBox)
+            Dim boxControl As CheckBox = CType(gridED.Items(rowID).FindControl(controlName), CheckBox)
 
             If Not boxControl Is Nothing Then
                 oValue = boxControl.Checked
@@ -329,7 +321,7 @@ Public Class ExpDetails
 
         Else
 
-            Dim boxControl As TextBox = CType(FindControl("gridED$ctl" & tempID & "$" & controlName), TextBox)
+            Dim boxControl As TextBox = CType(gridED.Items(rowID).FindControl(controlName), TextBox)
 
             If Not boxControl Is Nothing Then
                 oValue = boxControl.Text

@@ -304,25 +304,14 @@ Public Class TEDetails
         ' If no control is found, "0" is returned, so CBool gives False and CDbl gives 0 for that
         ' row.
         Dim RetVal As Object = "0"
-        Dim sCntrlId As String
-
-        ' DataGrid child controls are named from ctl02 upward, with the first data row at ctl02
-        ' and a two-digit pad below 10. For example, row 0 gives "gridTD$ctl02$txtBHrs" and row 8
-        ' gives "gridTD$ctl10$txtBHrs". Row order here must match gridTD.Items.
-        If rowID <= 7 Then
-            sCntrlId = "0" & CType(rowID + 2, String)
-        Else
-            sCntrlId = CType(rowID + 2, String)
-        End If
-
         Dim oControl As CheckBox
         Dim oTextBox As TextBox
 
         If Not IsTextBox Then
-            oControl = CType(Me.FindControl("gridTD$ctl" & sCntrlId & "$" & controlName), CheckBox)
+            oControl = CType(gridTD.Items(rowID).FindControl(controlName), CheckBox)
             If Not oControl Is Nothing Then RetVal = oControl.Checked
         Else
-            oTextBox = CType(Me.FindControl("gridTD$ctl" & sCntrlId & "$" & controlName), TextBox)
+            oTextBox = CType(gridTD.Items(rowID).FindControl(controlName), TextBox)
             If Not oTextBox Is Nothing Then RetVal = oTextBox.Text
         End If
 

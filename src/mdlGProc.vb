@@ -359,10 +359,14 @@ Public Module mdlGProc
         Next
     End Sub
 
-    ''' <summary>Opens the column chooser for the grid, with the headers of the columns that can be hidden.</summary>
+    ''' <summary>Opens the column chooser (ColumnChooser.aspx) on the grid's columns with these "|"-separated headers, as "index:header" pairs.</summary>
     Public Sub gp_OpenColumnChooser(ByVal pGrid As DataGrid, ByVal pSession As HttpSessionState, ByVal pPage As Page, ByVal pGridKey As String, ByVal pHeaders As String)
+        Dim lo_Columns As New List(Of String)
+        For li_Column As Integer = 0 To pGrid.Columns.Count - 1
+            If Array.IndexOf(pHeaders.Split("|"c), pGrid.Columns(li_Column).HeaderText) >= 0 Then lo_Columns.Add(li_Column & ":" & pGrid.Columns(li_Column).HeaderText)
+        Next
         pPage.ClientScript.RegisterStartupScript(pPage.GetType(), "OpenColumnChooser", _
-            "window.open('../ColumnChooser.aspx?Grid=" & HttpUtility.UrlEncode(pGridKey) & "&Columns=" & HttpUtility.UrlEncode(pHeaders) & _
+            "window.open('../ColumnChooser.aspx?Grid=" & HttpUtility.UrlEncode(pGridKey) & "&Columns=" & HttpUtility.UrlEncode(String.Join("|", lo_Columns)) & _
             "','ColumnChooser','status=1,resizable=1,width=400,height=400');", True)
     End Sub
 

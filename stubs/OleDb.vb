@@ -211,32 +211,55 @@ Namespace Global.System.Data.OleDb
 
         ' The whole result is read at once, so the shared connection is free again before the
         ' caller reads the first row: the application runs other commands inside its read loops.
+        ' A computed numeric wider than Decimal is read again as text and rounded to fit, as
+        ' SQL Server rounds its results to at most 38 digits.
         Protected Overrides Function ExecuteDbDataReader(ByVal behavior As CommandBehavior) As DbDataReader
-            Dim lo_Table As New DataTable()
+            Dim lo_Table As DataTable = Nothing
             Dim lo_Schema As DataTable = Nothing
             Dim li_Affected As Integer
             Using lo_Cmd As NpgsqlCommand = fp_PgCommand()
-                Using lo_Pg As NpgsqlDataReader = lo_Cmd.ExecuteReader(behavior And CommandBehavior.KeyInfo)
-                    If (behavior And CommandBehavior.KeyInfo) <> 0 Then lo_Schema = lo_Pg.GetSchemaTable()
-                    For li_Col As Integer = 0 To lo_Pg.FieldCount - 1
-                        Dim ls_Name As String = SqlRewriter.CaseFromText(lo_Pg.GetName(li_Col), CommandText)
-                        Dim ls_Unique As String = ls_Name
-                        Dim li_Suffix As Integer = 1
-                        While lo_Table.Columns.Contains(ls_Unique)
-                            ls_Unique = ls_Name & li_Suffix
-                            li_Suffix += 1
-                        End While
-                        lo_Table.Columns.Add(ls_Unique, lo_Pg.GetFieldType(li_Col))
-                    Next
-                    Dim lo_Values(lo_Pg.FieldCount - 1) As Object
-                    While lo_Pg.Read()
-                        lo_Pg.GetValues(lo_Values)
-                        lo_Table.Rows.Add(lo_Values)
-                    End While
-                    li_Affected = lo_Pg.RecordsAffected
-                End Using
+                Dim lb_Numeric() As Boolean = Nothing
+                Try
+                    li_Affected = fp_Read(lo_Cmd, behavior, lo_Table, lo_Schema, lb_Numeric, False)
+                Catch ex As OverflowException
+                    lo_Cmd.UnknownResultTypeList = lb_Numeric
+                    li_Affected = fp_Read(lo_Cmd, behavior, lo_Table, lo_Schema, lb_Numeric, True)
+                End Try
             End Using
             Return New OleDbDataReader(lo_Table, lo_Schema, li_Affected)
+        End Function
+
+        Private Function fp_Read(ByVal command As NpgsqlCommand, ByVal behavior As CommandBehavior, ByRef table As DataTable, ByRef schema As DataTable, _
+                                 ByRef numeric() As Boolean, ByVal numericAsText As Boolean) As Integer
+            table = New DataTable()
+            Using lo_Pg As NpgsqlDataReader = command.ExecuteReader(behavior And CommandBehavior.KeyInfo)
+                If (behavior And CommandBehavior.KeyInfo) <> 0 Then schema = lo_Pg.GetSchemaTable()
+                ReDim numeric(lo_Pg.FieldCount - 1)
+                For li_Col As Integer = 0 To lo_Pg.FieldCount - 1
+                    Dim ls_Name As String = SqlRewriter.CaseFromText(lo_Pg.GetName(li_Col), CommandText)
+                    Dim ls_Unique As String = ls_Name
+                    Dim li_Suffix As Integer = 1
+                    While table.Columns.Contains(ls_Unique)
+                        ls_Unique = ls_Name & li_Suffix
+                        li_Suffix += 1
+                    End While
+                    numeric(li_Col) = lo_Pg.GetDataTypeName(li_Col) = "numeric"
+                    table.Columns.Add(ls_Unique, If(numeric(li_Col), GetType(Decimal), lo_Pg.GetFieldType(li_Col)))
+                Next
+                Dim lo_Values(lo_Pg.FieldCount - 1) As Object
+                While lo_Pg.Read()
+                    lo_Pg.GetValues(lo_Values)
+                    If numericAsText Then
+                        For li_Col As Integer = 0 To lo_Values.Length - 1
+                            If numeric(li_Col) AndAlso TypeOf lo_Values(li_Col) Is String Then
+                                lo_Values(li_Col) = Decimal.Parse(CStr(lo_Values(li_Col)), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
+                            End If
+                        Next
+                    End If
+                    table.Rows.Add(lo_Values)
+                End While
+                Return lo_Pg.RecordsAffected
+            End Using
         End Function
     End Class
 
@@ -492,6 +515,9 @@ Namespace Global.System.Data.OleDb
     ''' </summary>
     Friend NotInheritable Class SqlRewriter
         Private Shared ReadOnly TopPattern As New Regex("^\s*SELECT\s+(DISTINCT\s+)?TOP\s+(\d+)\s", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly ConvertPattern As New Regex("\bCONVERT\s*\(\s*N?(VAR)?CHAR\s*(\(\s*\d+\s*\))?\s*,", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly UpdateSetPattern As New Regex("^(\s*UPDATE\s.*?\bSET\b)(.*?)(\bWHERE\b.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        Private Shared ReadOnly QualifiedTargetPattern As New Regex("(^|,)\s*\w+\.(\w+)\s*=")
 
         Public Shared Function Rewrite(ByVal sql As String) As String
             Dim lo_Out As New StringBuilder()
@@ -531,6 +557,9 @@ Namespace Global.System.Data.OleDb
             End While
             Dim ls_Sql As String = lo_Out.ToString().TrimEnd()
             If ls_Sql.EndsWith(";") Then ls_Sql = ls_Sql.Substring(0, ls_Sql.Length - 1)
+            ' CONVERT(VARCHAR(n), x) becomes a function call; the columns an UPDATE sets lose their table prefix.
+            ls_Sql = ConvertPattern.Replace(ls_Sql, "tsql_convert_text(")
+            ls_Sql = UpdateSetPattern.Replace(ls_Sql, Function(m As Match) m.Groups(1).Value & QualifiedTargetPattern.Replace(m.Groups(2).Value, "$1 $2 =") & m.Groups(3).Value)
             Dim lo_Top As Match = TopPattern.Match(ls_Sql)
             If lo_Top.Success Then
                 ls_Sql = "SELECT " & lo_Top.Groups(1).Value & ls_Sql.Substring(lo_Top.Length) & " LIMIT " & lo_Top.Groups(2).Value

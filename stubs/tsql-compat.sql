@@ -16,3 +16,12 @@ CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = tsql_concat);
 
 CREATE OR REPLACE FUNCTION getdate() RETURNS timestamp LANGUAGE sql STABLE AS 'SELECT localtimestamp(3)';
 CREATE OR REPLACE FUNCTION len(text) RETURNS integer LANGUAGE sql IMMUTABLE STRICT AS $$SELECT length(rtrim($1, ' '))$$;
+
+-- A date compared with a number: T-SQL reads the number as days since 1 January 1900.
+CREATE OR REPLACE FUNCTION tsql_le_days(timestamp, numeric) RETURNS boolean
+  LANGUAGE sql IMMUTABLE STRICT AS $$SELECT $1 <= timestamp '1900-01-01' + $2 * interval '1 day'$$;
+CREATE OPERATOR <= (LEFTARG = timestamp, RIGHTARG = numeric, FUNCTION = tsql_le_days);
+
+-- CONVERT(VARCHAR(n), x), which the OleDb stand-in renames to this function.
+CREATE OR REPLACE FUNCTION tsql_convert_text(anyelement) RETURNS text
+  LANGUAGE sql IMMUTABLE AS 'SELECT $1::text';

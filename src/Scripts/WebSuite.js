@@ -129,3 +129,8 @@ function DisableSave() {
 function ReceiveServerData(result, context) {
     if (result == 'true') alert('This expense code has a memo.');
 }
+
+// Billing schedule: an amount or percentage box recalculates the other boxes on the server.
+function calculateValues(field) {
+    __doPostBack('calTotalAmt', field);
+}

@@ -35,6 +35,26 @@ Public Class WebSession
         Return Send(lo_Request)
     End Function
 
+    ''' <summary>Posts the last page's form as a browser does: every filled box, ticked box and chosen option, then the given fields.</summary>
+    Public Function Submit(ByVal ParamArray fields() As String) As String
+        Dim lo_Fields As New List(Of String)
+        For Each m As Match In Regex.Matches(LastPage, "<input ([^>]*)>")
+            Dim ls_Tag As String = m.Groups(1).Value
+            Dim ls_Name As String = Regex.Match(ls_Tag, "name=""([^""]*)""").Groups(1).Value
+            Dim ls_Type As String = Regex.Match(ls_Tag, "type=""([^""]*)""").Groups(1).Value
+            Dim ls_Value As String = WebUtility.HtmlDecode(Regex.Match(ls_Tag, "value=""([^""]*)""").Groups(1).Value)
+            If ls_Name = "" OrElse ls_Name.StartsWith("__") OrElse ls_Tag.Contains("disabled=") Then Continue For
+            If ls_Type = "text" OrElse ((ls_Type = "checkbox" OrElse ls_Type = "radio") AndAlso ls_Tag.Contains("checked=")) Then
+                lo_Fields.AddRange({ls_Name, If(ls_Type = "checkbox" AndAlso ls_Value = "", "on", ls_Value)})
+            End If
+        Next
+        For Each m As Match In Regex.Matches(LastPage, "<select name=""([^""]*)""[^>]*>.*?</select>", RegexOptions.Singleline)
+            Dim lo_Option As Match = Regex.Match(m.Value, "<option selected=""selected"" value=""([^""]*)""")
+            If lo_Option.Success AndAlso Not m.Value.Contains("disabled=") Then lo_Fields.AddRange({m.Groups(1).Value, WebUtility.HtmlDecode(lo_Option.Groups(1).Value)})
+        Next
+        Return Post(lo_Fields.Concat(fields).ToArray())
+    End Function
+
     ''' <summary>
     ''' A client callback of a control (as a TreeView expanding a node sends it): the answer's data,
     ''' after the event validation it carries is put into the page, as the browser's script does.
