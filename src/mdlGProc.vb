@@ -259,11 +259,15 @@ Public Module mdlGProc
         End Select
     End Sub
 
-    ''' <summary>A number in US form (decimal point) as text in the current culture's form.</summary>
+    ''' <summary>
+    ''' A number in US form (decimal point) as text in the current culture's form. Blank or other
+    ''' text comes back as it is, for the caller to test (a blank percent complete means none given).
+    ''' </summary>
     Public Function gf_ConvertUSNumToGlobalDecimal(ByVal pUSNumber As Object) As String
         Dim ls_Number As String = (pUSNumber & "").Trim
-        If ls_Number = "" Then Return "0"
-        Return Decimal.Parse(ls_Number, NumberStyles.Any, CultureInfo.InvariantCulture).ToString(CultureInfo.CurrentCulture)
+        Dim ld_Number As Decimal
+        If Not Decimal.TryParse(ls_Number, NumberStyles.Any, CultureInfo.InvariantCulture, ld_Number) Then Return ls_Number
+        Return ld_Number.ToString(CultureInfo.CurrentCulture)
     End Function
 
     ''' <summary>A number, or number text in the current culture's form, as US text for SQL.</summary>

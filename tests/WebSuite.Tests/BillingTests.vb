@@ -2,6 +2,8 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 
 ''' <summary>Billing: the navigator, the billing frame, bill review and its details, the billing schedule.</summary>
+''' <remarks>Bill review and manual invoice mark every unbilled entry in the database, so their tests take turns.</remarks>
+<Collection("Billing marks")>
 Public Class BillingTests
 
     Private Const User As String = "BILLER"
