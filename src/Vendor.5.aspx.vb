@@ -35,7 +35,7 @@ Partial Public Class Vendor_Vendor
 
     End Function
 
-    Protected Sub lnkUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkUpdate.Click
+    Protected Sub lnkUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkUpdate.Click, cmdUpdate.Click
         ' The update routine and the project check read the ID from the session, not from the text
         ' box.
         Session("txtEmpID") = txtEmpID.Text
@@ -127,7 +127,7 @@ Partial Public Class Vendor_Vendor
 
     End Sub
     'to set new buttons enable
-    Protected Sub lnkSave_Click1(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSave.Click
+    Protected Sub lnkSave_Click1(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSave.Click, cmdSave.Click
         Session("txtEmpID") = txtEmpID.Text
         fp_SaveRecord()
 

@@ -125,6 +125,9 @@ Namespace Global.System.Data.OleDb
         Public Overrides Property CommandType As CommandType = CommandType.Text
         Public Overrides Property DesignTimeVisible As Boolean
         Public Overrides Property UpdatedRowSource As UpdateRowSource
+        ' Set on the commands a command builder makes: their Yes/No values come from table rows,
+        ' where a True became 1; SQL Server's bit columns read 1 as the -1 the statements test for.
+        Friend Property RowYesAsMinusOne As Boolean
 
         Public Shadows Property Connection As OleDbConnection
             Get
@@ -186,6 +189,8 @@ Namespace Global.System.Data.OleDb
                 ElseIf TypeOf lo_Value Is Boolean Then
                     ' Yes/No columns hold -1 for True, as the SQL text writes them.
                     lo_New.Value = If(CBool(lo_Value), CShort(-1), CShort(0))
+                ElseIf RowYesAsMinusOne AndAlso TypeOf lo_Value Is Short AndAlso CShort(lo_Value) = 1 Then
+                    lo_New.Value = CShort(-1)
                 End If
                 lo_Cmd.Parameters.Add(lo_New)
             Next
@@ -506,6 +511,7 @@ Namespace Global.System.Data.OleDb
 
         Private Sub fp_RowUpdating(ByVal sender As Object, ByVal e As RowUpdatingEventArgs)
             RowUpdatingHandler(e)
+            If TypeOf e.Command Is OleDbCommand Then CType(e.Command, OleDbCommand).RowYesAsMinusOne = True
         End Sub
     End Class
 

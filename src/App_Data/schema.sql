@@ -320,7 +320,8 @@ INSERT INTO ReportList (ReportName, ReportFileName, IsSystemReport) VALUES
     ('Open Purchase Orders', 'Open Purchase Orders.rpt', -1),
     ('Purchase Orders Received Details', 'Purchase Orders Received Details.rpt', -1),
     ('Bill Review Details', 'Bill Review Details(sql).rpl', -1),
-    ('Time and Expense Review', 'Time and Expense Review.rpt', -1);
+    ('Time and Expense Review', 'Time and Expense Review.rpt', -1),
+    ('Vendor List', 'Vendor List.rpt', -1);
 
 -- Mail settings: reports are e-mailed through the SMTP server on this machine that the scripts start.
 INSERT INTO BQSTable (ParamName, ParamValue, UserID) VALUES
