@@ -1,0 +1,45 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>The payment terms list (Terms.aspx).</summary>
+Public Class TermsTests
+
+    Private Const User As String = "TERMUSER"
+
+    Public Sub New()
+        AddWebUser(User, "Pass1")
+        Db.Execute("DELETE FROM TermsTable WHERE Name LIKE 'Net T%'")
+    End Sub
+
+    Private Shared Function RowOf(ByVal page As String, ByVal name As String) As String
+        Return Regex.Match(page, "__doPostBack\(&#39;(gridTerm\$ctl\d+\$ctl00)&#39;,&#39;&#39;\)""[^>]*>" & Regex.Escape(name) & "<").Groups(1).Value
+    End Function
+
+    <Fact>
+    Public Sub AddFindUpdateDeleteATerm()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/Terms.aspx")
+            web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtTermName", "Net T1", "txtGraceDays", "400")
+            Assert.Contains("alert('Value Should  be between 0 to 365')", web.LastPage)
+            Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM TermsTable WHERE Name = 'Net T1'"))
+            web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtTermName", "Net T1", "txtGraceDays", "30")
+            Assert.Equal(30, Db.Execute("SELECT GraceDays FROM TermsTable WHERE Name = 'Net T1'"))
+            web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtTermName", "Net T1", "txtGraceDays", "10")
+            Assert.Contains("'Net T1' +' already exists.'", web.LastPage)
+            web.Submit("cmdFind", "Find", "txtFind", "Net T")
+            web.Submit("__EVENTTARGET", RowOf(web.LastPage, "Net T1"), "__EVENTARGUMENT", "")
+            web.Submit("__EVENTTARGET", "lnkUpdate", "__EVENTARGUMENT", "", "txtGraceDays", "45")
+            Assert.Equal(45, Db.Execute("SELECT GraceDays FROM TermsTable WHERE Name = 'Net T1'"))
+            web.Submit("cmdFind", "Find", "txtFind", "Nothing Like It")
+            Assert.Contains("alert('Term seems not to be in the list')", web.LastPage)
+            web.Submit("__EVENTTARGET", RowOf(web.LastPage, "Net T1"), "__EVENTARGUMENT", "")
+            web.Submit("__EVENTTARGET", "lnkDelete", "__EVENTARGUMENT", "")
+            Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM TermsTable WHERE Name = 'Net T1'"))
+            web.Submit("__EVENTTARGET", "lnkPrint", "__EVENTARGUMENT", "")
+            Assert.Contains("window.open('/WebiReports/Report_View.aspx'", web.LastPage)
+            web.Submit("__EVENTTARGET", "lnkClose", "__EVENTARGUMENT", "")
+            Assert.Contains("LogoutNavigator();", web.LastPage)
+        End Using
+    End Sub
+End Class
