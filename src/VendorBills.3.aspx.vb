@@ -265,7 +265,7 @@ Partial Public Class frmVendorBills
             CType(gridVendorBills.Items(i).FindControl("btnDel"), ImageButton).Enabled = False
         Next
     End Sub
-    Protected Sub cmdDelete_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdDelete.Click
+    Protected Sub cmdDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdDelete.Click, lnkDelete.Click
         ' Quotes and commas are stripped from the date string before CDate. A bill dated on the
         ' closing date itself is also blocked.
         If CDate(VBill_Date().Replace("'", "").Replace(",", "")) <= Session("gs_ClosingDate") Then

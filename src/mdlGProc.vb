@@ -28,9 +28,9 @@ Public Module mdlGProc
 
 #Region "SQL text"
 
-    ''' <summary>User text made safe inside a quoted SQL literal: each ' is doubled.</summary>
+    ''' <summary>User text made safe inside a quoted SQL literal: trimmed, each ' doubled.</summary>
     Public Function gf_CleanString(ByVal pText As String) As String
-        Return (pText & "").Replace("'", "''")
+        Return (pText & "").Trim.Replace("'", "''")
     End Function
 
     ''' <summary>The value for a DataRow column: DBNull for an empty text, else the text.</summary>
@@ -600,11 +600,18 @@ Public Module mdlGProc
         Session("cnGlobal") = cn
     End Sub
 
-    ''' <summary>The first column of the first row as text; "" when there is no row or it is NULL.</summary>
+    ''' <summary>
+    ''' The first column of the first row as text; "" when there is no row, it is NULL or the
+    ''' query fails (a new vendor bill line looks up its bill with no bill id and reads "" as none).
+    ''' </summary>
     Public Function gf_ExecuteQueryScalar(ByVal pSQL As String, ByVal pConnection As OleDbConnection) As String
-        Using lcmd As New OleDbCommand(pSQL, pConnection)
-            Return lcmd.ExecuteScalar() & ""
-        End Using
+        Try
+            Using lcmd As New OleDbCommand(pSQL, pConnection)
+                Return Convert.ToString(lcmd.ExecuteScalar())
+            End Using
+        Catch ex As Exception
+            Return ""
+        End Try
     End Function
 
     ''' <summary>Runs an INSERT, UPDATE or DELETE and returns the number of rows it changed.</summary>

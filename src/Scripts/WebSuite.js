@@ -134,3 +134,20 @@ function ReceiveServerData(result, context) {
 function calculateValues(field) {
     __doPostBack('calTotalAmt', field);
 }
+
+// Vendor bills: OK on the unbilled time and expense list, or on the purchase orders received
+// without a bill, tells the page in its hidden field whether any row is ticked.
+function chkUnbilledTE() {
+    return markChecked('grdFrmTE', 'HiddenFieldUnbilledTE');
+}
+function chkUnbilledRI() {
+    return markChecked('gridPORecv', 'HiddenFieldUnReceivedPOs');
+}
+function markChecked(grid, field) {
+    var boxes = document.getElementsByTagName('input'), any = false;
+    for (var i = 0; i < boxes.length; i++) {
+        if (boxes[i].type == 'checkbox' && boxes[i].id.indexOf(grid + '_') == 0 && boxes[i].checked) any = true;
+    }
+    document.getElementById(field).value = any ? 'True' : 'False';
+    return true;
+}
