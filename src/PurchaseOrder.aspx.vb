@@ -425,8 +425,8 @@ Partial Public Class PurchaseOrder_PurchaseOrder
         Try
             sSql = "SELECT TermID, Name, GraceDays FROM TermsTable;"
 
-            ' Fill opens and closes its own connection from this connection string.
-            daTerms = New OleDbDataAdapter(sSql, CStr(Session("cnGlobal")))
+            ' The adapter reads through the session's open connection.
+            daTerms = New OleDbDataAdapter(sSql, CType(Session("cnGlobal"), OleDbConnection))
 
             If Not dt Is Nothing Then dt.Rows.Clear()
             daTerms.Fill(dt)

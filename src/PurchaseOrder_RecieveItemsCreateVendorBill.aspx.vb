@@ -349,7 +349,7 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
 
         End Try
     End Sub
-    Protected Sub cmdCancel_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdCancel.Click
+    Protected Sub cmdCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCancel.Click, lnkCancel.Click
         ChkBxCreateVndrBill.Checked = False
         chkShowAll.Checked = False
         Try

@@ -84,7 +84,7 @@ Partial Class PurchaseOrder_ShowReceiveItems
         If (e.Item.ItemType = ListItemType.AlternatingItem Or e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.EditItem) And Not e.Item.ItemType = ListItemType.Footer Then
             ' Cell 2 is passed to the receiving window as the PO number, together with the current
             ' show-all state.
-            e.Item.Cells(0).Attributes.Add("onclick", "javascript:var Nwnd= window.open('../PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=" & e.Item.Cells(2).Text & " &ParamchkShowAll=" & chkShowAll.Checked & "','ReceiveItems','status=0,top=200,left=50,toolbar=0,width=930,height=500,scrollbars=1,resizable=1');Nwnd.focus();")
+            e.Item.Cells(0).Attributes.Add("onclick", "javascript:var Nwnd= window.open('../PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=" & e.Item.Cells(2).Text & "&ParamchkShowAll=" & chkShowAll.Checked & "','ReceiveItems','status=0,top=200,left=50,toolbar=0,width=930,height=500,scrollbars=1,resizable=1');Nwnd.focus();")
             e.Item.Cells(0).Attributes.Add("onMouseOver", "this.style.cursor='hand'")
             ' Cell 4 must hold the Recieved flag from the query.
             If (e.Item.Cells(4).Text.Trim = "1") Then

@@ -657,7 +657,7 @@ Public Module mdlGProc
 
     ''' <summary>
     ''' A stored setting from BQSTable: the firm's, or with pIsUserSetting the given user's.
-    ''' pDefault when none is stored.
+    ''' pDefault when none is stored. Trimmed, so a blank default (the PO number's " ") reads as "".
     ''' </summary>
     Public Function gf_GetSettings(ByVal pConnection As OleDbConnection, ByVal pSettingName As String, ByVal pDefault As String, _
                                    Optional ByVal pIsUserSetting As Boolean = False, Optional ByVal pUserID As String = "") As String
@@ -665,8 +665,8 @@ Public Module mdlGProc
             lcmd.Parameters.AddWithValue("?", pSettingName)
             lcmd.Parameters.AddWithValue("?", If(pIsUserSetting, pUserID & "", ""))
             Dim lo_Value As Object = lcmd.ExecuteScalar()
-            If lo_Value Is Nothing OrElse IsDBNull(lo_Value) Then Return pDefault & ""
-            Return lo_Value.ToString()
+            If lo_Value Is Nothing OrElse IsDBNull(lo_Value) Then Return (pDefault & "").Trim
+            Return lo_Value.ToString().Trim
         End Using
     End Function
 

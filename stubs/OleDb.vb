@@ -450,8 +450,25 @@ Namespace Global.System.Data.OleDb
             Me.SelectCommand = New OleDbCommand(selectCommandText, New OleDbConnection(selectConnectionString))
         End Sub
 
-        ' An OleDbCommandBuilder builds the commands that Update runs as each row comes up.
-        Public Event RowUpdating As EventHandler(Of RowUpdatingEventArgs)
+        ' An OleDbCommandBuilder builds the commands that Update runs as each row comes up. As with
+        ' OLE DB, a builder attached later replaces the earlier one (POClone reuses its adapter).
+        Private _rowUpdating As EventHandler(Of RowUpdatingEventArgs)
+        Public Custom Event RowUpdating As EventHandler(Of RowUpdatingEventArgs)
+            AddHandler(ByVal value As EventHandler(Of RowUpdatingEventArgs))
+                If TypeOf value.Target Is OleDbCommandBuilder AndAlso _rowUpdating IsNot Nothing Then
+                    For Each lo_Handler As [Delegate] In _rowUpdating.GetInvocationList()
+                        If TypeOf lo_Handler.Target Is OleDbCommandBuilder Then _rowUpdating = CType([Delegate].Remove(_rowUpdating, lo_Handler), EventHandler(Of RowUpdatingEventArgs))
+                    Next
+                End If
+                _rowUpdating = CType([Delegate].Combine(_rowUpdating, value), EventHandler(Of RowUpdatingEventArgs))
+            End AddHandler
+            RemoveHandler(ByVal value As EventHandler(Of RowUpdatingEventArgs))
+                _rowUpdating = CType([Delegate].Remove(_rowUpdating, value), EventHandler(Of RowUpdatingEventArgs))
+            End RemoveHandler
+            RaiseEvent(ByVal sender As Object, ByVal e As RowUpdatingEventArgs)
+                If _rowUpdating IsNot Nothing Then _rowUpdating(sender, e)
+            End RaiseEvent
+        End Event
 
         Protected Overrides Sub OnRowUpdating(ByVal value As RowUpdatingEventArgs)
             RaiseEvent RowUpdating(Me, value)

@@ -681,14 +681,15 @@ CREATE TABLE PurchaseOrder (
     UNIQUE (PONumber)
 );
 
+-- POClone copies a PO's lines by column position (ItemID at 2 ... Rate at 8): keep this order.
 CREATE TABLE PurchaseOrderDetail (
     PODetailID uuid NOT NULL,
     POID uuid,
-    ProjectID citext,
-    ClientID citext,
     ItemID citext,
     ItemType integer,
     Description citext,
+    ProjectID citext,
+    ClientID citext,
     Units numeric(19,4),
     Rate numeric(19,4),
     PRIMARY KEY (PODetailID)
