@@ -151,7 +151,7 @@ Public Class SecuritySettingsPage
         btnClose.Attributes.Add("onclick", "javascript:window.close()")
     End Sub
     Protected Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnSave.Click
-
+        Call fp_SaveTemp()
     End Sub
     Sub fp_LoadTemp()
         Dim MyConnect As OleDbConnection
@@ -311,7 +311,7 @@ Public Class SecuritySettingsPage
     End Sub
 
     Protected Sub lnkSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkSave.Click
-
+        Call fp_SaveTemp()
     End Sub
 
     Sub fp_PopulateNSSCombo()

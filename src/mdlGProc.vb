@@ -327,7 +327,8 @@ Public Module mdlGProc
     End Sub
 
     Public Sub gp_SetCSSGrid(ByVal pGrid As DataGrid)
-        pGrid.CssClass = "basix"
+        ' As an attribute: Mono fails to read back the view state of a grid whose CssClass was set.
+        pGrid.Attributes("class") = "basix"
         pGrid.HeaderStyle.CssClass = "header"
     End Sub
 

@@ -33,6 +33,11 @@ Public Class TestLogin
             For Each ls_Step As String In New String() {"fp_GetTimeCardUserSecurity", "fp_GetExpenseLogUserSecurity"}
                 GetType(Mobile_Default).GetMethod(ls_Step, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Me, New Object() {Session("gs_UserID").ToString})
             Next
+            ' What the parent pages outside the first commit hand on (the security page's user, the
+            ' project control's selection), when the test names it.
+            For Each ls_Key As String In New String() {"SUser", "ProjIdSelecte", "Viewby"}
+                If Request(ls_Key) IsNot Nothing Then Session(ls_Key) = Request(ls_Key)
+            Next
             ls_Status = "Logged in: " & Session("gs_UserID").ToString
         End If
         Response.Write(ls_Status)

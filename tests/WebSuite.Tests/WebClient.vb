@@ -116,8 +116,8 @@ Public Class WebSession
     ''' Brings the session to the state a successful login leaves: the login page's own steps after
     ''' the licence check (tests/TestLogin), then the main page, as after the login's redirect.
     ''' </summary>
-    Public Sub LogIn(ByVal user As String, ByVal password As String)
-        Dim ls_Result As String = [Get]("/Mobile/TestLogin.aspx?user=" & user & "&password=" & password)
+    Public Sub LogIn(ByVal user As String, ByVal password As String, Optional ByVal handedOn As String = "")
+        Dim ls_Result As String = [Get]("/Mobile/TestLogin.aspx?user=" & user & "&password=" & password & handedOn)
         If Not ls_Result.StartsWith("Logged in") Then Throw New InvalidOperationException(ls_Result)
     End Sub
 
