@@ -4,7 +4,7 @@ Imports Xunit
 ''' <summary>List, management and settings navigators, the find page, project clone and security templates.</summary>
 Public Class ListsAndSettingsTests
 
-    Private Const User As String = "LSUSER"
+    Private Const User As String = "ZLSUSER"
 
     Public Sub New()
         AddWebUser(User, "Pass1")
@@ -57,26 +57,26 @@ Public Class ListsAndSettingsTests
 
     <Fact>
     Public Sub SaveLoadAndDeleteSecurityTemplates()
-        Db.Execute("DELETE FROM SecurityTable WHERE EmployeeID = 'LSSEC'")
+        Db.Execute("DELETE FROM SecurityTable WHERE EmployeeID = 'ZLSSEC'")
         Db.Execute("DELETE FROM EmpSecurityTemplate WHERE SettingName IN ('Custom', 'Default', 'LS Billing')")
-        Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('LSSEC', 'Secured', 'Active', 0) ON CONFLICT DO NOTHING")
-        Db.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'LSSEC', 'KEY|1|1|0|'), (44, 'LSSEC', '|1|0|1|')")
+        Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('ZLSSEC', 'Secured', 'Active', 0) ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'ZLSSEC', 'KEY|1|1|0|'), (44, 'ZLSSEC', '|1|0|1|')")
         Db.Execute("INSERT INTO EmpSecurityTemplate (ModuleID, SettingName, Settings) VALUES (0, 'Default', 'X|1|1|1|'), (44, 'Default', '|1|1|1|'), (0, 'LS Billing', 'X|0|0|1|')")
         Using web As New WebSession()
-            web.LogIn(User, "Pass1", "&SUser=LSSEC")
+            web.LogIn(User, "Pass1", "&SUser=ZLSSEC")
             web.Get("/Security/SecuritySettingsPage.aspx")
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "cmdTemplate", "Custom")
             Assert.Equal("|1|0|1|", Db.Execute("SELECT Settings FROM EmpSecurityTemplate WHERE SettingName = 'Custom' AND ModuleID = 44"))
             web.Get("/Security/SecuritySettingsPage.aspx")
             web.Submit("__EVENTTARGET", "lnkLoad", "__EVENTARGUMENT", "", "cmdTemplate", "LS Billing")
-            Assert.Equal("KEY|0|0|1|", Db.Execute("SELECT Settings FROM SecurityTable WHERE EmployeeID = 'LSSEC' AND ModuleID = 0"))
-            Assert.Equal("LS Billing", Db.Execute("SELECT EmpNSS FROM Employee WHERE EmployeeID = 'LSSEC'"))
+            Assert.Equal("KEY|0|0|1|", Db.Execute("SELECT Settings FROM SecurityTable WHERE EmployeeID = 'ZLSSEC' AND ModuleID = 0"))
+            Assert.Equal("LS Billing", Db.Execute("SELECT EmpNSS FROM Employee WHERE EmployeeID = 'ZLSSEC'"))
             web.Get("/Security/SecuritySettingsPage.aspx")
             web.Submit("__EVENTTARGET", "lnkDel", "__EVENTARGUMENT", "", "cmdTemplate", "Default")
             Assert.Contains("alert('Cannot delete the standard Security Template .')", web.LastPage)
             web.Submit("__EVENTTARGET", "lnkDel", "__EVENTARGUMENT", "", "cmdTemplate", "LS Billing")
             Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM EmpSecurityTemplate WHERE SettingName = 'LS Billing'"))
-            Assert.Equal("KEY|1|1|1|", Db.Execute("SELECT Settings FROM SecurityTable WHERE EmployeeID = 'LSSEC' AND ModuleID = 0"))
+            Assert.Equal("KEY|1|1|1|", Db.Execute("SELECT Settings FROM SecurityTable WHERE EmployeeID = 'ZLSSEC' AND ModuleID = 0"))
             web.Submit("__EVENTTARGET", "lnkClose", "__EVENTARGUMENT", "")
             Assert.Contains("LogoutNavigator();", web.LastPage)
         End Using

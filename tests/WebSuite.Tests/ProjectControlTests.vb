@@ -9,7 +9,7 @@ Imports Xunit
 ''' <summary>Control hours and units (Project/ProjectControl2.aspx) and the assignment layer (BL_ProjectControl).</summary>
 Public Class ProjectControlTests
 
-    Private Const User As String = "PCUSER"
+    Private Const User As String = "ZPCUSER"
 
     Public Sub New()
         AddWebUser(User, "Pass1")

@@ -2,20 +2,20 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 
 ''' <summary>Purchase orders, their clone, receiving against them and the accounting navigator.</summary>
-<Collection("Vendor bill numbers")>
+<Collection("Billing marks")>
 Public Class PurchaseOrderTests
 
-    Private Const User As String = "POUSER"
+    Private Const User As String = "ZPOUSER"
 
     Public Sub New()
         AddWebUser(User, "Pass1")
         Db.Execute("DELETE FROM PurchaseOrderReceived WHERE PODetailID IN (SELECT PODetailID FROM PurchaseOrderDetail WHERE ProjectID = 'POP')")
         Db.Execute("DELETE FROM PurchaseOrderDetail WHERE ProjectID = 'POP'")
-        Db.Execute("DELETE FROM PurchaseOrder WHERE VendorID = 'POV'")
-        Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID = 'POV'")
-        Db.Execute("DELETE FROM ExpenseLog WHERE EmployeeID = 'POV'")
-        Db.Execute("DELETE FROM VendorBill WHERE VendorID = 'POV'")
-        Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) VALUES ('POV', 'Order', 'Vendor', 'Active', -1) ON CONFLICT DO NOTHING")
+        Db.Execute("DELETE FROM PurchaseOrder WHERE VendorID = 'ZPOV'")
+        Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID = 'ZPOV'")
+        Db.Execute("DELETE FROM ExpenseLog WHERE EmployeeID = 'ZPOV'")
+        Db.Execute("DELETE FROM VendorBill WHERE VendorID = 'ZPOV'")
+        Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) VALUES ('ZPOV', 'Order', 'Vendor', 'Active', -1) ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO Client (ClientID, ClientCompany, ClientStreet, ClientCity, Status) VALUES ('POC', 'Acme', '1 Main St', 'Springfield', 'Active') ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID, ClientID) VALUES ('POP', 'Orders', 'Active', @p0, 'POC') ON CONFLICT DO NOTHING", User)
         Db.Execute("INSERT INTO Activity (ActivityID, ActivityDescription, AC_CostRate, IsInActive) VALUES ('POA', 'Setup', 40, 0) ON CONFLICT DO NOTHING")
@@ -32,7 +32,7 @@ Public Class PurchaseOrderTests
     End Function
 
     Private Shared Sub AddOrder(ByVal number As String)
-        Db.Execute("INSERT INTO PurchaseOrder (POID, PONumber, PODate, VendorID, ClientID, ShipToType, ShipToAddress, IsInActive) VALUES (gen_random_uuid(), @p0, @p1, 'POV', 'POC', 0, '1 Main St', 0)", number, Date.Today)
+        Db.Execute("INSERT INTO PurchaseOrder (POID, PONumber, PODate, VendorID, ClientID, ShipToType, ShipToAddress, IsInActive) VALUES (gen_random_uuid(), @p0, @p1, 'ZPOV', 'POC', 0, '1 Main St', 0)", number, Date.Today)
         Db.Execute("INSERT INTO PurchaseOrderDetail (PODetailID, POID, ProjectID, ItemID, ItemType, Description, Units, Rate) SELECT gen_random_uuid(), POID, 'POP', 'POX', 0, 'Paper', 5, 4 FROM PurchaseOrder WHERE PONumber = @p0", number)
         Db.Execute("INSERT INTO PurchaseOrderDetail (PODetailID, POID, ProjectID, ItemID, ItemType, Description, Units, Rate) SELECT gen_random_uuid(), POID, 'POP', 'POA', 1, 'Setup', 2, 40 FROM PurchaseOrder WHERE PONumber = @p0", number)
     End Sub
@@ -45,7 +45,7 @@ Public Class PurchaseOrderTests
             Dim number As String = Box(web.LastPage, "TxtPONOAjx")
             web.Submit("__EVENTTARGET", "LnkSave", "__EVENTARGUMENT", "")
             Assert.Contains("are required fields and cannot be left blank.", web.LastPage)
-            web.Submit("__EVENTTARGET", "TxtAjxVendor", "__EVENTARGUMENT", "", "TxtAjxVendor", "POV")
+            web.Submit("__EVENTTARGET", "TxtAjxVendor", "__EVENTARGUMENT", "", "TxtAjxVendor", "ZPOV")
             web.Submit("__EVENTTARGET", "txtShipToAjx", "__EVENTARGUMENT", "", "txtShipToAjx", "POC")
             Assert.Equal("1 Main St Springfield", Box(web.LastPage, "txtShipAddress").Trim())
             web.Submit("__EVENTTARGET", "txtItemIDajxForPoDet", "__EVENTARGUMENT", "", "txtProjectIDajxForPoDet", "POP", "txtItemIDajxForPoDet", "POX")
@@ -64,7 +64,7 @@ Public Class PurchaseOrderTests
             Assert.NotEqual(number, Box(web.LastPage, "TxtPONOAjx"))
             web.Submit("__EVENTTARGET", "LnkBtnViewPO", "__EVENTARGUMENT", "")
             web.Submit("__EVENTTARGET", "TxtBxAjxListPON", "__EVENTARGUMENT", "", "TxtBxAjxListPON", number)
-            Assert.Equal("POV", Box(web.LastPage, "TxtAjxVendor"))
+            Assert.Equal("ZPOV", Box(web.LastPage, "TxtAjxVendor"))
             Assert.Contains("POClone.aspx?PONumberToBeCloned=" & number, web.LastPage)
             web.Submit("__EVENTTARGET", "lnkAttachFiles", "__EVENTARGUMENT", "")
             Assert.Contains("FileAttach.aspx?ID=" & number & "&Type=6", web.LastPage)
@@ -86,7 +86,7 @@ Public Class PurchaseOrderTests
         Using web As New WebSession()
             web.LogIn(User, "Pass1")
             web.Get("/PurchaseOrder/POClone.aspx?PONumberToBeCloned=PO-CL1")
-            Assert.Equal("POV", Box(web.LastPage, "TxtAjxVendor"))
+            Assert.Equal("ZPOV", Box(web.LastPage, "TxtAjxVendor"))
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "TxtPONO", "PO-CL1")
             Assert.Contains("alert('You have entered a duplicate PONumber", web.LastPage)
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "TxtPONO", "PO-CL2")
@@ -109,12 +109,12 @@ Public Class PurchaseOrderTests
             web.Submit("__EVENTTARGET", "lnkPrint", "__EVENTARGUMENT", "")
             Assert.Contains("window.open('/WebiReports/Report_View.aspx'", web.LastPage)
             web.Get("/" & link)
-            Assert.Equal("POV", Box(web.LastPage, "TxtAjxVendor"))
+            Assert.Equal("ZPOV", Box(web.LastPage, "TxtAjxVendor"))
             web.Submit("__EVENTTARGET", Target(web.LastPage, "GridPODetail\$ctl\d+\$ctl00(?=&#39;,&#39;&#39;\)"">Receive)"), "__EVENTARGUMENT", "")
             Dim update As String = Target(web.LastPage, "GridPODetail\$ctl\d+\$ctl00(?=&#39;,&#39;&#39;\)"">Update)")
             web.Submit("__EVENTTARGET", update, "__EVENTARGUMENT", "", update.Replace("$ctl00", "$TxtBxunitsRcvd"), "1", "ChkBxCreateVndrBill", "on")
             Const Receipts As String = "SELECT COUNT(*) FROM PurchaseOrderReceived r JOIN PurchaseOrderDetail d USING (PODetailID) JOIN PurchaseOrder p USING (POID) WHERE p.PONumber = 'PO-RC1' AND r.VendorBillID IS NOT NULL"
-            Const Entries As String = "SELECT (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'POV') + (SELECT COUNT(*) FROM TimeEntry WHERE EmployeeID = 'POV')"
+            Const Entries As String = "SELECT (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'ZPOV') + (SELECT COUNT(*) FROM TimeEntry WHERE EmployeeID = 'ZPOV')"
             Assert.Equal(1L, Db.Execute(Receipts))
             Assert.Equal(1L, Db.Execute(Entries))
             web.Submit("__EVENTTARGET", "CheckBox1", "__EVENTARGUMENT", "", "CheckBox1", "on")
@@ -125,7 +125,7 @@ Public Class PurchaseOrderTests
             web.Submit(fields.ToArray())
             Assert.Equal(3L, Db.Execute(Receipts))
             Assert.Equal(3L, Db.Execute(Entries))
-            Assert.Equal(2L, Db.Execute("SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'POV'"))
+            Assert.Equal(2L, Db.Execute("SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'ZPOV'"))
             web.Submit("__EVENTTARGET", "LnlClose", "__EVENTARGUMENT", "")
             Assert.Contains("LogoutNavigator();", web.LastPage)
         End Using

@@ -4,7 +4,7 @@ Imports Xunit
 ''' <summary>The payment terms list (Terms.aspx).</summary>
 Public Class TermsTests
 
-    Private Const User As String = "TERMUSER"
+    Private Const User As String = "ZTERMUSER"
 
     Public Sub New()
         AddWebUser(User, "Pass1")

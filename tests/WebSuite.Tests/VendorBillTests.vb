@@ -2,7 +2,7 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 
 ''' <summary>Vendor bills (VendorBills/frmVendorBills.aspx): lines, unbilled entries, received PO items, submit.</summary>
-<Collection("Vendor bill numbers")>
+<Collection("Billing marks")>
 Public Class VendorBillTests
 
     Private Const User As String = "VBILLUSER"
