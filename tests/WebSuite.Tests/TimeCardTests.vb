@@ -41,8 +41,13 @@ Public Class TimeCardTests
             Assert.Equal("Drawings v2", Db.Execute("SELECT TEDescription FROM TimeEntry WHERE EmployeeID = @p0", User))
             Assert.Equal(4D, CDec(Db.Execute("SELECT aHours FROM TimeEntry WHERE EmployeeID = @p0", User)))
             web.Post("__EVENTTARGET", "gridTE$ctl01$ctl01", "__EVENTARGUMENT", "")
+            web.Click("lnkCancelAll")
+            Assert.Contains("<a id=""lnkUpdate"" class=""aspNetDisabled""", web.LastPage)
+            web.Post("__EVENTTARGET", "gridTE$ctl01$ctl01", "__EVENTARGUMENT", "")
             web.Click("lnkDelete")
             Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM TimeEntry WHERE EmployeeID = @p0", User))
+            web.Click("lnkClose")
+            Assert.Contains("LogoutNavigator();", web.LastPage)
         End Using
     End Sub
 
@@ -68,6 +73,70 @@ Public Class TimeCardTests
             Assert.True(waiting.Success)
             web.Post("TEList", waiting.Groups(1).Value)
             Assert.Contains("OpenTabbedPage('TimeExpense/TimeandExpense.aspx','SheetView','pnlTabSheetView')", web.LastPage)
+        End Using
+    End Sub
+    <Fact>
+    Public Sub ViewByProjectOrVendorAndMoveBetweenWeeks()
+        Dim person As String = User & "V"
+        AddWebUser(person, "Pass1")
+        Db.Execute("DELETE FROM TimeEntry WHERE ProjectID = 'TCP2'")
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('TCP2', 'Viewed by project', 'Active') ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('TCVEND', 'Vendor', 'Active', -1) ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEPosted, ApprovalStatus) VALUES (gen_random_uuid(), @p0, 'TCP2', 'TCDESIGN', '2026-12-14', 2, 2, 0, 0), (gen_random_uuid(), 'TCVEND', 'TCP2', 'TCDESIGN', '2026-12-22', 3, 3, 0, 0)", person)
+        Using web As New WebSession()
+            web.LogIn(person, "Pass1")
+            web.Get("/TimeExpense/TC2.aspx")
+            web.Submit("__EVENTTARGET", "cmbViewBy", "__EVENTARGUMENT", "", "cmbViewBy", "Project")
+            web.Submit("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", "TCP2", "ddMonth", "12", "ddDay", "14", "ddYear", "2026")
+            web.Submit("__EVENTTARGET", "lnkRefresh", "__EVENTARGUMENT", "")
+            Assert.Contains("<td>" & person & "</td>", web.LastPage)
+            Assert.DoesNotContain("<td>TCVEND</td>", web.LastPage)
+            web.Submit("__EVENTTARGET", "Calendar1", "__EVENTARGUMENT", (New Date(2026, 12, 22) - New Date(2000, 1, 1)).Days.ToString())
+            web.Submit("__EVENTTARGET", "lnkRefresh", "__EVENTARGUMENT", "")
+            Assert.Contains("<td>TCVEND</td>", web.LastPage)
+            web.Submit("__EVENTTARGET", "lnkPrevious", "__EVENTARGUMENT", "")
+            Assert.DoesNotContain("<td>TCVEND</td>", web.LastPage)
+            web.Submit("__EVENTTARGET", "lnkNext", "__EVENTARGUMENT", "")
+            Assert.Contains("<td>TCVEND</td>", web.LastPage)
+            web.Submit("__EVENTTARGET", "cmbViewBy", "__EVENTARGUMENT", "", "cmbViewBy", "Vendor")
+            web.Submit("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", "TCVEND")
+            web.Submit("__EVENTTARGET", "lnkRefresh", "__EVENTARGUMENT", "")
+            Assert.Contains("<td>TCP2</td>", web.LastPage)
+            web.Submit("__EVENTTARGET", "lnkPrevious", "__EVENTARGUMENT", "")
+            Assert.DoesNotContain("<td>TCP2</td>", web.LastPage)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ApproveRejectAndUnsubmitThroughTheSubmitPage()
+        Dim person As String = User & "A"
+        Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", person)
+        AddWebUser(person, "Pass1")
+        Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('TCVEND', 'Vendor', 'Active', -1) ON CONFLICT DO NOTHING")
+        Using web As New WebSession()
+            web.LogIn(person, "Pass1")
+            web.Get("/TimeExpense/TC2.aspx")
+            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", person)
+            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", person, "txtEmpProj2", "TCP1", "txtActivity", "TCDESIGN",
+                     "txtTEDescription", "Checked", "txtaHours", "1", "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026")
+            web.Submit("__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", "")
+            Assert.Contains("TCVEND |. ", web.LastPage)
+            web.Submit("__EVENTTARGET", "chk_ShowVendors", "__EVENTARGUMENT", "", "chk_ShowVendors", "on")
+            Assert.Contains("TCVEND |. ", web.LastPage)
+            Dim chosen As String = System.Text.RegularExpressions.Regex.Match(web.LastPage, "<select name=""cmbEmp""[^>]*>\s*<option selected=""selected"" value=""([^""]*)""").Groups(1).Value
+            web.Post("__EVENTTARGET", "chk_ShowVendors", "__EVENTARGUMENT", "", "SubmitAction", "rbSubmitTo", "cmbEmp", chosen)
+            Assert.DoesNotContain("TCVEND |. ", web.LastPage)
+            web.Submit("__EVENTTARGET", "lnkCancel", "__EVENTARGUMENT", "")
+            Assert.Equal("/TimeExpense/TC2.aspx", web.RedirectedTo.AbsolutePath)
+            Const Status As String = "SELECT ApprovalStatus || '/' || TEPosted FROM TimeEntry WHERE EmployeeID = @p0"
+            Assert.Equal("0/0", Db.Execute(Status, person))
+            For Each action As String() In {New String() {"rbApprove", "2/-1"}, New String() {"rbReject", "4/0"}, New String() {"rbUnSubmit", "0/0"}}
+                If action(0) <> "rbApprove" Then Db.Execute("UPDATE TimeEntry SET ApprovalStatus = 1, TEPosted = 0 WHERE EmployeeID = @p0", person)
+                web.Submit("__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", "")
+                web.Post("__EVENTTARGET", "lnkOK", "__EVENTARGUMENT", "", "SubmitAction", action(0))
+                Assert.Equal("/TimeExpense/TC2.aspx", web.RedirectedTo.AbsolutePath)
+                Assert.Equal(action(1), Db.Execute(Status, person))
+            Next
         End Using
     End Sub
 End Class

@@ -38,6 +38,23 @@ Public Class TimeExpenseTests
     End Sub
 
     <Fact>
+    Public Sub PickListPagesAndSorts()
+        Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) SELECT 'ZPL' || lpad(i::text, 2, '0'), 'Pick', 'Active', 0 FROM generate_series(1, 20) i ON CONFLICT DO NOTHING")
+        Using web As New WebSession()
+            web.LogIn("TUSER", "Pass1")
+            web.Get("/TimeExpense/frmList.aspx?txtBx=1&ReqObj=0&reqtextbxName=txtEmpProj")
+            Dim ids As Func(Of String, String()) = Function(page) (From m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(page, "updateWin\(&#39;([^&]*)&#39;") Select m.Groups(1).Value).ToArray()
+            Dim first() As String = ids(web.LastPage)
+            web.Submit("__EVENTTARGET", System.Text.RegularExpressions.Regex.Match(web.LastPage, "__doPostBack\(&#39;(gridlist\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">&gt;<").Groups(1).Value, "__EVENTARGUMENT", "")
+            Assert.Empty(ids(web.LastPage).Intersect(first))
+            web.Submit("__EVENTTARGET", "gridlist$ctl01$ctl00", "__EVENTARGUMENT", "")
+            Dim sorted As String = ids(web.LastPage)(0)
+            web.Submit("__EVENTTARGET", "gridlist$ctl01$ctl00", "__EVENTARGUMENT", "")
+            Assert.NotEqual(sorted, ids(web.LastPage)(0))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FilesAreAttachedListedOpenedAndDeleted()
         Dim record As String = "REC" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Using web As New WebSession()
