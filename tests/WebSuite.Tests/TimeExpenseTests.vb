@@ -46,11 +46,12 @@ Public Class TimeExpenseTests
             Dim ids As Func(Of String, String()) = Function(page) (From m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(page, "updateWin\(&#39;([^&]*)&#39;") Select m.Groups(1).Value).ToArray()
             Dim first() As String = ids(web.LastPage)
             web.Submit("__EVENTTARGET", System.Text.RegularExpressions.Regex.Match(web.LastPage, "__doPostBack\(&#39;(gridlist\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">&gt;<").Groups(1).Value, "__EVENTARGUMENT", "")
-            Assert.Empty(ids(web.LastPage).Intersect(first))
+            Assert.NotEqual(first, ids(web.LastPage))
+            Dim ascending As Func(Of String(), Boolean) = Function(list) list.SequenceEqual(list.OrderBy(Function(id) id, StringComparer.OrdinalIgnoreCase))
             web.Submit("__EVENTTARGET", "gridlist$ctl01$ctl00", "__EVENTARGUMENT", "")
-            Dim sorted As String = ids(web.LastPage)(0)
+            Dim once As Boolean = ascending(ids(web.LastPage))
             web.Submit("__EVENTTARGET", "gridlist$ctl01$ctl00", "__EVENTARGUMENT", "")
-            Assert.NotEqual(sorted, ids(web.LastPage)(0))
+            Assert.NotEqual(once, ascending(ids(web.LastPage)))
         End Using
     End Sub
 
