@@ -36,9 +36,6 @@ Public Class BillingTests
         Return web.Submit("__EVENTTARGET", ls_Row, "__EVENTARGUMENT", "")
     End Function
 
-    Private Shared Function Box(ByVal page As String, ByVal name As String) As String
-        Return Regex.Match(page, "<input[^>]*value=""([^""]*)""[^>]*name=""" & Regex.Escape(name) & """").Groups(1).Value
-    End Function
 
     <Fact>
     Public Sub NavigatorShowsInvoicesAndBillingDue()

@@ -19,9 +19,6 @@ Public Class ManualInvoiceTests
         Db.Execute("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELMarkup, ELChgAmt, ELBillable, ELPosted, ELDescription, WUD) VALUES (gen_random_uuid(), @p0, 'MIP1', 'MIMILES', @p1, 10, 0.5, 0, 5, -1, -1, 'Trip', 1)", User, Date.Today)
     End Sub
 
-    Private Shared Function Box(ByVal page As String, ByVal name As String) As String
-        Return Net.WebUtility.HtmlDecode(Regex.Match(page, "<input[^>]*value=""([^""]*)""[^>]*name=""" & Regex.Escape(name) & """").Groups(1).Value)
-    End Function
 
     ''' <summary>A new manual invoice for project MIP1.</summary>
     Private Shared Function Start(ByVal web As WebSession) As String

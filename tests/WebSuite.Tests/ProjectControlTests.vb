@@ -21,9 +21,6 @@ Public Class ProjectControlTests
         Db.Execute("INSERT INTO Expense (ExpID, ExpDescription, IsInActive) VALUES ('PCX', 'Prints', 0) ON CONFLICT DO NOTHING")
     End Sub
 
-    Private Shared Function Box(ByVal page As String, ByVal name As String) As String
-        Return Regex.Match(page, "<input[^>]*value=""([^""]*)""[^>]*name=""" & Regex.Escape(name) & """").Groups(1).Value
-    End Function
 
     Private Shared Function SelectLink(ByVal page As String, ByVal index As Integer) As String
         Return Regex.Matches(page, "__doPostBack\(&#39;(gridEmpControlData\$ctl\d+\$ctl00)&#39;,&#39;&#39;\)"">Select")(index).Groups(1).Value

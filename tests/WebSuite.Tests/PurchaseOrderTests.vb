@@ -23,9 +23,6 @@ Public Class PurchaseOrderTests
         Db.Execute("INSERT INTO TermsTable (TermID, Name, GraceDays) SELECT gen_random_uuid(), 'PO Net 15', 15 WHERE NOT EXISTS (SELECT 1 FROM TermsTable WHERE Name = 'PO Net 15')")
     End Sub
 
-    Private Shared Function Box(ByVal page As String, ByVal name As String) As String
-        Return Regex.Match(page, "<input[^>]*value=""([^""]*)""[^>]*name=""" & Regex.Escape(name) & """").Groups(1).Value
-    End Function
 
     Private Shared Function Target(ByVal page As String, ByVal pattern As String) As String
         Return Regex.Match(page, "__doPostBack\(&#39;(" & pattern & ")&#39;").Groups(1).Value

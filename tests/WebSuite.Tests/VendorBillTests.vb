@@ -21,9 +21,6 @@ Public Class VendorBillTests
         Db.Execute("INSERT INTO Expense (ExpID, ExpDescription, ExpCost, IsInActive) VALUES ('VBX', 'Paper', 5, 0) ON CONFLICT DO NOTHING")
     End Sub
 
-    Private Shared Function Box(ByVal page As String, ByVal name As String) As String
-        Return Regex.Match(page, "<input[^>]*value=""([^""]*)""[^>]*name=""" & Regex.Escape(name) & """").Groups(1).Value
-    End Function
 
     Private Shared Function Names(ByVal page As String, ByVal pattern As String) As String()
         Return (From m As Match In Regex.Matches(page, "name=""(" & pattern & ")""") Select m.Groups(1).Value).ToArray()

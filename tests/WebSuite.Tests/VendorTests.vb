@@ -13,9 +13,6 @@ Public Class VendorTests
         Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) SELECT 'VT' || lpad(i::text, 2, '0'), 'Vendor', 'No ' || i, CASE WHEN i = 2 THEN 'Inactive' ELSE 'Active' END, -1 FROM generate_series(1, 15) i")
     End Sub
 
-    Private Shared Function Box(ByVal page As String, ByVal name As String) As String
-        Return Regex.Match(page, "<input[^>]*value=""([^""]*)""[^>]*name=""" & Regex.Escape(name) & """").Groups(1).Value
-    End Function
 
     Private Shared Function Rows(ByVal page As String) As Integer
         Return Regex.Matches(page, "__doPostBack\(&#39;gridEmp\$ctl(?!01\$)\d+\$ctl00&#39;,&#39;&#39;\)""[^>]*>[^<]+</a></td><td>").Count

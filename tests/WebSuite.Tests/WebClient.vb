@@ -146,3 +146,11 @@ Public Module Db
         Execute("INSERT INTO WebUsers (EmployeeID, Misc1) VALUES (@p0, '') ON CONFLICT DO NOTHING", user)
     End Sub
 End Module
+
+''' <summary>Values read out of a page the site sent.</summary>
+Public Module PageText
+    ''' <summary>The value of the page's text box of this name.</summary>
+    Public Function Box(ByVal page As String, ByVal name As String) As String
+        Return WebUtility.HtmlDecode(Regex.Match(page, "<input[^>]*value=""([^""]*)""[^>]*name=""" & Regex.Escape(name) & """").Groups(1).Value)
+    End Function
+End Module
