@@ -29,15 +29,7 @@ Namespace BQWebSuite_ProjectControl
 
         ''' <summary>One page of the query (pageSize rows from currentPage), or every row.</summary>
         Public Function GetDataTable(ByVal pConnection As OleDbConnection, ByVal pSQL As String, ByVal pCurrentPage As Integer, ByVal pPageSize As Integer, ByVal pGetAllRows As Boolean) As DataTable
-            Dim dt As New DataTable
-            Using da As New OleDbDataAdapter(pSQL, pConnection)
-                If pGetAllRows Or pPageSize <= 0 Then
-                    da.Fill(dt)
-                Else
-                    da.Fill(pCurrentPage * pPageSize, pPageSize, dt)
-                End If
-            End Using
-            Return dt
+            Return gf_GetDataTable(pConnection, pSQL, CShort(pCurrentPage), CShort(pPageSize), 0, pGetAllRows)
         End Function
 
         Public Sub InsertPCItem()
