@@ -130,7 +130,7 @@ test)
     start_db "$RUN" fresh
     start_web "$RUN"
     WEBSUITE_URL=http://127.0.0.1:$WEBPORT/ WEBSUITE_SMTP_LOG=$RUN/smtp.log WEBSUITE_DB="Host=localhost;Port=$PGPORT;Database=$DB;Username=$DBUSER" \
-        dotnet test "$ROOT/tests/WebSuite.Tests/WebSuite.Tests.vbproj" -nologo
+        dotnet test "$ROOT/tests/WebSuite.Tests/WebSuite.Tests.vbproj" -nologo "${@:2}"
     ;;
 *)
     echo "usage: $0 start|stop|test" >&2; exit 2

@@ -51,8 +51,51 @@ Partial Public Class Report_View
         Return ls_Value
     End Function
 
-    ''' <summary>The viewer shows the session's report again on every postback of the page.</summary>
+    ''' <summary>
+    ''' The viewer shows the session's report again on every postback of the page, on the page
+    ''' last moved to; on first showing, the report's fields fill the sort list.
+    ''' </summary>
     Private Sub CrystalReportViewer1_Load(ByVal sender As Object, ByVal e As EventArgs) Handles CrystalReportViewer1.Load
-        If IsPostBack Then CrystalReportViewer1.ReportSource = If(Session("crReportDocument"), Session("currentReport"))
+        If IsPostBack Then
+            CrystalReportViewer1.ReportSource = If(Session("crReportDocument"), Session("currentReport"))
+            If LastPageNumber > 0 Then CrystalReportViewer1.ShowNthPage(LastPageNumber)
+        ElseIf TypeOf CrystalReportViewer1.ReportSource Is CrystalDecisions.CrystalReports.Engine.ReportDocument Then
+            For Each lo_Table As CrystalDecisions.CrystalReports.Engine.Table In CType(CrystalReportViewer1.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument).Database.Tables
+                For Each lo_Field As CrystalDecisions.CrystalReports.Engine.DatabaseFieldDefinition In lo_Table.Fields
+                    cmbSort.Items.Add(New ListItem(fp_MakeEasyFieldName(lo_Field.Name, lo_Table.Name), lo_Table.Name & "." & lo_Field.Name))
+                Next
+            Next
+        End If
+    End Sub
+
+    Private Sub CrystalReportViewer1_Navigate(ByVal source As Object, ByVal e As CrystalDecisions.Web.NavigateEventArgs) Handles CrystalReportViewer1.Navigate
+        LastPageNumber = e.NewPageNumber
+    End Sub
+
+    Private Sub CrystalReportViewer1_Search(ByVal source As Object, ByVal e As CrystalDecisions.Web.SearchEventArgs) Handles CrystalReportViewer1.Search
+        LastPageNumber = e.PageNumberToBeginSearch
+    End Sub
+
+    Private Sub btnSortAsc_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnSortAsc.Click
+        fp_SortReport(CrystalDecisions.Shared.SortDirection.AscendingOrder, "ascending")
+    End Sub
+
+    Private Sub btnSortDesc_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnSortDesc.Click
+        fp_SortReport(CrystalDecisions.Shared.SortDirection.DescendingOrder, "descending")
+    End Sub
+
+    ''' <summary>Sorts the shown report by the field chosen in cmbSort (Table.Field) alone.</summary>
+    Private Sub fp_SortReport(ByVal pDirection As CrystalDecisions.Shared.SortDirection, ByVal pDirectionText As String)
+        Dim lo_Report As CrystalDecisions.CrystalReports.Engine.ReportDocument = TryCast(CrystalReportViewer1.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument)
+        If lo_Report Is Nothing OrElse cmbSort.SelectedItem Is Nothing Then Exit Sub
+        For Each lo_Table As CrystalDecisions.CrystalReports.Engine.Table In lo_Report.Database.Tables
+            For Each lo_Field As CrystalDecisions.CrystalReports.Engine.DatabaseFieldDefinition In lo_Table.Fields
+                If lo_Table.Name & "." & lo_Field.Name = cmbSort.SelectedValue Then
+                    lo_Report.DataDefinition.SortFields.Clear()
+                    lo_Report.DataDefinition.SortFields.Add(New CrystalDecisions.CrystalReports.Engine.SortField With {.Field = lo_Field, .SortDirection = pDirection})
+                    lblSortText.Text = "Sorted by " & cmbSort.SelectedItem.Text & " (" & pDirectionText & ")"
+                End If
+            Next
+        Next
     End Sub
 End Class

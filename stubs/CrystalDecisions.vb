@@ -1,11 +1,12 @@
 ' Stand-in for the Crystal Reports for .NET runtime (CrystalDecisions.*): the report renderer and
 ' its Report Application Server (RAS) client cannot be had here. These classes, compiled into the
 ' application, keep only what the application's code calls. A ReportDocument remembers the file
-' it was given (Load never opens it), the record selection formula and the parameters with their
-' values; its database, formula fields and layout areas stay empty. The RAS client document's
-' controllers keep what is set on them, and their rowset cursor runs over no records. Export
-' writes, and the web viewer renders, a plain summary of the report: its file name, selection
-' formula and parameters.
+' it was given (Load never opens it), the record selection formula, the sort and the parameters
+' with their values; its database, formula fields and layout areas stay empty. The RAS client
+' document's controllers keep what is set on them, and their rowset cursor runs over no records.
+' Export writes, and the web viewer renders, a plain summary of the report: its file name,
+' selection formula, sort and parameters; the viewer raises Navigate and Search from a plain
+' toolbar.
 Imports System.Collections.Generic
 Imports System.Collections.ObjectModel
 Imports System.IO
@@ -140,6 +141,7 @@ Namespace Global.CrystalDecisions.CrystalReports.Engine
         Public ReadOnly Title As String
         Public ReadOnly SelectionFormula As String
         Public ReadOnly Parameters As New List(Of KeyValuePair(Of String, String))
+        Public ReadOnly Sort As New List(Of String)
 
         Public Sub New(ByVal document As ReportDocument)
             ' Paths may use either separator, e.g. "C:\Reports\Inv.rpt" gives "Inv.rpt".
@@ -152,12 +154,16 @@ Namespace Global.CrystalDecisions.CrystalReports.Engine
                 Next
                 Parameters.Add(New KeyValuePair(Of String, String)(lo_Parameter.Name, String.Join(", ", lo_Values)))
             Next
+            For Each lo_Sort As SortField In document.DataDefinition.SortFields
+                Sort.Add(lo_Sort.Field.Name & If(lo_Sort.SortDirection = Global.CrystalDecisions.Shared.SortDirection.AscendingOrder, " ascending", " descending"))
+            Next
         End Sub
 
         Public Function ToText() As String
             Dim lo_Text As New StringBuilder
             lo_Text.AppendLine(Title)
             lo_Text.AppendLine("Record selection formula: " & SelectionFormula)
+            lo_Text.AppendLine("Sorted by: " & String.Join(", ", Sort))
             lo_Text.AppendLine("Parameters:")
             For Each lo_Parameter In Parameters
                 lo_Text.AppendLine("  " & lo_Parameter.Key & ": " & lo_Parameter.Value)
@@ -170,6 +176,7 @@ Namespace Global.CrystalDecisions.CrystalReports.Engine
             lo_Html.Append("<div id=""" & Global.System.Web.HttpUtility.HtmlAttributeEncode(elementId) & """>")
             lo_Html.Append("<h3>" & Global.System.Web.HttpUtility.HtmlEncode(Title) & "</h3>")
             lo_Html.Append("<p>Record selection formula: " & Global.System.Web.HttpUtility.HtmlEncode(SelectionFormula) & "</p>")
+            lo_Html.Append("<p>Sorted by: " & Global.System.Web.HttpUtility.HtmlEncode(String.Join(", ", Sort)) & "</p>")
             lo_Html.Append("<table><tr><th>Parameter</th><th>Values</th></tr>")
             For Each lo_Parameter In Parameters
                 lo_Html.Append("<tr><td>" & Global.System.Web.HttpUtility.HtmlEncode(lo_Parameter.Key) & "</td><td>" & _
@@ -203,6 +210,13 @@ Namespace Global.CrystalDecisions.CrystalReports.Engine
 
     Public Class DataDefinition
         Public ReadOnly Property FormulaFields() As New List(Of FormulaFieldDefinition)
+        ''' <summary>The fields the records are sorted by, first one first.</summary>
+        Public ReadOnly Property SortFields() As New List(Of SortField)
+    End Class
+
+    Public Class SortField
+        Public Property Field() As FieldDefinition
+        Public Property SortDirection() As Global.CrystalDecisions.Shared.SortDirection
     End Class
 
     Public Class ReportDefinition
@@ -272,6 +286,11 @@ Namespace Global.CrystalDecisions.[Shared]
         FieldObject
     End Enum
 
+    Public Enum SortDirection
+        AscendingOrder
+        DescendingOrder
+    End Enum
+
     Public Class ExportOptions
         Public Property ExportDestinationOptions() As Object
         Public Property ExportDestinationType() As ExportDestinationType
@@ -321,23 +340,97 @@ End Namespace
 
 Namespace Global.CrystalDecisions.Web
 
+    Public Delegate Sub NavigateEventHandler(ByVal source As Object, ByVal e As NavigateEventArgs)
+    Public Delegate Sub SearchEventHandler(ByVal source As Object, ByVal e As SearchEventArgs)
+
+    Public Class NavigateEventArgs
+        Inherits EventArgs
+
+        Public Sub New(ByVal currentPageNumber As Integer, ByVal newPageNumber As Integer)
+            Me.CurrentPageNumber = currentPageNumber
+            Me.NewPageNumber = newPageNumber
+        End Sub
+
+        Public ReadOnly Property CurrentPageNumber() As Integer
+        Public ReadOnly Property NewPageNumber() As Integer
+        ''' <summary>True keeps the viewer on its page.</summary>
+        Public Property Handled() As Boolean
+    End Class
+
+    Public Class SearchEventArgs
+        Inherits EventArgs
+
+        Public Sub New(ByVal textToSearch As String, ByVal pageNumberToBeginSearch As Integer)
+            Me.TextToSearch = textToSearch
+            Me.PageNumberToBeginSearch = pageNumberToBeginSearch
+        End Sub
+
+        Public ReadOnly Property TextToSearch() As String
+        Public ReadOnly Property PageNumberToBeginSearch() As Integer
+        ''' <summary>True skips the viewer's own search.</summary>
+        Public Property Handled() As Boolean
+    End Class
+
     ''' <summary>
-    ''' Renders, in place of the report pages, a div (id = ClientID) holding the ReportSource
-    ''' document's file name, selection formula and a table of its parameters and values.
+    ''' Renders, in place of the report pages, a toolbar (page number, first/previous/next page,
+    ''' search box) and a div (id = ClientID) holding the ReportSource document's file name,
+    ''' selection formula, sort and a table of its parameters and values. With no page layout,
+    ''' every page shows that summary; the page number starts at 1 on each request, as nothing
+    ''' here keeps it, and the search looks for the text in the summary.
     ''' </summary>
     Public Class CrystalReportViewer
         Inherits Global.System.Web.UI.WebControls.WebControl
+        Implements Global.System.Web.UI.IPostBackEventHandler
+
+        Private _pageNumber As Integer = 1
+        Private _searchResult As String = ""
 
         Public Property ReportSource() As Object
         Public Property ParameterFieldInfo() As Global.CrystalDecisions.Shared.ParameterFields = New Global.CrystalDecisions.Shared.ParameterFields
+
+        Public Event Navigate As NavigateEventHandler
+        Public Event Search As SearchEventHandler
+
+        Public Sub ShowNthPage(ByVal pageNumber As Integer)
+            _pageNumber = Math.Max(1, pageNumber)
+        End Sub
+
+        ''' <summary>"page:n" moves to page n, "search" looks for the posted search text.</summary>
+        Public Sub RaisePostBackEvent(ByVal eventArgument As String) Implements Global.System.Web.UI.IPostBackEventHandler.RaisePostBackEvent
+            If eventArgument = "search" Then
+                Dim lo_Search As New SearchEventArgs(Page.Request.Form(UniqueID & "$text") & "", _pageNumber)
+                RaiseEvent Search(Me, lo_Search)
+                If lo_Search.Handled OrElse lo_Search.TextToSearch = "" Then Exit Sub
+                Dim lo_Document = TryCast(ReportSource, Global.CrystalDecisions.CrystalReports.Engine.ReportDocument)
+                Dim lb_Found As Boolean = lo_Document IsNot Nothing AndAlso _
+                    New Global.CrystalDecisions.CrystalReports.Engine.ReportSummary(lo_Document).ToText().IndexOf(lo_Search.TextToSearch, StringComparison.CurrentCultureIgnoreCase) >= 0
+                _searchResult = If(lb_Found, "Found: ", "Not found: ") & lo_Search.TextToSearch
+            ElseIf eventArgument.StartsWith("page:") Then
+                Dim lo_Navigate As New NavigateEventArgs(_pageNumber, Math.Max(1, CInt(eventArgument.Substring(5))))
+                RaiseEvent Navigate(Me, lo_Navigate)
+                If Not lo_Navigate.Handled Then _pageNumber = lo_Navigate.NewPageNumber
+            End If
+        End Sub
+
+        Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+            MyBase.OnPreRender(e)
+            Page.ClientScript.GetPostBackEventReference(Me, "")
+        End Sub
 
         Protected Overrides Sub Render(ByVal writer As Global.System.Web.UI.HtmlTextWriter)
             Dim lo_Document = TryCast(ReportSource, Global.CrystalDecisions.CrystalReports.Engine.ReportDocument)
             If lo_Document Is Nothing Then
                 writer.Write("<div id=""" & Global.System.Web.HttpUtility.HtmlAttributeEncode(ClientID) & """></div>")
-            Else
-                writer.Write(New Global.CrystalDecisions.CrystalReports.Engine.ReportSummary(lo_Document).ToHtml(ClientID))
+                Exit Sub
             End If
+            writer.Write("<div>Page " & _pageNumber)
+            For Each lo_Link As KeyValuePair(Of String, Integer) In New Dictionary(Of String, Integer) From { _
+                    {"First page", 1}, {"Previous page", Math.Max(1, _pageNumber - 1)}, {"Next page", _pageNumber + 1}}
+                writer.Write(" <a href=""" & Page.ClientScript.GetPostBackClientHyperlink(Me, "page:" & lo_Link.Value, True) & """>" & lo_Link.Key & "</a>")
+            Next
+            writer.Write(" <input type=""text"" name=""" & UniqueID & "$text"" /> <a href=""" & Page.ClientScript.GetPostBackClientHyperlink(Me, "search", True) & """>Search</a> " & _
+                         Global.System.Web.HttpUtility.HtmlEncode(_searchResult) & "</div>")
+            writer.Write(New Global.CrystalDecisions.CrystalReports.Engine.ReportSummary(lo_Document).ToHtml(ClientID))
         End Sub
     End Class
 

@@ -98,6 +98,11 @@ Namespace Global.System.Data.OleDb
         Protected Overrides Function CreateDbCommand() As DbCommand
             Return New OleDbCommand("", Me)
         End Function
+
+        ' Npgsql's "Tables" collection has the table name in column 2, as OLE DB's has.
+        Public Overrides Function GetSchema(ByVal collectionName As String) As DataTable
+            Return _pg.GetSchema(collectionName)
+        End Function
     End Class
 
     Public NotInheritable Class OleDbCommand

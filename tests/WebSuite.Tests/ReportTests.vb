@@ -43,9 +43,30 @@ Public Class ReportTests
             web.Post("__EVENTTARGET", "cmbDate1", "cmbDate1", "Last Month", "ReportTree_ExpandStates", "|0|0_0|", "ReportTree_PopulatedStates", "|0_0|")
             Dim firstOfMonth As New Date(Date.Today.Year, Date.Today.Month, 1)
             Assert.Contains("value=""" & firstOfMonth.AddMonths(-1).ToString("M/d/yyyy", Globalization.CultureInfo.InvariantCulture) & """ name=""dateFrom1""", web.LastPage)
-            web.Click("lnkViewReport")
+            ' A ticked filter whose field is left at none adds nothing to the report's selection.
+            web.Submit("__EVENTTARGET", "lnkViewReport", "chk1", "on", "ReportTree_ExpandStates", "|0|0_0|", "ReportTree_PopulatedStates", "|0_0|")
             Assert.Contains("window.open('Report_View.aspx','Terms'", web.LastPage)
             Assert.Contains("<h3>Terms.rpt</h3>", ViewerText(web))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ViewerMovesThroughPagesSearchesAndKeepsItsPageOnPostback()
+        Using web As New WebSession()
+            web.LogIn("TUSER", "Pass1")
+            web.Get("/ManagementNavigator.aspx")
+            web.Click("lnkrptSFS")
+            Assert.Contains("<div>Page 1 ", ViewerText(web))
+            web.Post("__EVENTTARGET", "CrystalReportViewer1", "__EVENTARGUMENT", "page:3")
+            Assert.Contains("<div>Page 3 ", web.LastPage)
+            ' A postback of the page itself (a sort with no field chosen) shows the page last moved to.
+            web.Post("btnSortAsc.x", "1", "btnSortAsc.y", "1")
+            Assert.Contains("<div>Page 3 ", web.LastPage)
+            web.Post("__EVENTTARGET", "CrystalReportViewer1", "__EVENTARGUMENT", "search", "CrystalReportViewer1$text", "fee schedule")
+            Assert.Contains("Found: fee schedule", web.LastPage)
+            web.Post("__EVENTTARGET", "CrystalReportViewer1", "__EVENTARGUMENT", "search", "CrystalReportViewer1$text", "Invoice")
+            Assert.Contains("Not found: Invoice", web.LastPage)
+            Assert.Contains("<div>Page 3 ", web.LastPage)
         End Using
     End Sub
 
