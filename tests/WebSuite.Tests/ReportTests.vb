@@ -43,10 +43,12 @@ Public Class ReportTests
             web.Post("__EVENTTARGET", "cmbDate1", "cmbDate1", "Last Month", "ReportTree_ExpandStates", "|0|0_0|", "ReportTree_PopulatedStates", "|0_0|")
             Dim firstOfMonth As New Date(Date.Today.Year, Date.Today.Month, 1)
             Assert.Contains("value=""" & firstOfMonth.AddMonths(-1).ToString("M/d/yyyy", Globalization.CultureInfo.InvariantCulture) & """ name=""dateFrom1""", web.LastPage)
-            ' A ticked filter whose field is left at none adds nothing to the report's selection.
-            web.Submit("__EVENTTARGET", "lnkViewReport", "chk1", "on", "ReportTree_ExpandStates", "|0|0_0|", "ReportTree_PopulatedStates", "|0_0|")
+            ' A ticked filter whose field is left at none adds nothing to the typed query.
+            web.Submit("__EVENTTARGET", "lnkViewReport", "chk1", "on", "txtQuery", "{TermsTable.GraceDays} > 10", "ReportTree_ExpandStates", "|0|0_0|", "ReportTree_PopulatedStates", "|0_0|")
             Assert.Contains("window.open('Report_View.aspx','Terms'", web.LastPage)
-            Assert.Contains("<h3>Terms.rpt</h3>", ViewerText(web))
+            Dim viewer As String = ViewerText(web)
+            Assert.Contains("<h3>Terms.rpt</h3>", viewer)
+            Assert.Contains("Record selection formula: ({TermsTable.GraceDays} &gt; 10)", viewer)
         End Using
     End Sub
 
