@@ -53,26 +53,6 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub ViewerMovesThroughPagesSearchesAndKeepsItsPageOnPostback()
-        Using web As New WebSession()
-            web.LogIn("TUSER", "Pass1")
-            web.Get("/ManagementNavigator.aspx")
-            web.Click("lnkrptSFS")
-            Assert.Contains("<div>Page 1 ", ViewerText(web))
-            web.Post("__EVENTTARGET", "CrystalReportViewer1", "__EVENTARGUMENT", "page:3")
-            Assert.Contains("<div>Page 3 ", web.LastPage)
-            ' A postback of the page itself (a sort with no field chosen) shows the page last moved to.
-            web.Post("btnSortAsc.x", "1", "btnSortAsc.y", "1")
-            Assert.Contains("<div>Page 3 ", web.LastPage)
-            web.Post("__EVENTTARGET", "CrystalReportViewer1", "__EVENTARGUMENT", "search", "CrystalReportViewer1$text", "fee schedule")
-            Assert.Contains("Found: fee schedule", web.LastPage)
-            web.Post("__EVENTTARGET", "CrystalReportViewer1", "__EVENTARGUMENT", "search", "CrystalReportViewer1$text", "Invoice")
-            Assert.Contains("Not found: Invoice", web.LastPage)
-            Assert.Contains("<div>Page 3 ", web.LastPage)
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub EmailSendsTheReportAsAnAttachmentAndNeedsARecipient()
         Using web As New WebSession()
             web.LogIn("TUSER", "Pass1")
@@ -109,4 +89,40 @@ Public Class ReportTests
             Assert.Contains("window.close();", web.LastPage)
         End Using
     End Sub
+End Class
+
+''' <summary>
+''' The viewer's page is kept in a Shared field that every first showing of the viewer resets, so
+''' these run alone.
+''' </summary>
+<Collection("Shared viewer page")>
+Public Class ReportViewerPageTests
+
+    Public Sub New()
+        AddWebUser("TUSER", "Pass1")
+    End Sub
+
+    <Fact>
+    Public Sub ViewerMovesThroughPagesSearchesAndKeepsItsPageOnPostback()
+        Using web As New WebSession()
+            web.LogIn("TUSER", "Pass1")
+            web.Get("/ManagementNavigator.aspx")
+            web.Click("lnkrptSFS")
+            Assert.Contains("<div>Page 1 ", web.Get("/WebiReports/Report_View.aspx"))
+            web.Post("__EVENTTARGET", "CrystalReportViewer1", "__EVENTARGUMENT", "page:3")
+            Assert.Contains("<div>Page 3 ", web.LastPage)
+            ' A postback of the page itself (a sort with no field chosen) shows the page last moved to.
+            web.Post("btnSortAsc.x", "1", "btnSortAsc.y", "1")
+            Assert.Contains("<div>Page 3 ", web.LastPage)
+            web.Post("__EVENTTARGET", "CrystalReportViewer1", "__EVENTARGUMENT", "search", "CrystalReportViewer1$text", "fee schedule")
+            Assert.Contains("Found: fee schedule", web.LastPage)
+            web.Post("__EVENTTARGET", "CrystalReportViewer1", "__EVENTARGUMENT", "search", "CrystalReportViewer1$text", "Invoice")
+            Assert.Contains("Not found: Invoice", web.LastPage)
+            Assert.Contains("<div>Page 3 ", web.LastPage)
+        End Using
+    End Sub
+End Class
+
+<CollectionDefinition("Shared viewer page", DisableParallelization:=True)>
+Public Class SharedViewerPageCollection
 End Class
