@@ -1,9 +1,11 @@
 ' Stand-in for the Crystal Reports for .NET runtime (CrystalDecisions.*): the report renderer and
 ' its Report Application Server (RAS) client cannot be had here. These classes, compiled into the
-' application, keep only what the application's code calls. A ReportDocument remembers the file
-' it was given (Load never opens it), the record selection formula, the sort and the parameters
-' with their values; its database, formula fields and layout areas stay empty. The RAS client
-' document's controllers keep what is set on them, and their rowset cursor runs over no records.
+' application, keep only what the application's code calls. A report template here is plain
+' text: each table the report reads on a line of its own, each of its fields on an indented line
+' below it. A ReportDocument reads its tables and fields from the file it loads, and keeps the
+' record selection formula, the sort and the parameters with their values; its formula fields
+' and layout areas stay empty. The RAS client document sees the same tables (aliased by their
+' names); its controllers keep what is set on them, and their rowset cursor runs over no records.
 ' Export writes, and the web viewer renders, a plain summary of the report: its file name,
 ' selection formula, sort and parameters; the viewer raises Navigate and Search from a plain
 ' toolbar.
@@ -24,9 +26,18 @@ Namespace Global.CrystalDecisions.CrystalReports.Engine
         Private ReadOnly _dataDefinition As New DataDefinition
         Private ReadOnly _reportDefinition As New ReportDefinition
 
-        ''' <summary>Remembers the report path only. The file is not opened or read.</summary>
+        ''' <summary>Reads the report's tables and their fields from the template file.</summary>
         Public Sub Load(ByVal fileName As String)
             If String.IsNullOrEmpty(fileName) Then Throw New ArgumentException("A report file name is required.", "fileName")
+            _database.Tables.Clear()
+            For Each ls_Line As String In File.ReadAllLines(fileName)
+                If ls_Line.Trim() = "" Then Continue For
+                If Char.IsWhiteSpace(ls_Line(0)) Then
+                    _database.Tables(_database.Tables.Count - 1).Fields.Add(New DatabaseFieldDefinition With {.Name = ls_Line.Trim()})
+                Else
+                    _database.Tables.Add(New Table With {.Name = ls_Line.Trim()})
+                End If
+            Next
             _fileName = fileName
         End Sub
 
@@ -79,7 +90,7 @@ Namespace Global.CrystalDecisions.CrystalReports.Engine
             End Get
         End Property
 
-        ''' <summary>The report's tables: none, since no report file is read.</summary>
+        ''' <summary>The report's tables, as its template names them.</summary>
         Public ReadOnly Property Database() As Database
             Get
                 Return _database
@@ -105,6 +116,13 @@ Namespace Global.CrystalDecisions.CrystalReports.Engine
             Get
                 If _clientDocument Is Nothing Then
                     _clientDocument = New Global.CrystalDecisions.ReportAppServer.ClientDoc.ReportClientDocument
+                    For Each lo_Table As Table In _database.Tables
+                        Dim lo_RasTable As New Global.CrystalDecisions.ReportAppServer.DataDefModel.Table With {.Name = lo_Table.Name, .Alias = lo_Table.Name}
+                        For Each lo_Field As DatabaseFieldDefinition In lo_Table.Fields
+                            lo_RasTable.DataFields.Add(New Global.CrystalDecisions.ReportAppServer.DataDefModel.Field With {.Name = lo_Field.Name})
+                        Next
+                        _clientDocument.DatabaseController.Database.Tables.Add(lo_RasTable)
+                    Next
                 End If
                 Return _clientDocument
             End Get
@@ -492,7 +510,7 @@ Namespace Global.CrystalDecisions.ReportAppServer.Controllers
 
         Private ReadOnly _connections As New Global.CrystalDecisions.ReportAppServer.DataDefModel.ConnectionInfos
 
-        ''' <summary>The report's tables: none.</summary>
+        ''' <summary>The report's tables, filled from its document's.</summary>
         Public ReadOnly Property Database() As New Global.CrystalDecisions.ReportAppServer.DataDefModel.Database
 
         ''' <summary>The kept connections: none unless a replacement was stored.</summary>

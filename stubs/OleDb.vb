@@ -99,9 +99,26 @@ Namespace Global.System.Data.OleDb
             Return New OleDbCommand("", Me)
         End Function
 
-        ' Npgsql's "Tables" collection has the table name in column 2, as OLE DB's has.
+        ' OLE DB's "Tables" rowset against SQL Server: the database's tables and views, the name in
+        ' column 2 and TABLE or VIEW in column 3. PostgreSQL keeps unquoted names in lower case, so
+        ' each name is given back as the application's schema (App_Data\schema.sql) creates it.
         Public Overrides Function GetSchema(ByVal collectionName As String) As DataTable
-            Return _pg.GetSchema(collectionName)
+            If collectionName <> "Tables" Then Return _pg.GetSchema(collectionName)
+            Dim lo_Tables As New DataTable("Tables")
+            For Each ls_Column As String In New String() {"TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "TABLE_TYPE"}
+                lo_Tables.Columns.Add(ls_Column)
+            Next
+            Dim ls_Schema As String = IO.File.ReadAllText(IO.Path.Combine(Global.System.Web.HttpRuntime.AppDomainAppPath, "App_Data", "schema.sql"))
+            Using lo_Command As New NpgsqlCommand("SELECT table_catalog, table_schema, table_name, CASE table_type WHEN 'VIEW' THEN 'VIEW' ELSE 'TABLE' END " & _
+                                                  "FROM information_schema.tables WHERE table_schema = current_schema() ORDER BY table_name", _pg)
+                Using lo_Reader As NpgsqlDataReader = lo_Command.ExecuteReader()
+                    While lo_Reader.Read()
+                        Dim lo_Name As Match = Regex.Match(ls_Schema, "CREATE (?:TABLE|VIEW) (" & Regex.Escape(lo_Reader.GetString(2)) & ")\b", RegexOptions.IgnoreCase)
+                        lo_Tables.Rows.Add(lo_Reader.GetString(0), lo_Reader.GetString(1), If(lo_Name.Success, lo_Name.Groups(1).Value, lo_Reader.GetString(2)), lo_Reader.GetString(3))
+                    End While
+                End Using
+            End Using
+            Return lo_Tables
         End Function
     End Class
 

@@ -12,6 +12,21 @@ Public Class ReportTests
         Return web.Get("/WebiReports/Report_View.aspx")
     End Function
 
+    ''' <summary>
+    ''' Opens the report selector and picks a report as a user clicks it (expands its folder, then
+    ''' selects the file); gives the tree's state fields, which every later post of the page sends.
+    ''' </summary>
+    Private Shared Function SelectReport(ByVal web As WebSession, ByVal folder As String, ByVal file As String) As String()
+        web.Get("/WebiReports/MoreReports.aspx")
+        Dim lo_Folders = Text.RegularExpressions.Regex.Matches(web.LastPage, ">(\w+)</a>").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value).ToList()
+        Dim ls_Node As String = "0_" & (lo_Folders.IndexOf(folder) - lo_Folders.IndexOf("Reports") - 1)
+        Dim lo_Files = Text.RegularExpressions.Regex.Matches(web.Callback("ReportTree", ls_Node & "|" & folder & "|||"), ">([^<]+)</a>").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value).ToList()
+        Dim ls_Tree() As String = {"ReportTree_ExpandStates", "|0|" & ls_Node & "|", "ReportTree_PopulatedStates", "|" & ls_Node & "|"}
+        web.Submit(ls_Tree.Concat({"__EVENTTARGET", "ReportTree", "__EVENTARGUMENT", "sel|" & ls_Node & "_" & lo_Files.IndexOf(file)}).ToArray())
+        Assert.Equal("\" & folder & "\" & file, web.Text("lblReportName"))
+        Return ls_Tree
+    End Function
+
     <Fact>
     Public Sub NavigatorReportLinkOpensTheViewerOnThatReport()
         Using web As New WebSession()
@@ -32,23 +47,67 @@ Public Class ReportTests
     Public Sub SelectorBrowsesThePicksAndPreviewsAReport()
         Using web As New WebSession()
             web.LogIn("TUSER", "Pass1")
-            web.Get("/WebiReports/MoreReports.aspx")
-            Assert.Contains(">Lists</a>", web.LastPage)
-            ' Expanding the Lists folder lists its report files.
-            Dim nodes As String = web.Callback("ReportTree", "0_0|Lists|||")
-            Assert.Contains(">Terms.rpt</a>", nodes)
-            web.Post("__EVENTTARGET", "ReportTree", "__EVENTARGUMENT", "sel|0_0_0", "ReportTree_ExpandStates", "|0|0_0|", "ReportTree_PopulatedStates", "|0_0|")
-            Assert.Equal("\Lists\Terms.rpt", web.Text("lblReportName"))
+            ' Expanding the Lists folder lists its report files; selecting one names it.
+            Dim tree() As String = SelectReport(web, "Lists", "Terms.rpt")
             ' A named period fills the date range of the first date filter.
-            web.Post("__EVENTTARGET", "cmbDate1", "cmbDate1", "Last Month", "ReportTree_ExpandStates", "|0|0_0|", "ReportTree_PopulatedStates", "|0_0|")
+            web.Submit(tree.Concat({"__EVENTTARGET", "cmbDate1", "cmbDate1", "Last Month"}).ToArray())
             Dim firstOfMonth As New Date(Date.Today.Year, Date.Today.Month, 1)
             Assert.Contains("value=""" & firstOfMonth.AddMonths(-1).ToString("M/d/yyyy", Globalization.CultureInfo.InvariantCulture) & """ name=""dateFrom1""", web.LastPage)
             ' A ticked filter whose field is left at none adds nothing to the typed query.
-            web.Submit("__EVENTTARGET", "lnkViewReport", "chk1", "on", "txtQuery", "{TermsTable.GraceDays} > 10", "ReportTree_ExpandStates", "|0|0_0|", "ReportTree_PopulatedStates", "|0_0|")
+            web.Submit(tree.Concat({"__EVENTTARGET", "lnkViewReport", "chk1", "on", "txtQuery", "{TermsTable.GraceDays} > 10"}).ToArray())
             Assert.Contains("window.open('Report_View.aspx','Terms'", web.LastPage)
             Dim viewer As String = ViewerText(web)
             Assert.Contains("<h3>Terms.rpt</h3>", viewer)
             Assert.Contains("Record selection formula: ({TermsTable.GraceDays} &gt; 10)", viewer)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SelectorDateListFiltersTheReportByANamedPeriod()
+        Using web As New WebSession()
+            web.LogIn("TUSER", "Pass1")
+            Dim tree() As String = SelectReport(web, "Lists", "Vendor List.rpt")
+            Assert.Contains(">Employee Date Hired</option>", web.LastPage)
+            web.Submit(tree.Concat({"__EVENTTARGET", "cmbDate1", "cmbDate1", "This Month"}).ToArray())
+            web.Submit(tree.Concat({"__EVENTTARGET", "lnkViewReport", "cmbField1", "{Employee.EmpDateHired}"}).ToArray())
+            Dim lo_First As New Date(Date.Today.Year, Date.Today.Month, 1)
+            Dim lo_Last As Date = lo_First.AddMonths(1).AddDays(-1)
+            Assert.Contains("Record selection formula: ({Employee.EmpDateHired} &gt;= Date(" & lo_First.ToString("yyyy, M, d") & ") AND {Employee.EmpDateHired} &lt;= Date(" & lo_Last.ToString("yyyy, M, d") & "))", ViewerText(web))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SelectorRangeValueAndPickedItemsJoinTheTypedQuery()
+        Using web As New WebSession()
+            web.LogIn("TUSER", "Pass1")
+            Dim tree() As String = SelectReport(web, "TimeExpense", "Time and Expense Review.rpt")
+            web.Submit(tree.Concat({"__EVENTTARGET", "cmbField3", "cmbField3", "{TimeEntry.ProjectID}"}).ToArray())
+            web.Submit(tree.Concat({"__EVENTTARGET", "cmbField4", "cmbField4", "{TimeEntry.TEBill}"}).ToArray())
+            web.Submit(tree.Concat({"__EVENTTARGET", "cmbField5", "cmbField5", "{TimeEntry.EmployeeID}"}).ToArray())
+            ' The third filter picks its items from the grid: the button opens it, ticking a row and the button again closes it.
+            web.Submit(tree.Concat({"__EVENTTARGET", "OptDiscrete3", "Opt3", "OptDiscrete3"}).ToArray())
+            web.Submit(tree.Concat({"btnSelectItems3.x", "1", "btnSelectItems3.y", "1"}).ToArray())
+            Dim ls_Box As String = Text.RegularExpressions.Regex.Match(web.LastPage, "name=""(gridSI\$\w+\$chkSel)""[^>]*/></td><td>TUSER<").Groups(1).Value
+            web.Submit(tree.Concat({"btnSelectItems3.x", "1", "btnSelectItems3.y", "1", ls_Box, "on"}).ToArray())
+            Assert.Equal("1 Items Selected", Box(web.LastPage, "txtDiscrete3"))
+            web.Submit(tree.Concat({"__EVENTTARGET", "lnkViewReport", "TxtFrom1", "A", "TxtTo1", "M", "cmbFrom4", "-1", "cmbTo4", "-1", "AndOr4", "Opt4o", _
+                                    "txtQuery", "{TimeEntry.TEHours} > 1", "QuickSearch", "RadioQuickSearchOnly"}).ToArray())
+            Dim page As String = ViewerText(web)
+            Assert.Contains("Record selection formula: ({TimeEntry.ProjectID} &gt;= &#39;A&#39; AND {TimeEntry.ProjectID} &lt;= &#39;M&#39;)  OR ({TimeEntry.TEBill} &gt;= -1 AND {TimeEntry.TEBill} &lt;= -1)  AND ({TimeEntry.EmployeeID} IN {?PARAM5}) or ({TimeEntry.TEHours} &gt; 1)", page)
+            Assert.Contains("<tr><td>PARAM5</td><td>TUSER</td></tr>", page)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ViewerSortsByTheChosenField()
+        Using web As New WebSession()
+            web.LogIn("TUSER", "Pass1")
+            web.Get("/ManagementNavigator.aspx")
+            web.Click("lnkrptSFS")
+            Assert.Contains("<option value=""FeeScheduleDetail.ActivityID"">FeeScheduleDetail Activity ID</option>", ViewerText(web))
+            web.Post("cmbSort", "FeeScheduleDetail.ActivityID", "btnSortDesc.x", "1", "btnSortDesc.y", "1")
+            Assert.Equal("Sorted by FeeScheduleDetail Activity ID (descending)", web.Text("lblSortText"))
+            Assert.Contains("<p>Sorted by: ActivityID descending</p>", web.LastPage)
         End Using
     End Sub
 

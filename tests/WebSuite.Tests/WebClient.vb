@@ -56,12 +56,13 @@ Public Class WebSession
     End Function
 
     ''' <summary>
-    ''' A client callback of a control (as a TreeView expanding a node sends it): the answer's data,
-    ''' after the event validation it carries is put into the page, as the browser's script does.
+    ''' A client callback of a control (as a TreeView expanding a node sends it, with the form's
+    ''' fields): the answer's data, after the event validation it carries is put into the page, as
+    ''' the browser's script does.
     ''' </summary>
     Public Function Callback(ByVal target As String, ByVal argument As String, ByVal ParamArray fields() As String) As String
         Dim lo_Page As String = LastPage
-        Dim ls_Answer As String = Post(New String() {"__CALLBACKID", target, "__CALLBACKPARAM", argument}.Concat(fields).ToArray())
+        Dim ls_Answer As String = Submit(New String() {"__CALLBACKID", target, "__CALLBACKPARAM", argument}.Concat(fields).ToArray())
         Dim li_Bar As Integer = ls_Answer.IndexOf("|"c)
         Dim li_Length As Integer = CInt(ls_Answer.Substring(0, li_Bar))
         LastPage = Regex.Replace(lo_Page, "(id=""__EVENTVALIDATION"" value="")[^""]*", "${1}" & ls_Answer.Substring(li_Bar + 1, li_Length))
