@@ -34,7 +34,7 @@ Public Module mdlReports
             For Each ls_List As String In New String() {"cmbField1", "cmbField2", "cmbField3", "cmbField4", "cmbField5", "cmbField6"}
                 Dim lo_List As DropDownList = If(lo_Page Is Nothing, Nothing, TryCast(lo_Page.FindControl(ls_List), DropDownList))
                 Dim lo_Item As ListItem = If(lo_List Is Nothing, Nothing, lo_List.Items.FindByText(ls_Field))
-                If lo_Item IsNot Nothing Then ls_Field = lo_Item.Value : Exit For
+                If lo_Item IsNot Nothing Then ls_Field = lo_Item.Value.Trim : Exit For
             Next
         End If
         Dim ls_Parts() As String = ls_Field.Trim("{"c, "}"c).Split("."c)
