@@ -81,7 +81,7 @@ Public Class ReportTests
         Using web As New WebSession()
             web.LogIn("TUSER", "Pass1")
             Dim tree() As String = SelectReport(web, "TimeExpense", "Time and Expense Review.rpt")
-            web.Submit(tree.Concat({"__EVENTTARGET", "cmbField3", "cmbField3", "{TimeEntry.ProjectID}"}).ToArray())
+            web.Submit(tree.Concat({"__EVENTTARGET", "cmbField3", "cmbField3", "{TimeExpense.ProjectID} "}).ToArray())
             web.Submit(tree.Concat({"__EVENTTARGET", "cmbField4", "cmbField4", "{TimeEntry.TEBill}"}).ToArray())
             web.Submit(tree.Concat({"__EVENTTARGET", "cmbField5", "cmbField5", "{TimeEntry.EmployeeID}"}).ToArray())
             ' The third filter picks its items from the grid: the button opens it, ticking a row and the button again closes it.
@@ -93,7 +93,7 @@ Public Class ReportTests
             web.Submit(tree.Concat({"__EVENTTARGET", "lnkViewReport", "TxtFrom1", "A", "TxtTo1", "M", "cmbFrom4", "-1", "cmbTo4", "-1", "AndOr4", "Opt4o", _
                                     "txtQuery", "{TimeEntry.TEHours} > 1", "QuickSearch", "RadioQuickSearchOnly"}).ToArray())
             Dim page As String = ViewerText(web)
-            Assert.Contains("Record selection formula: ({TimeEntry.ProjectID} &gt;= &#39;A&#39; AND {TimeEntry.ProjectID} &lt;= &#39;M&#39;)  OR ({TimeEntry.TEBill} &gt;= -1 AND {TimeEntry.TEBill} &lt;= -1)  AND ({TimeEntry.EmployeeID} IN {?PARAM5}) or ({TimeEntry.TEHours} &gt; 1)", page)
+            Assert.Contains("Record selection formula: ({TimeExpense.ProjectID} &gt;= &#39;A&#39; AND {TimeExpense.ProjectID} &lt;= &#39;M&#39;)  OR ({TimeEntry.TEBill} &gt;= -1 AND {TimeEntry.TEBill} &lt;= -1)  AND ({TimeEntry.EmployeeID} IN {?PARAM5}) or ({TimeEntry.TEHours} &gt; 1)", page)
             Assert.Contains("<tr><td>PARAM5</td><td>TUSER</td></tr>", page)
         End Using
     End Sub
