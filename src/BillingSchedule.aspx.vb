@@ -353,7 +353,7 @@ Partial Class Billing_BillingSchedule
         ChkShwNotes.Checked = CType(gridBS.SelectedItem.FindControl("ChkShwNotOnInv"), CheckBox).Checked
 
     End Sub
-    Protected Sub cmdNew_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdNew.Click
+    Protected Sub cmdNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNew.Click, lnkNew.Click
         fp_NewEL()
         ff_Bindgrid()
     End Sub
@@ -689,7 +689,7 @@ Partial Class Billing_BillingSchedule
     Protected Sub cmdUpdate_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdUpdate.Click
         ff_UpdateRecords()
     End Sub
-    Protected Sub cmdRefresh_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdRefresh.Click
+    Protected Sub cmdRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRefresh.Click, lnkRefresh.Click
         '================= #015
         ff_Bindgrid()
         fp_NewEL()

@@ -527,7 +527,7 @@ Public Class SubmitForm
 
     End Sub
 
-    Private Sub imgbtnok_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles imgbtnOK.Click
+    Private Sub imgbtnok_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles imgbtnOK.Click, lnkOK.Click
         Dim conn As OleDbConnection = CType(Session("cnGlobal"), OleDbConnection)
         If Session("SIMPLEEL") = True Then
             cmdSubmit_ClickEL(conn)
@@ -571,7 +571,7 @@ Public Class SubmitForm
         End If
 
     End Sub
-    Private Sub lnkOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkOK.Click
+    Private Sub lnkOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim conn As OleDbConnection = CType(Session("cnGlobal"), OleDbConnection)
         If Session("SIMPLETE") = True Then
             cmdSubmit_ClickTC(conn)

@@ -349,10 +349,9 @@ Partial Public Class TimeEntryPage
         gridTE.CurrentPageIndex = 0
         gridTE.PageSize = CInt(ddRows.SelectedValue)
 
-        ' Reruns the last stored query unchanged and binds the raw table directly, without going
-        ' through fp_FillWeekView.
-        _timeEntryTable = GeneralProcedures.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("TCWV_sSQL"), 0, CShort(ddRows.SelectedValue), Session("MaximumRecords"), False)
-        GeneralProcedures.BindGrid(gridTE, _timeEntryTable)
+        ' Reruns the last stored query unchanged and fills the week view from it, as fp_Refresh does.
+        _timeEntryTable = GeneralProcedures.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("TCWV_sSQL"), 0, CShort(ddRows.SelectedValue), Session("MaximumRecords"), True)
+        fp_FillWeekView(_timeEntryTable, cmbViewBy.SelectedIndex, Session("DateFrom"))
     End Sub
 
     Private Sub fp_SaveDisplaySettings()

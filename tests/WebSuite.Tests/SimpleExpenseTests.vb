@@ -31,6 +31,8 @@ Public Class SimpleExpenseTests
             Assert.Contains("value=""10.0000""", web.LastPage)
             web.Post("__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits")
             Assert.Equal("/TimeExpense/SubmitForm.aspx", web.RedirectedTo.AbsolutePath)
+            web.Submit("__EVENTTARGET", "lnkOK", "__EVENTARGUMENT", "", "SubmitAction", "rbApprove")
+            Assert.Equal("/TimeExpense/SimpleEL.aspx", web.RedirectedTo.AbsolutePath)
         End Using
     End Sub
 End Class

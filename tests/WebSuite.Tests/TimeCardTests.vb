@@ -35,6 +35,8 @@ Public Class TimeCardTests
             Assert.Equal(120D, CDec(Db.Execute("SELECT TEBillRate FROM TimeEntry WHERE EmployeeID = @p0 AND ActivityID = 'TCDESIGN' AND TEDate = '2026-12-14'", User)))
             ' The week grid shows the entry; its day cell opens it for editing.
             Assert.Contains(">TCDESIGN<", web.LastPage)
+            web.Post("__EVENTTARGET", "ddRows", "__EVENTARGUMENT", "", "ddRows", "20")
+            Assert.Contains(">TCDESIGN<", web.LastPage)
             web.Post("__EVENTTARGET", "gridTE$ctl01$ctl01", "__EVENTARGUMENT", "")
             Entry(web, "lnkUpdate", "4", "Drawings v2")
             Assert.Contains("alert('Data Updated Successfully.')", web.LastPage)
