@@ -105,7 +105,7 @@ Partial Public Class TimeExpense_SimpleEL
         lo_ExpLog.ExpenseTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "Select * FROM Expense WHERE ExpID='" & Replace(pExpense, "'", "''") & "'", 0, 10, 10, False)
 
         ' Later code reads Rows(0) of ExpenseTable, which this check guarantees exists.
-        If lo_ExpLog.ExpenseTable.Rows.Count = 0 Then
+        If lo_ExpLog.ExpenseTable Is Nothing OrElse lo_ExpLog.ExpenseTable.Rows.Count = 0 Then
             rtnMessage = "The expense item does not exist in the system. Please enter the approporiate expense item value."
             Return False
         End If

@@ -461,6 +461,7 @@ Partial Public Class frmVendorBills
 
     End Function
     Protected Sub txtActivity_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtActivity.TextChanged
+        Me.chkdServiceOrExp.Checked = (fp_ExpenseOrService(Me.txtActivity.Text.Trim) = 1)
         ' Both project and activity must be filled before Xtra or rates are touched.
         If Not Me.txtProj.Text.Trim = "" And Not Me.txtActivity.Text.Trim = "" Then
             ' For a service, Xtra is enabled but its checked state is left as the user set it.

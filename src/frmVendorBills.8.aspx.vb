@@ -57,6 +57,7 @@ Partial Public Class frmVendorBills
         ' that kind was checked. The session keys stay cleared in that case.
         If arSelectedTEIDs.Length < 1 And arSelectedELIDs.Length < 1 Then
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('None of the time or expense records have been selected.'); </script>")
+            Session("CurrentVbID") = ""
         Else
             Session.Add("SubmitTEIDs", arSelectedTEIDs)
             Session.Add("SubmitELIDs", arSelectedELIDs)

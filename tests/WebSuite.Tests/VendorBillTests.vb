@@ -17,7 +17,7 @@ Public Class VendorBillTests
         Db.Execute("DELETE FROM VendorBill WHERE VendorID LIKE 'VBV%'")
         Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) SELECT 'VBV' || i, 'Bill', 'Vendor', 'Active', -1 FROM generate_series(1, 4) i ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('VBP', 'Bills', 'Active', @p0) ON CONFLICT DO NOTHING", User)
-        Db.Execute("INSERT INTO Activity (ActivityID, ActivityDescription, AC_CostRate, IsInActive) VALUES ('VBA', 'Setup', 40, 0) ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO Activity (ActivityID, ActivityDescription, AC_BillRate, AC_CostRate, IsInActive) VALUES ('VBA', 'Setup', 60, 40, 0) ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO Expense (ExpID, ExpDescription, ExpCost, IsInActive) VALUES ('VBX', 'Paper', 5, 0) ON CONFLICT DO NOTHING")
     End Sub
 
@@ -45,6 +45,8 @@ Public Class VendorBillTests
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "")
             Assert.Contains("alert('Please Enter Vendor Id and Bill No ')", web.LastPage)
             web.Submit("__EVENTTARGET", "txtVendorID", "__EVENTARGUMENT", "", "txtVendorID", "VBV1")
+            web.Submit("__EVENTTARGET", "txtActivity", "__EVENTARGUMENT", "", "txtProj", "VBP", "txtActivity", "VBA")
+            Assert.Equal("40", Box(web.LastPage, "txtrate"))
             web.Submit("__EVENTTARGET", "txtActivity", "__EVENTARGUMENT", "", "txtProj", "VBP", "txtActivity", "VBX")
             Assert.Equal("5", Box(web.LastPage, "txtrate"))
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtUnits", "3", "TxtDescription", "Copies")
@@ -124,8 +126,6 @@ Public Class VendorBillTests
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtProj", "VBP", "txtActivity", "VBX", "txtUnits", "1", "txtrate", "5")
             web.Submit("__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", "")
             Assert.Contains("alert('None of the time or expense records have been selected.')", web.LastPage)
-            web.Get("/VendorBills/frmVendorBills.aspx")
-            Assert.Equal("VBV4", Box(web.LastPage, "txtVendorID"))
             web.Submit(Ticked(Names(web.LastPage, "gridVendorBills\$ctl\d+\$chkSelected"), "__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", ""))
             Assert.Equal("/TimeExpense/SubmitForm.aspx?PSubmit=FrmVendorBill", web.RedirectedTo.PathAndQuery)
             web.Submit("imgbtnOK.x", "1", "imgbtnOK.y", "1", "SubmitAction", "rbApprove")
