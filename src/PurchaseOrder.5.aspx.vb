@@ -367,6 +367,13 @@ Partial Public Class PurchaseOrder_PurchaseOrder
 
 #Region "PODeatils"
     Protected Sub txtItemIDajxForPoDet_TextChanged(sender As Object, e As EventArgs) Handles txtItemIDajxForPoDet.TextChanged
+        ' A typed item is a service when it is an activity and not an expense (an ID in both is an
+        ' expense), the rule by which the vendor bill tells them apart.
+        Using lcmd As New OleDbCommand("SELECT COUNT(*) FROM Activity WHERE ActivityID = ? AND NOT EXISTS (SELECT ExpID FROM Expense WHERE ExpID = ?)", CType(Session("cnGlobal"), OleDbConnection))
+            lcmd.Parameters.AddWithValue("?", txtItemIDajxForPoDet.Text.Trim)
+            lcmd.Parameters.AddWithValue("?", txtItemIDajxForPoDet.Text.Trim)
+            chkdServiceOrExp.Checked = (CInt(lcmd.ExecuteScalar()) > 0)
+        End Using
         ' Rates are looked up only when both project and item are filled in.
         If Not txtProjectIDajxForPoDet.Text.Trim = "" And Not txtItemIDajxForPoDet.Text.Trim = "" Then
             fp_HandleSFS_EFSRates()

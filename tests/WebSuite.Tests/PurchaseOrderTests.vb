@@ -18,7 +18,7 @@ Public Class PurchaseOrderTests
         Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) VALUES ('ZPOV', 'Order', 'Vendor', 'Active', -1) ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO Client (ClientID, ClientCompany, ClientStreet, ClientCity, Status) VALUES ('POC', 'Acme', '1 Main St', 'Springfield', 'Active') ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID, ClientID) VALUES ('POP', 'Orders', 'Active', @p0, 'POC') ON CONFLICT DO NOTHING", User)
-        Db.Execute("INSERT INTO Activity (ActivityID, ActivityDescription, AC_CostRate, IsInActive) VALUES ('POA', 'Setup', 40, 0) ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO Activity (ActivityID, ActivityDescription, AC_BillRate, AC_CostRate, IsInActive) VALUES ('POA', 'Setup', 60, 40, 0) ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO Expense (ExpID, ExpDescription, ExpCost, IsInActive) VALUES ('POX', 'Paper', 5, 0) ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO TermsTable (TermID, Name, GraceDays) SELECT gen_random_uuid(), 'PO Net 15', 15 WHERE NOT EXISTS (SELECT 1 FROM TermsTable WHERE Name = 'PO Net 15')")
     End Sub
@@ -45,6 +45,8 @@ Public Class PurchaseOrderTests
             web.Submit("__EVENTTARGET", "TxtAjxVendor", "__EVENTARGUMENT", "", "TxtAjxVendor", "ZPOV")
             web.Submit("__EVENTTARGET", "txtShipToAjx", "__EVENTARGUMENT", "", "txtShipToAjx", "POC")
             Assert.Equal("1 Main St Springfield", Box(web.LastPage, "txtShipAddress").Trim())
+            web.Submit("__EVENTTARGET", "txtItemIDajxForPoDet", "__EVENTARGUMENT", "", "txtProjectIDajxForPoDet", "POP", "txtItemIDajxForPoDet", "POA")
+            Assert.Equal("40", Box(web.LastPage, "txtrate"))
             web.Submit("__EVENTTARGET", "txtItemIDajxForPoDet", "__EVENTARGUMENT", "", "txtProjectIDajxForPoDet", "POP", "txtItemIDajxForPoDet", "POX")
             Assert.Equal("5", Box(web.LastPage, "txtrate"))
             Dim term As String = Regex.Match(web.LastPage, "<option value=""([0-9a-f-]{36})"">PO Net 15<").Groups(1).Value
