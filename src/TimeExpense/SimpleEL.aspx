@@ -48,7 +48,7 @@
 <asp:Panel ID="pnlMemo" runat="server"></asp:Panel>
 <asp:HiddenField ID="txtDecPlaces" runat="server" />
 <asp:HiddenField ID="txtHiddenIsDirty" runat="server" />
-<asp:HiddenField ID="txtShowAmount" runat="server" />
+<asp:HiddenField ID="txtShowAmount" runat="server" Value="0" />
 <asp:HiddenField ID="HiddenF1" runat="server" />
 <asp:Label ID="lblEmpProj" runat="server" />
 <asp:Image ID="_employeeLookupImage" runat="server" />

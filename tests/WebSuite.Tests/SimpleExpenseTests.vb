@@ -30,6 +30,9 @@ Public Class SimpleExpenseTests
             Assert.Equal(5D, CDec(Db.Execute("SELECT ELChgAmt FROM ExpenseLog WHERE EmployeeID = @p0 AND ELDate = @p1", User, sunday.AddDays(1))))
             web.Post("__EVENTTARGET", "lnkNext", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits")
             Assert.DoesNotContain("value=""10.0000""", web.LastPage)
+            ' Reopened, the page remembers the employee and the week.
+            Assert.Equal(User, Box(web.Get("/TimeExpense/SimpleEL.aspx"), "txtEmpProj"))
+            Assert.DoesNotContain("value=""10.0000""", web.LastPage)
             web.Post("__EVENTTARGET", "lnkPrevious", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits")
             Assert.Contains("value=""10.0000""", web.LastPage)
             web.Post("__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits")
