@@ -88,11 +88,7 @@ Partial Class ManualInvoice
 
     Shared fs_CurrTaxAmt As String               'Current Tax Amount
     Shared fs_CurrTotal As String                'Current Total Amount
-    ''' <summary>
-    ''' Unlike its neighbours this counter is an instance field. It starts at zero on every request,
-    ''' because ASP.NET builds a new page object each time.
-    ''' </summary>
-    Private fi_CurrBSProcessed As Integer           'Last BS processed
+    Shared fi_CurrBSProcessed As Integer           'Last BS processed
 
     Shared fs_CurrCliConID As String             'Current Client's Contract No
     Shared fb_IsInvByEstimate As Boolean

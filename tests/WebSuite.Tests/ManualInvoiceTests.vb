@@ -96,6 +96,7 @@ Public Class ManualInvoiceTests
             Assert.Contains("<td>Services</td><td>700</td>", web.LastPage)
             web.Submit("__EVENTTARGET", "lnkProcess", "__EVENTARGUMENT", "", "txtInv", "MIPREV1")
             web.Submit("btnYes", "Yes")
+            Assert.Equal("P", Db.Execute("SELECT BSDStatus FROM BillingScheduleDetail WHERE ProjectID = 'MIP1'"))
             Start(web)
             web.Submit("__EVENTTARGET", "ddPrevInvoice", "__EVENTARGUMENT", "", "ddPrevInvoice", "MIPREV1")
             Assert.Matches(">Services</td><td[^>]*>700\.0000<", web.LastPage)
