@@ -107,13 +107,12 @@ Partial Public Class ManualInvoice
             'if url referrer is not null try to populate the page 
             If (Request.UrlReferrer Is Nothing) = False Then
                 'Code to populate page properly while press back button of the browser
-                Dim str_ApplcationPath As String = Mid(Server.MapPath(".."), Server.MapPath("..").LastIndexOf("\") + 2)
+                Dim str_ApplcationPath As String = Request.ApplicationPath.TrimEnd("/"c)
                 ' Coming back from TEDetails or ExpDetails keeps the session's line table instead
-                ' of starting over. For example, if Server.MapPath("..") is C:\inetpub\App, Mid
-                ' from one past the last backslash gives "App", so the referrer must be
-                ' /App/Billing/TEDetails.aspx.
-                If Request.UrlReferrer.AbsolutePath.Trim.ToUpper = ("/" & str_ApplcationPath & "/Billing/TEDetails.aspx").Trim.ToUpper _
-                  Or Request.UrlReferrer.AbsolutePath.Trim.ToUpper = ("/" & str_ApplcationPath & "/Billing/ExpDetails.aspx").Trim.ToUpper Then
+                ' of starting over. For example, in a virtual directory /App the referrer must be
+                ' /App/Billing/TEDetails.aspx, at the site root /Billing/TEDetails.aspx.
+                If Request.UrlReferrer.AbsolutePath.Trim.ToUpper = (str_ApplcationPath & "/Billing/TEDetails.aspx").Trim.ToUpper _
+                  Or Request.UrlReferrer.AbsolutePath.Trim.ToUpper = (str_ApplcationPath & "/Billing/ExpDetails.aspx").Trim.ToUpper Then
                     fp_getLastSettings()
                     grdManualInv.DataSource = Session("MInvmyTable")
                     grdManualInv.DataBind()

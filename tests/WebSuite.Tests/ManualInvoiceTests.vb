@@ -148,7 +148,7 @@ Public Class ManualInvoiceTests
             Assert.Contains(">Plans<", web.LastPage)
             web.Submit("__EVENTTARGET", "LinkReturn", "__EVENTARGUMENT", "")
             Assert.Equal("/Billing/ManualInvoice.aspx", web.RedirectedTo.AbsolutePath)
-            web.Submit("__EVENTTARGET", "txtProjectID", "__EVENTARGUMENT", "", "txtProjectID", "MIP1")
+            Assert.Equal("MIP1", Box(web.LastPage, "txtProjectID"))
             web.Submit("__EVENTTARGET", "lnkExpDetails", "__EVENTARGUMENT", "")
             Assert.Equal("/Billing/ExpDetails.aspx", web.RedirectedTo.AbsolutePath)
             Assert.Contains(">Trip<", web.LastPage)

@@ -92,7 +92,10 @@ Public Class WebSession
 
     Private Function Send(ByVal request As HttpRequestMessage) As String
         RedirectedTo = Nothing
+        ' A form sends the page it came from as its referrer, and keeps it through the redirects.
+        Dim lo_Referrer As Uri = If(request.Method = HttpMethod.Post, LastUrl, Nothing)
         Do
+            request.Headers.Referrer = lo_Referrer
             Dim lo_Response As HttpResponseMessage = _client.SendAsync(request).Result
             LastStatus = lo_Response.StatusCode
             If lo_Response.Headers.Location IsNot Nothing Then
