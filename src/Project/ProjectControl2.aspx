@@ -25,7 +25,7 @@
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:ImageButton ID="btnClose" runat="server" ImageUrl="../images/Buttons/close.gif" AlternateText="Close" /><asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
 </asp:Panel>
-<asp:DataGrid ID="gridEmpControlData" runat="server" AutoGenerateColumns="false">
+<asp:DataGrid ID="gridEmpControlData" runat="server" AutoGenerateColumns="false" AllowSorting="true">
     <Columns>
         <asp:ButtonColumn CommandName="Select" Text="Select" />
         <asp:BoundColumn DataField="LineID" Visible="false" />

@@ -26,6 +26,11 @@ Public Class ProjectControlTests
         Return Regex.Matches(page, "__doPostBack\(&#39;(gridEmpControlData\$ctl\d+\$ctl00)&#39;,&#39;&#39;\)"">Select")(index).Groups(1).Value
     End Function
 
+    ''' <summary>Clicks the grid's column header of this text.</summary>
+    Private Shared Sub SortBy(ByVal web As WebSession, ByVal header As String)
+        web.Submit("__EVENTTARGET", Regex.Match(web.LastPage, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">" & header & "<").Groups(1).Value, "__EVENTARGUMENT", "")
+    End Sub
+
     <Fact>
     Public Sub AssignUpdateAndDeleteControlHoursAndUnits()
         Using web As New WebSession()
@@ -40,6 +45,9 @@ Public Class ProjectControlTests
             Assert.Equal(12D, CDec(Db.Execute("SELECT ControlUnits FROM EmployeeProjectControl WHERE ProjectID = 'PCP' AND ExpID = 'PCX'")))
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmployee", User, "txtExpense", "PCX", "txtControlUnits", "5")
             Assert.Contains("already controlled", web.LastPage)
+            SortBy(web, "Units")
+            Assert.Matches("(?s)<td>PCX</td>.*<td>PCA1</td>", web.LastPage)
+            SortBy(web, "ID")
             web.Submit("__EVENTTARGET", SelectLink(web.LastPage, 0), "__EVENTARGUMENT", "")
             Assert.Equal("PCA1", Box(web.LastPage, "txtActivity"))
             web.Submit("__EVENTTARGET", "lnkUpdate", "__EVENTARGUMENT", "", "txtControlHours", "35")
