@@ -76,6 +76,22 @@ Partial Public Class Report_View
         LastPageNumber = e.PageNumberToBeginSearch
     End Sub
 
+    Private Sub lnkfirst_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkfirst.Click
+        CrystalReportViewer1.ShowFirstPage()
+    End Sub
+
+    Private Sub lnkprev_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkprev.Click
+        CrystalReportViewer1.ShowPreviousPage()
+    End Sub
+
+    Private Sub lnknext_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnknext.Click
+        CrystalReportViewer1.ShowNextPage()
+    End Sub
+
+    Private Sub lnklnklast_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnklnklast.Click
+        CrystalReportViewer1.ShowLastPage()
+    End Sub
+
     Private Sub btnSortAsc_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnSortAsc.Click
         fp_SortReport(CrystalDecisions.Shared.SortDirection.AscendingOrder, "ascending")
     End Sub

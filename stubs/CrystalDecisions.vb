@@ -413,6 +413,32 @@ Namespace Global.CrystalDecisions.Web
             _pageNumber = Math.Max(1, pageNumber)
         End Sub
 
+        ''' <summary>With no page layout, the last page is counted as page 10.</summary>
+        Private Const LastPage As Integer = 10
+
+        Public Sub ShowFirstPage()
+            MoveToPage(1)
+        End Sub
+
+        Public Sub ShowPreviousPage()
+            MoveToPage(_pageNumber - 1)
+        End Sub
+
+        Public Sub ShowNextPage()
+            MoveToPage(_pageNumber + 1)
+        End Sub
+
+        Public Sub ShowLastPage()
+            MoveToPage(LastPage)
+        End Sub
+
+        ''' <summary>A page move as the toolbar makes it: Navigate is raised, and the page changes unless it was handled.</summary>
+        Private Sub MoveToPage(ByVal pageNumber As Integer)
+            Dim lo_Navigate As New NavigateEventArgs(_pageNumber, Math.Max(1, pageNumber))
+            RaiseEvent Navigate(Me, lo_Navigate)
+            If Not lo_Navigate.Handled Then _pageNumber = lo_Navigate.NewPageNumber
+        End Sub
+
         ''' <summary>"page:n" moves to page n, "search" looks for the posted search text.</summary>
         Public Sub RaisePostBackEvent(ByVal eventArgument As String) Implements Global.System.Web.UI.IPostBackEventHandler.RaisePostBackEvent
             If eventArgument = "search" Then

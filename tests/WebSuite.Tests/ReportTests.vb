@@ -178,6 +178,11 @@ Public Class ReportViewerPageTests
             web.Post("__EVENTTARGET", "CrystalReportViewer1", "__EVENTARGUMENT", "search", "CrystalReportViewer1$text", "Invoice")
             Assert.Contains("Not found: Invoice", web.LastPage)
             Assert.Contains("<div>Page 3 ", web.LastPage)
+            ' The page's own links move the viewer too.
+            Assert.Contains("<div>Page 4 ", web.Click("lnknext"))
+            Assert.Contains("<div>Page 3 ", web.Click("lnkprev"))
+            Assert.Contains("<div>Page 10 ", web.Click("lnklnklast"))
+            Assert.Contains("<div>Page 1 ", web.Click("lnkfirst"))
         End Using
     End Sub
 End Class
