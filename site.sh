@@ -41,8 +41,9 @@ start_db() {  # $1: run folder, $2: "fresh" to start from an empty database
         runuser -u postgres -- "$PGBIN/initdb" -D "$data" -U "$DBUSER" --auth=trust >/dev/null
         new=yes
     fi
+    # Each login keeps a connection for its session: as many as SQL Server takes (32767).
     runuser -u postgres -- "$PGBIN/pg_ctl" -D "$data" -l "$run/postgres.log" -w \
-        -o "-p $PGPORT -k $run -c listen_addresses=localhost" start >/dev/null
+        -o "-p $PGPORT -k $run -c listen_addresses=localhost -c max_connections=32767" start >/dev/null
     if [ $new = yes ]; then
         psql -h localhost -p "$PGPORT" -U "$DBUSER" -d postgres -qc "CREATE DATABASE $DB"
         psql -h localhost -p "$PGPORT" -U "$DBUSER" -d "$DB" -q -v ON_ERROR_STOP=1 \

@@ -44,6 +44,9 @@ Namespace Global.System.Data.OleDb
                 If lo_In.TryGetValue("Initial Catalog", lo_Value) Then lo_Out.Database = CStr(lo_Value)
                 If lo_In.TryGetValue("User ID", lo_Value) Then lo_Out.Username = CStr(lo_Value)
                 If lo_In.TryGetValue("Password", lo_Value) Then lo_Out.Password = CStr(lo_Value)
+                ' Npgsql's pool stops at 100 (at most 1024) open connections; OLE DB sets no such
+                ' limit, so connections are not pooled here and the server's limit holds.
+                lo_Out.Pooling = False
                 _pg = New NpgsqlConnection(lo_Out.ConnectionString)
             End Set
         End Property

@@ -24,6 +24,12 @@ Public Class FoundationTests
     End Sub
 
     <Fact>
+    Public Sub Database_AcceptsAsManyConnectionsAsSqlServer()
+        ' Each login keeps a connection for its session; SQL Server takes up to 32767.
+        Assert.Equal("32767", Execute("SHOW max_connections"))
+    End Sub
+
+    <Fact>
     Public Sub Logout_EndsTheSessionAndShowsTheLoginPage()
         Using web As New WebSession()
             web.LogIn("TUSER", "Pass1")
