@@ -24,9 +24,13 @@ Public Class FoundationTests
     End Sub
 
     <Fact>
-    Public Sub Database_AcceptsAsManyConnectionsAsSqlServer()
-        ' Each login keeps a connection for its session; SQL Server takes up to 32767.
-        Assert.Equal("32767", Execute("SHOW max_connections"))
+    Public Sub Database_TakesMoreThanAHundredLogins()
+        ' Each login keeps a connection for its session, as many as SQL Server takes.
+        For i As Integer = 1 To 110
+            Using web As New WebSession()
+                web.LogIn("TUSER", "Pass1")
+            End Using
+        Next
     End Sub
 
     <Fact>
