@@ -15,10 +15,10 @@
 <asp:Label ID="Label8" runat="server" Text="Grace Days" />
 <asp:TextBox ID="txtTermName" runat="server" />
 <asp:TextBox ID="txtGraceDays" runat="server" />
-<asp:RequiredFieldValidator ID="RequiredFieldValidator1" runat="server" ControlToValidate="txtTermName" ErrorMessage="Term is required" />
-<asp:RequiredFieldValidator ID="RequiredFieldValidator2" runat="server" ControlToValidate="txtGraceDays" ErrorMessage="Grace days are required" />
-<asp:RegularExpressionValidator ID="RegularExpressionValidator1" runat="server" ControlToValidate="txtTermName" ValidationExpression="[\w .-]{1,50}" ErrorMessage="Letters and numbers only" />
-<asp:RegularExpressionValidator ID="RegularExpressionValidator2" runat="server" ControlToValidate="txtGraceDays" ValidationExpression="\d{1,3}" ErrorMessage="Whole days only" />
+<asp:RequiredFieldValidator ID="RequiredFieldValidator1" runat="server" ValidationGroup="Term" ControlToValidate="txtTermName" ErrorMessage="Term is required" />
+<asp:RequiredFieldValidator ID="RequiredFieldValidator2" runat="server" ValidationGroup="Term" ControlToValidate="txtGraceDays" ErrorMessage="Grace days are required" />
+<asp:RegularExpressionValidator ID="RegularExpressionValidator1" runat="server" ValidationGroup="Term" ControlToValidate="txtTermName" ValidationExpression="[\w .-]{1,50}" ErrorMessage="Letters and numbers only" />
+<asp:RegularExpressionValidator ID="RegularExpressionValidator2" runat="server" ValidationGroup="Term" ControlToValidate="txtGraceDays" ValidationExpression="\d{1,3}" ErrorMessage="Whole days only" />
 <asp:Panel ID="pnlCtrls" runat="server"></asp:Panel>
 <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
 <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
@@ -31,10 +31,10 @@
 <asp:ImageButton ID="cmdDelete" runat="server" AlternateText="cmdDelete" />
 <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
 <asp:ImageButton ID="cmdNew" runat="server" AlternateText="cmdNew" />
-<asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-<asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />
-<asp:ImageButton ID="cmdUpdate" runat="server" AlternateText="cmdUpdate" />
-<asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
+<asp:LinkButton ID="lnkSave" runat="server" ValidationGroup="Term" Text="Save" />
+<asp:ImageButton ID="cmdSave" runat="server" ValidationGroup="Term" AlternateText="cmdSave" />
+<asp:ImageButton ID="cmdUpdate" runat="server" ValidationGroup="Term" AlternateText="cmdUpdate" />
+<asp:LinkButton ID="lnkUpdate" runat="server" ValidationGroup="Term" Text="Update" />
 <asp:Label ID="lblExample" runat="server" Text="For example: Net 30" />
 <asp:Button ID="cmdFind" runat="server" Text="Find" />
 <asp:TextBox ID="txtFind" runat="server" />

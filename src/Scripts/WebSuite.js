@@ -44,8 +44,11 @@ function CheckAfterSend(win) {
     win.close();
 }
 
-// A navigator opens its explorer page on a tab: the explorer loads the tab's page itself.
+// A navigator opens its explorer page on a tab: the explorer loads the tab's page itself. Called
+// from a button's or link's click, it cancels the control's own postback, which would replace
+// this navigation.
 function OpenTabbedPage(url, tab, panel) {
+    if (window.event && window.event.type == 'click') window.event.preventDefault();
     window.location.href = gs_Root + url + '?tabname=' + encodeURIComponent(panel);
 }
 
@@ -96,13 +99,61 @@ function PrintTEReport(view, source) {
     return false;
 }
 function PrintELReport(source) {
-    window.open('wbfrmPrintEL.aspx?Source=' + encodeURIComponent(source), 'PrintEL', 'status=1,resizable=1,scrollbars=1,width=900,height=700');
+    var query = '?Source=' + encodeURIComponent(source);
+    // The printout's own "Show Memos" shows it again with the memos.
+    if (/wbfrmPrintEL\.aspx$/i.test(window.location.pathname)) window.location.href = 'wbfrmPrintEL2.aspx' + query;
+    else window.open('wbfrmPrintEL.aspx' + query, 'PrintEL', 'status=1,resizable=1,scrollbars=1,width=900,height=700');
     return false;
 }
 
 // Time card: choosing the employee, project or vendor posts the box back.
 function cmbEmpProj_onchange() {
     __doPostBack('txtEmpProj', '');
+}
+
+// Time card and expense log: Find opens the search page.
+function FindScreen() {
+    OpenCustomizedPage(gs_Root + 'Wbfrm_Find.aspx', 'FindScreen', 'status=1,top=20,left=70,toolbar=0,width=589,height=500,scrollbars=1,resizable=1');
+}
+
+// Date links: set a day, month and year list to today, or one day on or back. The server reads
+// the lists with the next postback.
+function ChangeDate2(day, month, year, action) {
+    var d = document.getElementById(day), m = document.getElementById(month), y = document.getElementById(year);
+    var date = action == 'today' ? new Date() : new Date(y.value, m.value - 1, d.value);
+    if (action == 'next') date.setDate(date.getDate() + 1);
+    if (action == 'previous') date.setDate(date.getDate() - 1);
+    d.value = date.getDate();
+    m.value = date.getMonth() + 1;
+    y.value = date.getFullYear();
+}
+
+// Typing an ID hides the match list of the autocomplete when the box is left.
+function hideListbox(list) {
+    var box = document.getElementById(list);
+    if (box) box.style.display = 'none';
+}
+var hideListboxGen = hideListbox;
+
+// Expense log: a paid expense is reimbursable (the server stores it so), and an expense that is
+// not reimbursable is not paid (Paid is unticked by a click, which posts it back).
+function isPaid() {
+    if (document.getElementById('chkPaid').checked) document.getElementById('chkReimb').checked = true;
+}
+function isReimb() {
+    var paid = document.getElementById('chkPaid');
+    if (!document.getElementById('chkReimb').checked && paid.checked) paid.click();
+}
+
+// Bill review: a changed discount or retainer lowers the net bill by the change, a changed tax
+// raises it; the server saves the net bill as posted.
+function BillEdited(id) {
+    var box = document.getElementById(id), sign = { txtDiscount: -1, txtRetainer: -1, txtMST: 1, txtMET: 1 }[id];
+    var before = parseFloat(box.getAttribute('data-before') || box.defaultValue) || 0;
+    box.setAttribute('data-before', box.value);
+    if (!sign) return;
+    var net = document.getElementById('txtNetBill');
+    net.value = Math.round(((parseFloat(net.value) || 0) + sign * ((parseFloat(box.value) || 0) - before)) * 100) / 100;
 }
 
 // Submit page: the person list applies only to "submit to".

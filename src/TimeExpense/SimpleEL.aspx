@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="WebSuite.TimeExpense_SimpleEL" %>
+<%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" Inherits="WebSuite.TimeExpense_SimpleEL" %>
 <!DOCTYPE html>
 <html>
 <head><title>Simple Expense Log</title><script type="text/javascript" src="../Scripts/WebSuite.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="WebSuite.TimeExpense_SimpleTE" %>
+<%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" Inherits="WebSuite.TimeExpense_SimpleTE" %>
 <!DOCTYPE html>
 <html>
 <head><title>Simple Time Card</title><script type="text/javascript" src="../Scripts/WebSuite.js"></script></head>

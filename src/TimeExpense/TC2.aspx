@@ -97,7 +97,7 @@
 <asp:DropDownList ID="ddDay" runat="server"><asp:ListItem Text="1" /><asp:ListItem Text="2" /><asp:ListItem Text="3" /><asp:ListItem Text="4" /><asp:ListItem Text="5" /><asp:ListItem Text="6" /><asp:ListItem Text="7" /><asp:ListItem Text="8" /><asp:ListItem Text="9" /><asp:ListItem Text="10" /><asp:ListItem Text="11" /><asp:ListItem Text="12" /><asp:ListItem Text="13" /><asp:ListItem Text="14" /><asp:ListItem Text="15" /><asp:ListItem Text="16" /><asp:ListItem Text="17" /><asp:ListItem Text="18" /><asp:ListItem Text="19" /><asp:ListItem Text="20" /><asp:ListItem Text="21" /><asp:ListItem Text="22" /><asp:ListItem Text="23" /><asp:ListItem Text="24" /><asp:ListItem Text="25" /><asp:ListItem Text="26" /><asp:ListItem Text="27" /><asp:ListItem Text="28" /><asp:ListItem Text="29" /><asp:ListItem Text="30" /><asp:ListItem Text="31" /></asp:DropDownList>
 <asp:DropDownList ID="ddYear" runat="server"><asp:ListItem Text="2000" /><asp:ListItem Text="2001" /><asp:ListItem Text="2002" /><asp:ListItem Text="2003" /><asp:ListItem Text="2004" /><asp:ListItem Text="2005" /><asp:ListItem Text="2006" /><asp:ListItem Text="2007" /><asp:ListItem Text="2008" /><asp:ListItem Text="2009" /><asp:ListItem Text="2010" /><asp:ListItem Text="2011" /><asp:ListItem Text="2012" /><asp:ListItem Text="2013" /><asp:ListItem Text="2014" /><asp:ListItem Text="2015" /><asp:ListItem Text="2016" /><asp:ListItem Text="2017" /><asp:ListItem Text="2018" /><asp:ListItem Text="2019" /><asp:ListItem Text="2020" /><asp:ListItem Text="2021" /><asp:ListItem Text="2022" /><asp:ListItem Text="2023" /><asp:ListItem Text="2024" /><asp:ListItem Text="2025" /><asp:ListItem Text="2026" /><asp:ListItem Text="2027" /><asp:ListItem Text="2028" /><asp:ListItem Text="2029" /><asp:ListItem Text="2030" /><asp:ListItem Text="2031" /><asp:ListItem Text="2032" /><asp:ListItem Text="2033" /><asp:ListItem Text="2034" /><asp:ListItem Text="2035" /><asp:ListItem Text="2036" /><asp:ListItem Text="2037" /><asp:ListItem Text="2038" /><asp:ListItem Text="2039" /><asp:ListItem Text="2040" /></asp:DropDownList>
 <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
-<asp:Image ID="lstcmbEmp1" runat="server" />
+<asp:Image ID="lstcmbEmp1" runat="server" AlternateText="List" />
 <asp:Panel ID="pnlSelection" runat="server"></asp:Panel>
 <asp:TextBox ID="txtMsg" runat="server" />
 <asp:Calendar ID="Calendar1" runat="server" /> <%-- events: SelectionChanged --%>
@@ -107,10 +107,11 @@
 <asp:Image ID="ImgCover" runat="server" />
 <asp:HiddenField ID="txtDecPlaces" runat="server" />
 <asp:Label ID="lblProjectName" runat="server" />
-<asp:Image ID="lstActivity" runat="server" />
+<asp:Image ID="lstActivity" runat="server" AlternateText="List" />
+<input type="hidden" id="HdnDoPostBkActLst" name="HdnDoPostBkActLst" value="0" />
 <asp:LinkButton ID="lnkEmpProj2Filters" runat="server" Text="EmpProj2Filters" />
 <asp:Label ID="Label3" runat="server" />
-<asp:Image ID="lstcmbEmp2" runat="server" />
+<asp:Image ID="lstcmbEmp2" runat="server" AlternateText="List" />
 <asp:Panel ID="pnlMain" runat="server"></asp:Panel>
 <asp:Label ID="lblCompany" runat="server" />
 <asp:ImageButton ID="cmdFind" runat="server" AlternateText="cmdFind" />

@@ -48,4 +48,19 @@ Public Class ExpenseLogTests
             Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = @p0", User))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub PickListIconsShowAndThePickFlagsAreOnThePage()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            Dim page As String = web.Get("/TimeExpense/EL1.aspx")
+            For Each ls_Icon As String In {"EmployeeListIcon", "_employeeLookupLink2", "lstExpense"}
+                Assert.Matches("<img id=""" & ls_Icon & """[^>]* alt=""List""", page)
+            Next
+            For Each ls_Flag As String In {"HdnDoPostBkExpnLst", "HdnDoPostBKtxtEmpProj2"}
+                Assert.Contains("document.getElementById(&#39;" & ls_Flag & "&#39;).value=1", page)
+                Assert.Contains("<input type=""hidden"" id=""" & ls_Flag & """", page)
+            Next
+        End Using
+    End Sub
 End Class

@@ -41,4 +41,16 @@ Public Class SimpleExpenseTests
             Assert.Equal("/TimeExpense/SimpleEL.aspx", web.RedirectedTo.AbsolutePath)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ALinkSavesAChangedCellBeforeMoving()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/TimeExpense/SimpleEL.aspx")
+            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits")
+            web.Post("__EVENTTARGET", "lnkRefresh", "__EVENTARGUMENT", "Save", "txtEmpProj", User, "Show", "optUnits", "gridELSimple$ctl02$txtProjectID", "SEP1",
+                     "gridELSimple$ctl02$txtExpID", "SEMILES", "gridELSimple$ctl02$H3", "6")
+            Assert.Equal(3D, CDec(Db.Execute("SELECT ELChgAmt FROM ExpenseLog WHERE EmployeeID = @p0", User)))
+        End Using
+    End Sub
 End Class

@@ -40,4 +40,16 @@ Public Class SimpleTimeCardTests
             Assert.Equal("/TimeExpense/SubmitForm.aspx", web.RedirectedTo.AbsolutePath)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ALinkSavesAChangedCellBeforeMoving()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/TimeExpense/SimpleTE.aspx")
+            ' BeforePostBack posts the link with the argument "Save" once a cell has changed.
+            web.Post("__EVENTTARGET", "lnkNext", "__EVENTARGUMENT", "Save", "txtEmpProj", User, "gridTESimple$ctl02$txtProjectID", "STP1",
+                     "gridTESimple$ctl02$txtActivityID", "STDRAW", "gridTESimple$ctl02$H2", "4")
+            Assert.Equal(4D, CDec(Db.Execute("SELECT aHours FROM TimeEntry WHERE EmployeeID = @p0", User)))
+        End Using
+    End Sub
 End Class

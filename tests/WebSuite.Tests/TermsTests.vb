@@ -42,4 +42,15 @@ Public Class TermsTests
             Assert.Contains("LogoutNavigator();", web.LastPage)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub OnlySaveAndUpdateCheckTheTermBoxesInABrowser()
+        Using web As New WebSession("Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/120.0 Safari/537.36")
+            web.LogIn(User, "Pass1")
+            Dim page As String = web.Get("/Terms.aspx")
+            Assert.Contains("<a id=""lnkPrint"" href=""javascript:__doPostBack(&#39;lnkPrint&#39;,&#39;&#39;)"">", page)
+            Assert.Contains("<input type=""submit"" name=""cmdFind"" value=""Find"" id=""cmdFind"" />", page)
+            Assert.Contains("&quot;lnkSave&quot;,&quot;&quot;,null,false,true,false,true,&quot;Term&quot;)", page)
+        End Using
+    End Sub
 End Class

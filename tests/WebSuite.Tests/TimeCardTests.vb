@@ -141,4 +141,17 @@ Public Class TimeCardTests
             Next
         End Using
     End Sub
+
+    <Fact>
+    Public Sub PickListIconsShowAndTheActivityPickFlagIsOnThePage()
+        Using web As New WebSession()
+            Dim page As String = OpenTimeCard(web)
+            For Each ls_Icon As String In {"lstcmbEmp1", "lstcmbEmp2", "lstActivity"}
+                Assert.Matches("<img id=""" & ls_Icon & """[^>]* alt=""List""", page)
+            Next
+            ' The activity pick sets the flag that the activity box's focus reads.
+            Assert.Contains("document.getElementById(&#39;HdnDoPostBkActLst&#39;).value=1", page)
+            Assert.Contains("<input type=""hidden"" id=""HdnDoPostBkActLst""", page)
+        End Using
+    End Sub
 End Class

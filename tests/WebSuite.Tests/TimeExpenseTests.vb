@@ -19,7 +19,8 @@ Public Class TimeExpenseTests
             Assert.Contains("OpenCustomizedPage('Wbfrm_Find.aspx'", page)
             Assert.Contains("showTEPages('lnkEL','EL1.aspx');", web.Get("/TimeExpense/TimeandExpense.aspx?tabname=pnlTabEL"))
             Assert.Contains("showTEPages('lnkReviewer','Reviewer.aspx');", web.Get("/TimeExpense/TimeandExpense.aspx?tabname=pnlTabReviewer"))
-            Assert.Contains("function OpenTabbedPage", web.Get("/Scripts/WebSuite.js"))
+            ' The images' onclick returns nothing: OpenTabbedPage itself keeps their postback from replacing the tab.
+            Assert.Matches("function OpenTabbedPage\([^)]*\) {\s*if \(window.event[^;]*preventDefault\(\)", web.Get("/Scripts/WebSuite.js"))
         End Using
     End Sub
 
@@ -74,6 +75,22 @@ Public Class TimeExpenseTests
             End Using
             web.Post("__EVENTTARGET", "gridFileAttach", "__EVENTARGUMENT", "Delete$0")
             Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM LinkedFiles WHERE LinkedRecordID = @p0", record))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheScriptHasTheFunctionsThePagesCall()
+        Using web As New WebSession()
+            web.LogIn("TUSER", "Pass1")
+            Dim ls_Pages As String = web.Get("/TimeExpense/TC2.aspx") & web.Get("/TimeExpense/EL1.aspx") & web.Get("/TimeExpense/Reviewer.aspx") & web.Get("/Billing/BReview.aspx")
+            Dim ls_Script As String = web.Get("/Scripts/WebSuite.js")
+            For Each ls_Function As String In {"ChangeDate2", "FindScreen", "BillEdited", "isPaid", "isReimb", "hideListboxGen", "hideListbox", "PrintELReport"}
+                Assert.Contains(ls_Function & "(", ls_Pages)
+                Assert.Matches("function " & ls_Function & "\(|var " & ls_Function & " =", ls_Script)
+            Next
+            ' The printout's Show Memos opens the printout with memos.
+            Assert.Contains("javascript:PrintELReport(&#39;EL1&#39;)", web.Get("/TimeExpense/wbfrmPrintEL.aspx?Source=EL1"))
+            Assert.Contains("'wbfrmPrintEL2.aspx'", ls_Script)
         End Using
     End Sub
 End Class

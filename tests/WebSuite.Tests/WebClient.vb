@@ -13,8 +13,10 @@ Public Class WebSession
     Public Property LastPage As String = ""
     Public Property LastStatus As HttpStatusCode
 
-    Public Sub New()
+    ''' <param name="userAgent">A browser's name, for pages that render their client script only for a browser.</param>
+    Public Sub New(Optional ByVal userAgent As String = "")
         _client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = False})
+        If userAgent <> "" Then _client.DefaultRequestHeaders.UserAgent.ParseAdd(userAgent)
     End Sub
 
     ''' <summary>GET a page, following redirects; the final page is kept for the next post.</summary>
