@@ -63,4 +63,16 @@ Public Class ExpenseLogTests
             Next
         End Using
     End Sub
+
+    <Fact>
+    Public Sub PaidSetsTodayAsThePaidDateAndUntickedClearsIt()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/TimeExpense/EL1.aspx")
+            web.Post("__EVENTTARGET", "chkPaid", "__EVENTARGUMENT", "", "ViewByGroup", "rViewBy", "chkPaid", "on")
+            Assert.Matches("<select name=""ddDayPaid""[^>]*>\s*(<option value=""[^""]*"">[^<]*</option>\s*)*<option selected=""selected"" value=""" & Today.Day & """", web.LastPage)
+            web.Post("__EVENTTARGET", "chkPaid", "__EVENTARGUMENT", "", "ViewByGroup", "rViewBy")
+            Assert.Matches("<select name=""ddDayPaid""[^>]*>\s*<option selected=""selected"" value=""DD""", web.LastPage)
+        End Using
+    End Sub
 End Class
