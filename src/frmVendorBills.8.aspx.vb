@@ -58,6 +58,7 @@ Partial Public Class frmVendorBills
         If arSelectedTEIDs.Length < 1 And arSelectedELIDs.Length < 1 Then
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('None of the time or expense records have been selected.'); </script>")
             Session("CurrentVbID") = ""
+            Session("TEVB") = False
         Else
             Session.Add("SubmitTEIDs", arSelectedTEIDs)
             Session.Add("SubmitELIDs", arSelectedELIDs)

@@ -12,10 +12,10 @@ Public Class VendorBillTests
         Db.Execute("DELETE FROM PurchaseOrderReceived WHERE PODetailID IN (SELECT PODetailID FROM PurchaseOrderDetail WHERE ProjectID = 'VBP')")
         Db.Execute("DELETE FROM PurchaseOrderDetail WHERE ProjectID = 'VBP'")
         Db.Execute("DELETE FROM PurchaseOrder WHERE VendorID LIKE 'VBV%'")
-        Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID LIKE 'VBV%'")
+        Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID LIKE 'VBV%' OR EmployeeID = @p0", User)
         Db.Execute("DELETE FROM ExpenseLog WHERE EmployeeID LIKE 'VBV%'")
         Db.Execute("DELETE FROM VendorBill WHERE VendorID LIKE 'VBV%'")
-        Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) SELECT 'VBV' || i, 'Bill', 'Vendor', 'Active', -1 FROM generate_series(1, 4) i ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) SELECT 'VBV' || i, 'Bill', 'Vendor', 'Active', -1 FROM generate_series(1, 5) i ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('VBP', 'Bills', 'Active', @p0) ON CONFLICT DO NOTHING", User)
         Db.Execute("INSERT INTO Activity (ActivityID, ActivityDescription, AC_BillRate, AC_CostRate, IsInActive) VALUES ('VBA', 'Setup', 60, 40, 0) ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO Expense (ExpID, ExpDescription, ExpCost, IsInActive) VALUES ('VBX', 'Paper', 5, 0) ON CONFLICT DO NOTHING")
@@ -135,6 +135,24 @@ Public Class VendorBillTests
             web.Submit("__EVENTTARGET", "lnkDelete", "__EVENTARGUMENT", "")
             Assert.Contains("have already been billed.", web.LastPage)
             Assert.Equal(1L, Db.Execute("SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'VBV4'"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NothingSelectedLeavesOtherPagesSubmitsTheirOwn()
+        ' After the alert, a submit from the time card is the time card's, not the bill's.
+        Using web As New WebSession()
+            OpenBill(web, "VBV5")
+            web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtProj", "VBP", "txtActivity", "VBX", "txtUnits", "1", "txtrate", "5")
+            web.Submit("__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", "")
+            Assert.Contains("alert('None of the time or expense records have been selected.')", web.LastPage)
+            web.Get("/TimeExpense/TC2.aspx")
+            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User, "txtEmpProj2", "VBP", "txtActivity", "VBA", "txtTEDescription", "Setup",
+                     "txtaHours", "1", "ddMonth2", CStr(Today.Month), "ddDay2", CStr(Today.Day), "ddYear2", CStr(Today.Year))
+            web.Submit("__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", "")
+            Assert.Equal("/TimeExpense/SubmitForm.aspx", web.RedirectedTo.AbsolutePath)
+            web.Submit("imgbtnOK.x", "1", "imgbtnOK.y", "1", "SubmitAction", "rbApprove")
+            Assert.Equal("/TimeExpense/TC2.aspx", web.RedirectedTo.AbsolutePath)
         End Using
     End Sub
 End Class
