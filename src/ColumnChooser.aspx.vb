@@ -33,6 +33,6 @@ Public Class ColumnChooser
             If Not lo_Item.Selected Then lo_Hidden.Add(lo_Item.Value)
         Next
         gf_WriteSettings(Session("cnGlobal"), Request("Grid") & "_Columns", String.Join("|", lo_Hidden), True, Session("gs_UserID") & "")
-        ClientScript.RegisterStartupScript(GetType(ColumnChooser), "Close", "if (window.opener) window.opener.location.reload(); window.close();", True)
+        ClientScript.RegisterStartupScript(GetType(ColumnChooser), "Close", "if (window.opener) window.opener.__doPostBack('', ''); window.close();", True)
     End Sub
 End Class

@@ -44,7 +44,7 @@ Partial Public Class frmList
             If Request.QueryString("txtBx") IsNot Nothing Then TextBox = Request.QueryString("txtBx")
 
             Session("TxtBox") = TextBox
-            Session("ViewBy") = ReqObject
+            Session("frmList_ViewBy") = ReqObject
 
             Try
                 Select Case TextBox
@@ -179,7 +179,7 @@ Partial Public Class frmList
             gridlist.AllowSorting = True
 
             Dim hlCol As HyperLinkColumn = CType(gridlist.Columns(0), HyperLinkColumn)
-            hlCol.DataNavigateUrlFormatString = "Javascript:updateWin('{0}','" + ToScriptLiteral(CStr(Session("TxtBox"))) + "','" + ToScriptLiteral(CStr(Session("ViewBy"))) + "', '" + ToScriptLiteral(reqtextbxName) + "',this);"
+            hlCol.DataNavigateUrlFormatString = "Javascript:updateWin('{0}','" + ToScriptLiteral(CStr(Session("TxtBox"))) + "','" + ToScriptLiteral(CStr(Session("frmList_ViewBy"))) + "', '" + ToScriptLiteral(reqtextbxName) + "',this);"
             gridlist.DataSource = dt
             gridlist.DataBind()
             dt = Nothing

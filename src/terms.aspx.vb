@@ -98,7 +98,7 @@ Public Class Terms
         txtFind.Attributes.Add("onkeypress", "javascript:return myAlphaNumericOnly(event)")
         txtTermName.Attributes.Add("onkeypress", "javascript:return myAlphaNumericOnly(event)")
         txtGraceDays.Attributes.Add("onkeypress", "javascript:return NumericOnly(event)")
-        lnkDelete.Attributes.Add("OnClientClick", "javascript: return confirm('Are you sure you want to delete?')")
+        lnkDelete.Attributes.Add("onclick", "javascript: return confirm('Are you sure you want to delete?')")
 
     End Sub
 

@@ -73,9 +73,11 @@ function OpenCustomizedPage(url, name, features) {
 
 // Close buttons return to the main page; Logout ends the session.
 function LogoutNavigator() {
-    top.location.href = gs_Root + 'wbFrmMain.aspx';
+    if (window.opener && top === window) window.close();  // a pop-up window closes
+    else top.location.href = gs_Root + 'wbFrmMain.aspx';
 }
 function Logout() {
+    if (window.event && window.event.type == 'click') window.event.preventDefault();  // as OpenTabbedPage
     top.location.href = gs_Root + 'Mobile/Default.aspx?Action=Logout';
 }
 
@@ -88,9 +90,10 @@ function updateWin(value, txtBox, viewBy, boxName, link) {
     window.close();
 }
 
-// A pop-up that changed the opener's data asks it to show it again.
+// A pop-up that changed the opener's data asks it to show it again, with a plain request (a
+// reload would post the opener's last form again).
 function RefreshOpener() {
-    window.location.reload();
+    window.location.replace(window.location.href);
 }
 
 // Printouts: the time card prints itself; the expense log opens its printout.

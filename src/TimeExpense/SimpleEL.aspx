@@ -51,7 +51,7 @@
 <asp:HiddenField ID="txtShowAmount" runat="server" Value="0" />
 <asp:HiddenField ID="HiddenF1" runat="server" />
 <asp:Label ID="lblEmpProj" runat="server" />
-<asp:Image ID="_employeeLookupImage" runat="server" />
+<asp:Image ID="_employeeLookupImage" runat="server" AlternateText="List" />
 <asp:LinkButton ID="lnkPreviousDay" runat="server" Text="PreviousDay" />
 <asp:LinkButton ID="lnkNextDay" runat="server" Text="NextDay" />
 <asp:LinkButton ID="lnkToday" runat="server" Text="Today" />

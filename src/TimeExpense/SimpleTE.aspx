@@ -7,7 +7,7 @@
 <asp:Label ID="lblEmpProj" runat="server" />
 <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="true"><asp:ListItem Text="Employee" /><asp:ListItem Text="Vendor" /></asp:DropDownList>
 <asp:TextBox ID="txtEmpProj" runat="server" AutoPostBack="true" />
-<asp:Image ID="lstcmbEmp1" runat="server" />
+<asp:Image ID="lstcmbEmp1" runat="server" AlternateText="List" />
 <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="true" />
 <asp:LinkButton ID="lstActivity" runat="server" Text="lstActivity" />
 <asp:LinkButton ID="lstProject" runat="server" Text="lstProject" />

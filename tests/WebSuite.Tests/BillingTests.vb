@@ -176,7 +176,7 @@ Public Class BillingTests
             Assert.Contains("<h3>Bill Review Details.rpl</h3>", web.Get("/WebiReports/Report_View.aspx"))
             Assert.Contains(">Manager</label>", web.Get("/" & chooser))
             web.Post("cmdSave", "Save", "chkColumns$0", "4", "chkColumns$1", "5", "chkColumns$2", "6")
-            Assert.Contains("window.opener.location.reload()", web.LastPage)
+            Assert.Contains("window.opener.__doPostBack('', '')", web.LastPage)
             OpenReview(web)
             Assert.DoesNotContain(">Manager</a>", web.LastPage)
             Assert.Contains(">Description</a>", web.LastPage)

@@ -38,7 +38,9 @@ Public Class ExpenseLogTests
             Assert.Equal(10D, CDec(Db.Execute("SELECT ELChgAmt FROM ExpenseLog WHERE EmployeeID = @p0", User)))
             web.Post("__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", "", "ViewByGroup", "rViewBy", "txtEmpProj", User, "gridEL$ctl02$chkSelected", "on")
             Assert.Equal("/TimeExpense/SubmitForm.aspx", web.RedirectedTo.AbsolutePath)
+            web.Get("/TimeExpense/frmList.aspx?frm=el&txtBx=1&ReqObj=0")  ' a pick list opened meanwhile keeps the printout by employee
             Assert.Contains("<td>Site visit</td>", web.Get("/TimeExpense/wbfrmPrintEL.aspx?Source=EL1"))
+            Assert.Equal(User & " " & User & " Tester", web.Text("lblID"))
             Assert.Contains("<td>Site visit</td>", web.Get("/TimeExpense/wbfrmPrintEL2.aspx?Source=EL1"))
             ' A checked entry is deleted.
             web.Get("/TimeExpense/EL1.aspx")

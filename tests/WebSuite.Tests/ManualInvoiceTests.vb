@@ -42,7 +42,7 @@ Public Class ManualInvoiceTests
             web.Submit("__EVENTTARGET", "lnkPreview", "__EVENTARGUMENT", "")
             Assert.Contains("alert('You must enter a Project before processing/Printing/Previewing an invoice.')", web.LastPage)
             web.Submit("__EVENTTARGET", "txtProjectID", "__EVENTARGUMENT", "", "txtProjectID", "MIP1")
-            Assert.Contains("Invoiced client", Box(web.LastPage, "lblClient"))
+            Assert.Matches("<textarea [^>]*name=""lblClient""[^>]*>\r?\n?Invoiced client\n", web.LastPage)
             Assert.NotEqual("", Box(web.LastPage, "txtInv"))
             web.Submit("__EVENTTARGET", "lnkNew", "__EVENTARGUMENT", "")
             Assert.Equal("", Box(web.LastPage, "txtProjectID"))

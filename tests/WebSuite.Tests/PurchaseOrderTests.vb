@@ -35,6 +35,20 @@ Public Class PurchaseOrderTests
     End Sub
 
     <Fact>
+    Public Sub TheLinesProjectListOffersTheShipToClientsProjects()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/PurchaseOrder/PurchaseOrder.aspx")
+            web.Submit("__EVENTTARGET", "TxtAjxVendor", "__EVENTARGUMENT", "", "TxtAjxVendor", "ZPOV")
+            web.Submit("__EVENTTARGET", "txtShipToAjx", "__EVENTARGUMENT", "", "txtShipToAjx", "POC")
+            Dim icon As String = Regex.Match(web.LastPage, "<img id=""ImgListprojectForPoDet""[^>]*>").Value
+            Dim list As String = Net.WebUtility.HtmlDecode(Regex.Match(icon, "window.open\(&#39;\.\./(.*?)&#39;").Groups(1).Value)
+            Assert.Contains("ClntID=POC&", list)
+            Assert.Contains(">POP<", web.Get("/" & list))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CreateEditAndDeleteAPurchaseOrder()
         Using web As New WebSession()
             web.LogIn(User, "Pass1")

@@ -16,7 +16,7 @@ Public Class SimpleExpenseTests
     Public Sub EnterAWeekOfExpensesAndMoveBetweenWeeks()
         Using web As New WebSession()
             web.LogIn(User, "Pass1")
-            web.Get("/TimeExpense/SimpleEL.aspx")
+            Assert.Matches("<img id=""_employeeLookupImage""[^>]* alt=""List""", web.Get("/TimeExpense/SimpleEL.aspx"))
             web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits")
             Dim sunday As Date = Date.Today.AddDays(-CInt(Date.Today.DayOfWeek))
             web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits",

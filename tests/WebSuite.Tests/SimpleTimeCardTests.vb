@@ -17,6 +17,7 @@ Public Class SimpleTimeCardTests
         Using web As New WebSession()
             web.LogIn(User, "Pass1")
             Dim page As String = web.Get("/TimeExpense/SimpleTE.aspx")
+            Assert.Matches("<img id=""lstcmbEmp1""[^>]* alt=""List""", page)
             Dim sunday As Date = Date.Today.AddDays(-CInt(Date.Today.DayOfWeek))
             Assert.Contains("Sun<BR>" & sunday.Day, page)
             web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User,

@@ -19,7 +19,7 @@ Public Class TermsTests
     Public Sub AddFindUpdateDeleteATerm()
         Using web As New WebSession()
             web.LogIn(User, "Pass1")
-            web.Get("/Terms.aspx")
+            Assert.Contains("onclick=""javascript: return confirm(&#39;Are you sure you want to delete?&#39;)""", web.Get("/Terms.aspx"))
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtTermName", "Net T1", "txtGraceDays", "400")
             Assert.Contains("alert('Value Should  be between 0 to 365')", web.LastPage)
             Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM TermsTable WHERE Name = 'Net T1'"))

@@ -20,7 +20,13 @@ Public Class TimeExpenseTests
             Assert.Contains("showTEPages('lnkEL','EL1.aspx');", web.Get("/TimeExpense/TimeandExpense.aspx?tabname=pnlTabEL"))
             Assert.Contains("showTEPages('lnkReviewer','Reviewer.aspx');", web.Get("/TimeExpense/TimeandExpense.aspx?tabname=pnlTabReviewer"))
             ' The images' onclick returns nothing: OpenTabbedPage itself keeps their postback from replacing the tab.
-            Assert.Matches("function OpenTabbedPage\([^)]*\) {\s*if \(window.event[^;]*preventDefault\(\)", web.Get("/Scripts/WebSuite.js"))
+            Dim script As String = web.Get("/Scripts/WebSuite.js")
+            Assert.Matches("function OpenTabbedPage\([^)]*\) {\s*if \(window.event[^;]*preventDefault\(\)", script)
+            ' So does Logout (the explorers' tab bars); Close in a pop-up closes it; a pop-up's change
+            ' shows the opener again without posting its last form again.
+            Assert.Matches("function Logout\(\) {\s*if \(window.event[^;]*preventDefault\(\)", script)
+            Assert.Matches("function LogoutNavigator\(\) {\s*if \(window.opener && top === window\) window.close\(\)", script)
+            Assert.Matches("function RefreshOpener\(\) {\s*window.location.replace\(", script)
         End Using
     End Sub
 

@@ -50,6 +50,9 @@ Public Class WebSession
                 lo_Fields.AddRange({ls_Name, If(ls_Type = "checkbox" AndAlso ls_Value = "", "on", ls_Value)})
             End If
         Next
+        For Each m As Match In Regex.Matches(LastPage, "<textarea [^>]*name=""([^""]*)""[^>]*>\r?\n?([^<]*)</textarea>")
+            lo_Fields.AddRange({m.Groups(1).Value, WebUtility.HtmlDecode(m.Groups(2).Value)})
+        Next
         For Each m As Match In Regex.Matches(LastPage, "<select name=""([^""]*)""[^>]*>.*?</select>", RegexOptions.Singleline)
             Dim lo_Option As Match = Regex.Match(m.Value, "<option selected=""selected"" value=""([^""]*)""")
             If lo_Option.Success AndAlso Not m.Value.Contains("disabled=") Then lo_Fields.AddRange({m.Groups(1).Value, WebUtility.HtmlDecode(lo_Option.Groups(1).Value)})
