@@ -5,7 +5,7 @@
 <body>
 <form id="ManagementNav" runat="server">
 <asp:Panel ID="pnlBody1" runat="server"></asp:Panel>
-<asp:ImageButton ID="ImgLogOut" runat="server" AlternateText="ImgLogOut" />
+<asp:ImageButton ID="ImgLogOut" runat="server" AlternateText="ImgLogOut" OnClientClick="LogoutNavigator(); return false;" />
 <asp:Label ID="lblProjectControl" runat="server" />
 <asp:ImageButton ID="imgProjectControl" runat="server" AlternateText="imgProjectControl" />
 <asp:Label ID="lblEFS" runat="server" />

@@ -5,7 +5,7 @@ Imports WebSuite
 ''' Test helper served at Mobile/TestLogin.aspx only while the tests run. The stand-in licence
 ''' refuses every key, so no login gets past gf_IsLicencedCopy; this page runs the login page's
 ''' own Page_Load (it inherits it) and then the login's steps that follow the licence check, for
-''' ?user=...&amp;password=..., leaving the session as a successful login leaves it.
+''' ?user=...&amp;password=... (and PaidUsers=N, the count a licensed copy has), leaving the session as a successful login leaves it.
 ''' </summary>
 Public Class TestLogin
     Inherits Mobile_Default
@@ -13,6 +13,8 @@ Public Class TestLogin
     Private Sub TestLogin_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         Dim ls_Status As String = ""
         Dim ls_User As String = Request("user")
+        ' The paid-user count of a licensed copy, for the test that asks for it (PaidUsers=0 sets it back).
+        If Request("PaidUsers") IsNot Nothing Then TimeLockRegLic.gvi_NumOfPaidUsers = CInt(Request("PaidUsers"))
         mdlGProc.gp_cnGlobal(True)
         Session("ID") = Session.SessionID
         Session("gb_SecurityOn") = False

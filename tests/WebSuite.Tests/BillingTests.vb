@@ -175,7 +175,7 @@ Public Class BillingTests
             Dim chooser As String = Regex.Match(web.LastPage, "window.open\('\.\./(ColumnChooser\.aspx\?[^']*)'").Groups(1).Value
             Assert.Contains("<h3>Bill Review Details.rpl</h3>", web.Get("/WebiReports/Report_View.aspx"))
             Assert.Contains(">Manager</label>", web.Get("/" & chooser))
-            web.Post("cmdSave", "Save", "chkColumns$0", "4", "chkColumns$1", "5", "chkColumns$2", "6")
+            web.Post("cmdSave", "Save", "chkColumns$0", "on", "chkColumns$1", "on", "chkColumns$2", "on")
             Assert.Contains("window.opener.__doPostBack('', '')", web.LastPage)
             OpenReview(web)
             Assert.DoesNotContain(">Manager</a>", web.LastPage)

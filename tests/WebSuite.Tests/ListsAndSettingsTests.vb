@@ -26,6 +26,25 @@ Public Class ListsAndSettingsTests
     End Sub
 
     <Fact>
+    Public Sub ATileTheCodeDisablesCannotBeClicked()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            ' Web Users is SUPERVISOR's only: rendered disabled, so a browser neither runs its script nor posts it.
+            Dim settings As String = web.Get("/SettingsNavigator.aspx")
+            Assert.Contains("<input type=""image"" name=""btnWebUsers"" disabled=""disabled""", settings)
+            Assert.Contains("<input type=""image"" name=""btnUserPref"" id=""btnUserPref"" onclick=", settings)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ManagementNavigatorLogOutLeavesForTheMainPage()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            Assert.Matches("name=""ImgLogOut""[^>]* onclick=""LogoutNavigator\(\); return false;""", web.Get("/ManagementNavigator.aspx"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FindRecordsByCriteriaAndClear()
         Using web As New WebSession()
             web.LogIn(User, "Pass1")

@@ -44,7 +44,7 @@ Public Class TimeCardTests
             Assert.Equal(4D, CDec(Db.Execute("SELECT aHours FROM TimeEntry WHERE EmployeeID = @p0", User)))
             web.Post("__EVENTTARGET", "gridTE$ctl01$ctl01", "__EVENTARGUMENT", "")
             web.Click("lnkCancelAll")
-            Assert.Contains("<a id=""lnkUpdate"" class=""aspNetDisabled""", web.LastPage)
+            Assert.Contains("<a disabled=""disabled"" id=""lnkUpdate""", web.LastPage)
             web.Post("__EVENTTARGET", "gridTE$ctl01$ctl01", "__EVENTARGUMENT", "")
             web.Click("lnkDelete")
             Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM TimeEntry WHERE EmployeeID = @p0", User))

@@ -58,7 +58,7 @@ Public Class VendorBillTests
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtProj", "VBP", "txtActivity", "VBX", "txtUnits", "2", "txtrate", "5", "TxtDescription", "Binding")
             Assert.Contains("Total: $30.00", web.LastPage)
             web.Submit("__EVENTTARGET", Names(web.LastPage, "gridVendorBills\$ctl\d+\$chkSelected")(1).Replace("chkSelected", "ctl00"), "__EVENTARGUMENT", "")
-            Dim del As String = Regex.Match(web.LastPage, "name=""(gridVendorBills\$ctl\d+\$btnDel)""(?![^>]*aspNetDisabled)").Groups(1).Value
+            Dim del As String = Regex.Match(web.LastPage, "name=""(gridVendorBills\$ctl\d+\$btnDel)""(?![^>]*disabled=)").Groups(1).Value
             web.Submit(del & ".x", "1", del & ".y", "1")
             Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'VBV1' AND ELDescription = 'Binding'"))
             web.Submit("__EVENTTARGET", "lnkNew", "__EVENTARGUMENT", "")
