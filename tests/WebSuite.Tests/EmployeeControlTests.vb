@@ -19,11 +19,9 @@ Public Class EmployeeControlTests
         ' Time card flag 22 (skip the employee control) and the last system-report flag are off.
         Db.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (8, 'ZECUSER', 'ZECUSER|' || repeat('1|', 22) || '0|1'), (17, 'ZECUSER', 'ZECUSER|1|1|1|0|') ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO EmployeeControl (EmployeeID, ControlType, ControlID) VALUES ('ZECUSER', 1, 'AEC1'), ('ZECUSER', 2, 'AECA1') ON CONFLICT DO NOTHING")
-        Db.Execute("INSERT INTO BQSTable (ParamName, ParamValue, UserID) VALUES ('SECURITYON', '-1', '')")
         Using web As New WebSession()
             Try
-                web.LogIn("ZECUSER", "Pass1", "&PaidUsers=5")
-                Db.Execute("DELETE FROM BQSTable WHERE ParamName = 'SECURITYON'")
+                web.LogInWithSecurityOn("ZECUSER", "Pass1", "&PaidUsers=5")
                 Dim timeCard As String = Net.WebUtility.HtmlDecode(web.Get("/TimeExpense/TC2.aspx"))
                 For Each ids As String() In {New String() {"txtEmpProj2", "AEC1", "AEC2"}, New String() {"txtActivity", "AECA1", "AECA2"}}
                     Dim list As String = Regex.Match(timeCard, "frmList\.aspx\?[^']*reqtextbxName=" & ids(0) & "[^']*").Value
@@ -39,7 +37,6 @@ Public Class EmployeeControlTests
                 Assert.Matches("PARAM_PROJECT</td>\s*<td>AEC1</td>", viewer)
                 Assert.Matches("PARAM_ACTIVITY</td>\s*<td>AECA1</td>", viewer)
             Finally
-                Db.Execute("DELETE FROM BQSTable WHERE ParamName = 'SECURITYON'")
                 web.Get("/Mobile/TestLogin.aspx?PaidUsers=0")
             End Try
         End Using

@@ -163,13 +163,8 @@ Public Class MobileSecurityTests
         Db.Execute("INSERT INTO Expense (ExpID, ExpDescription, ExpCost, ExpBillable) VALUES ('MTAXI', 'Taxi', 0.5, -1) ON CONFLICT DO NOTHING")
         ' The fourth expense flag is "add new".
         Db.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (10, 'MNOEXP', 'MNOEXP|1|1|1|0') ON CONFLICT DO NOTHING")
-        Db.Execute("INSERT INTO BQSTable (ParamName, ParamValue, UserID) VALUES ('SECURITYON', '-1', '')")
         Using web As New WebSession()
-            Try
-                web.LogIn("MNOEXP", "Pass1")
-            Finally
-                Db.Execute("DELETE FROM BQSTable WHERE ParamName = 'SECURITYON'")
-            End Try
+            web.LogInWithSecurityOn("MNOEXP", "Pass1")
             web.Get("/Mobile/mAddEditEL.aspx")
             web.Post("ddProjID", MobileTests.Project, "ddExpID", MobileTests.Expense, "txtUnits", "2", "cmdSave", "Save")
             Assert.Contains("window.status='Your security settings do not allow to add new expense entries.'", web.LastPage)

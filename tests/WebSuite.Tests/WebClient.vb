@@ -130,6 +130,16 @@ Public Class WebSession
         If Not ls_Result.StartsWith("Logged in") Then Throw New InvalidOperationException(ls_Result)
     End Sub
 
+    ''' <summary>LogIn with the firm's security switch on while the login reads it (tests that use it run alone).</summary>
+    Public Sub LogInWithSecurityOn(ByVal user As String, ByVal password As String, Optional ByVal handedOn As String = "")
+        Db.Execute("INSERT INTO BQSTable (ParamName, ParamValue, UserID) VALUES ('SECURITYON', '-1', '')")
+        Try
+            LogIn(user, password, handedOn)
+        Finally
+            Db.Execute("DELETE FROM BQSTable WHERE ParamName = 'SECURITYON'")
+        End Try
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         _client.Dispose()
     End Sub
