@@ -12,7 +12,7 @@ Public Module ServerContext
         SessionStateUtility.AddHttpSessionStateToContext(ctx, New HttpSessionStateContainer("test", New SessionStateItemCollection(), _
             New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
         HttpContext.Current = ctx
-        Dim ls_Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
+        Dim ls_Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(ServerContext).Assembly.Location), "..", "..", "..", "..", ".."))
         ctx.Session("gs_SettingPath") = Path.Combine(ls_Root, "src", "Setting", "BQWEBIS2009.ini")
         WebSuite.mdlGProc.gp_cnGlobal(True)
         Return ctx.Session
