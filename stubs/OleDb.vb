@@ -216,6 +216,11 @@ Namespace Global.System.Data.OleDb
                     lo_New.Value = If(CBool(lo_Value), CShort(-1), CShort(0))
                 ElseIf RowYesAsMinusOne AndAlso TypeOf lo_Value Is Short AndAlso CShort(lo_Value) = 1 Then
                     lo_New.Value = CShort(-1)
+                ElseIf TypeOf lo_Value Is Date Then
+                    ' Date/time columns keep milliseconds (timestamp(3)), as SQL Server's datetime keeps its
+                    ' own steps: a value goes as the column stores it, so that an update's check of a row's
+                    ' original value finds the row that was inserted with it.
+                    lo_New.Value = New Date(((CDate(lo_Value).Ticks \ 10 + 500) \ 1000) * 10000, CDate(lo_Value).Kind)
                 End If
                 lo_Cmd.Parameters.Add(lo_New)
             Next
