@@ -499,6 +499,7 @@ Public Class ExpenseEntry
         If GetExpenseEntryDetails(CType(ELID, String)) = False Then
             Exit Sub
         End If
+        _ELID = CType(ELID, String)
         ' Runs before the DELETE because it re-reads the stored row by ELID to take its amount off
         ' the project totals. lb_Delete True means no amount is added back.
         fp_RedoProjectAmtsChg(False, True)
@@ -627,8 +628,9 @@ Public Class ExpenseEntry
             Loop
             Exit Sub
         Catch ex As Exception
+            _ErrorMessage = ex.Message
         Finally
-            cmdGetFeesReader.Close()
+            If cmdGetFeesReader IsNot Nothing Then cmdGetFeesReader.Close()
             cmdGetFees.Dispose()
         End Try
     End Sub
@@ -785,7 +787,6 @@ Public Class ExpenseEntry
             Return False
 
         Else
-            fp_RedoProjectAmtsChg(True)
             strELID = System.Guid.NewGuid.ToString()
             ' _InsertedGUIDArray is cleared at the top of this function, so after an insert it
             ' holds only this call's id.
@@ -794,8 +795,11 @@ Public Class ExpenseEntry
             Else
                 _InsertedGUIDArray = _InsertedGUIDArray & "," & strELID
             End If
-            ' SaveRecord returns True in every path; a failed save shows only in ErrorMessage.
-            SaveRecord(strELID)
+            ' SaveRecord returns False when the row is not saved; the reason is in ErrorMessage.
+            If SaveRecord(strELID) = False Then
+                Return False
+            End If
+            fp_RedoProjectAmtsChg(True)
             Return True
         End If
     End Function
@@ -976,6 +980,8 @@ Public Class ExpenseEntry
         dr("ApprovalStatus") = _ApprovalStatus
         ' LastUpdated is stored in UTC.
         dr("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now()) 'Fix the time zone -- 6/2/2009
+        Dim li_BillableBeforeLock As Integer = _ELBillable
+        Dim li_XtraBeforeLock As Integer = _ELXtra
 
         If LockAtContractAmount() = True Then
             _ReturnMessage = "You cannot update Expense Entry to this Project.Lock at contract amount Rule has been set to this Project."
@@ -1029,6 +1035,10 @@ Public Class ExpenseEntry
 
             End If
 
+            If _ELBillable <> li_BillableBeforeLock Or _ELXtra <> li_XtraBeforeLock Then
+                dr("ELBillable") = _ELBillable
+                dr("ELXtra") = _ELXtra
+            End If
             dr.EndEdit()
             _da_EL.Update(_dt_EL)
             _ReturnMessage = "Data updated successfully."
@@ -1413,6 +1423,7 @@ Public Class ExpenseEntry
             _ReturnMessage = "Data saved successfully."
         Catch ex As Exception
             _ErrorMessage = "Error:--- " & ex.Message
+            Return False
         End Try
         Return True
     End Function
@@ -1432,6 +1443,7 @@ Public Class ExpenseEntry
         Dim ls_EntryBilled As String
         Dim lb_BilledEntry As Boolean
         Dim curChgAmt As Double ' rev#2.7
+        Dim curOrigChgAmt As Double = 0
         Dim curELID As String ' rev#2.7
         Dim li_ELChgAmt As Decimal
 
@@ -1466,14 +1478,14 @@ Public Class ExpenseEntry
 
         da_exp.Fill(ds_exp, "Proj")
         Try
-            ' Starting totals come from the cached _ProjectTable row. The PROJECT row just filled
-            ' into ds_exp only receives the results.
-            lc_TotNonReimbExpCost = CType(CDbl(_ProjectTable.Rows(0)("calc_TotNonReimbExpCost")), String)
-            lc_TotReimbExpCost = CType(CDbl(_ProjectTable.Rows(0)("calc_TotReimbExpCost")), String)
-            lc_TotalExpCostAmt = CType(CDbl(_ProjectTable.Rows(0)("calc_TotalExpCostAmt")), String)
-            lc_ProjectCost = CType(CDbl(_ProjectTable.Rows(0)("ProjectCost")), String)
-            lc_TotalExpBillAmt = CType(CDbl(_ProjectTable.Rows(0)("calc_TotalExpBillAmt")), String)
-            lc_TotalAmtBillable = CType(CDbl(_ProjectTable.Rows(0)("calc_TotalAmtBillable")), String)
+            ' Starting totals come from the PROJECT row just filled into ds_exp, which also
+            ' receives the results.
+            lc_TotNonReimbExpCost = CType(CDbl(ds_exp.Tables("Proj").Rows(0)("calc_TotNonReimbExpCost")), String)
+            lc_TotReimbExpCost = CType(CDbl(ds_exp.Tables("Proj").Rows(0)("calc_TotReimbExpCost")), String)
+            lc_TotalExpCostAmt = CType(CDbl(ds_exp.Tables("Proj").Rows(0)("calc_TotalExpCostAmt")), String)
+            lc_ProjectCost = CType(CDbl(ds_exp.Tables("Proj").Rows(0)("ProjectCost")), String)
+            lc_TotalExpBillAmt = CType(CDbl(ds_exp.Tables("Proj").Rows(0)("calc_TotalExpBillAmt")), String)
+            lc_TotalAmtBillable = CType(CDbl(ds_exp.Tables("Proj").Rows(0)("calc_TotalAmtBillable")), String)
 
             dBillableFlag = CBool(li_ELBillable)
             strBillableFlag = CType(li_Units, String)
@@ -1487,7 +1499,7 @@ Public Class ExpenseEntry
             ' 12.50 = 37.50. It never includes markup or tax.
             ldb_ChgAmt = CDbl(FormatNumber(lc_Units * CDbl(li_ELCost), HttpContext.Current.Session("No_Decimals"), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
             If isNewEntry = False Then
-                Dim strOriginalSQL As String = "SELECT ELBillable,(ELCost*ELUnits) AS OrginalAmount FROM ExpenseLog WHERE "
+                Dim strOriginalSQL As String = "SELECT ELBillable,(ELCost*ELUnits) AS OrginalAmount,ELChgAmt FROM ExpenseLog WHERE "
                 If (_databaseType = DataBaseType.MSAccess) Then
                     strOriginalSQL = strOriginalSQL & "ELID={guid {" & fp_GuidText(_ELID) & "}};"
                 ElseIf (_databaseType = DataBaseType.SQL) Then
@@ -1495,14 +1507,18 @@ Public Class ExpenseEntry
                 End If
                 Dim cmdGetDataV1 As New OleDbCommand(strOriginalSQL, Me._Connection)
                 Dim DtbGetDataV1 As OleDbDataReader = cmdGetDataV1.ExecuteReader
-                While DtbGetDataV1.Read
-                    ' Column 0 is ELBillable, so a stored -1 reads as True and selects the
-                    ' billable branch below.
-                    lb_BilledEntry = CBool(DtbGetDataV1(0))
-                    curChgAmt = CDbl(FormatCurrency(CDbl(DtbGetDataV1(1)), HttpContext.Current.Session("No_Decimals")))
-                End While
-                cmdGetDataV1.Dispose()
-                DtbGetDataV1.Close()
+                Try
+                    While DtbGetDataV1.Read
+                        ' Column 0 is ELBillable, so a stored -1 reads as True and selects the
+                        ' billable branch below.
+                        lb_BilledEntry = CBool(DtbGetDataV1(0))
+                        curChgAmt = CDbl(FormatCurrency(CDbl(DtbGetDataV1(1)), HttpContext.Current.Session("No_Decimals")))
+                        If Not IsDBNull(DtbGetDataV1(2)) Then curOrigChgAmt = CDbl(DtbGetDataV1(2))
+                    End While
+                Finally
+                    DtbGetDataV1.Close()
+                    cmdGetDataV1.Dispose()
+                End Try
                 ' lb_BillPart_of_Contract is always True, so this Case is the billable branch and
                 ' Case False is the non-billable one.
                 Select Case lb_BilledEntry
@@ -1512,8 +1528,8 @@ Public Class ExpenseEntry
                         lc_TotReimbExpCost = CType(CDbl(lc_TotReimbExpCost) - curChgAmt, String) 'ISSUE2.7
                         lc_TotalExpCostAmt = CType(CDbl(lc_TotalExpCostAmt) - curChgAmt, String) 'ISSUE2.7
                         lc_ProjectCost = CType(CDbl(lc_ProjectCost) - curChgAmt, String) 'ISSUE2.7
-                        lc_TotalExpBillAmt = CType(CDbl(lc_TotalExpBillAmt) - curChgAmt, String) 'ISSUE2.7
-                        lc_TotalAmtBillable = CType(CDbl(lc_TotalAmtBillable) - curChgAmt, String) 'ISSUE2.7
+                        lc_TotalExpBillAmt = CType(CDbl(lc_TotalExpBillAmt) - curOrigChgAmt, String) 'ISSUE2.7
+                        lc_TotalAmtBillable = CType(CDbl(lc_TotalAmtBillable) - curOrigChgAmt, String) 'ISSUE2.7
 
                     Case False
                         'subtract original amount from CostToProject fields
@@ -1698,7 +1714,7 @@ Public Class ExpenseEntry
         Else
             If _EvaluateTEBillableOnly = False Then
 
-                ls_AddandMkpAndTax = " SELECT SUM(ELCost*ELUnits)  as Amount"
+                ls_AddandMkpAndTax = " SELECT SUM(U.Amount) AS TotalAmount FROM (SELECT SUM(ELCost*ELUnits)  as Amount"
                 ls_AddandMkpAndTax &= " From ExpenseLog"
                 ls_AddandMkpAndTax &= " Where ELBillable=0 AND ProjectID='" & ls_ProjectID & "'"
                 If _databaseType = DataBaseType.MSAccess Then
@@ -1715,9 +1731,9 @@ Public Class ExpenseEntry
                 ls_AddandMkpAndTax &= " From ExpenseLog"
                 ls_AddandMkpAndTax &= " Where ELBillable=-1 AND ELXtra=0 AND ProjectID='" & ls_ProjectID & "'"
                 If _databaseType = DataBaseType.MSAccess Then
-                    ls_AddandMkpAndTax &= " AND ELID={guid {" & ls_CurELID & "}};"
+                    ls_AddandMkpAndTax &= " AND ELID={guid {" & ls_CurELID & "}}) AS U;"
                 Else
-                    ls_AddandMkpAndTax &= " AND ELID='{" & ls_CurELID & "}';"
+                    ls_AddandMkpAndTax &= " AND ELID='{" & ls_CurELID & "}') AS U;"
                 End If
 
                 ''Just read the result
@@ -1773,11 +1789,11 @@ Public Class ExpenseEntry
                 If _ELBillable = 0 Then
                     ManageLoss = (_ELCost * _ELUnits)
                 ElseIf _ELBillable = -1 And _ELXtra = 0 Then
-                    ManageLoss = (_ELCost * _ELUnits) + (_ELCost * _ELUnits * (_ELMarkup / 100)) + ((_ELCost * _ELUnits * (_ELMarkup / 100)) * ((_ELTax1 + _ELTax2 + _ELTax3) / 100))
+                    ManageLoss = (_ELCost * _ELUnits) + (_ELCost * _ELUnits * (_ELMarkup / 100)) + (((_ELCost * _ELUnits) + (_ELCost * _ELUnits * (_ELMarkup / 100))) * ((_ELTax1 + _ELTax2 + _ELTax3) / 100))
                 End If
             Else
                 If _ELBillable = -1 And _ELXtra = 0 Then
-                    ManageLoss = (_ELCost * _ELUnits) + (_ELCost * _ELUnits * (_ELMarkup / 100)) + ((_ELCost * _ELUnits * (_ELMarkup / 100)) * ((_ELTax1 + _ELTax2 + _ELTax3) / 100))
+                    ManageLoss = (_ELCost * _ELUnits) + (_ELCost * _ELUnits * (_ELMarkup / 100)) + (((_ELCost * _ELUnits) + (_ELCost * _ELUnits * (_ELMarkup / 100))) * ((_ELTax1 + _ELTax2 + _ELTax3) / 100))
                 End If
             End If
         End If
