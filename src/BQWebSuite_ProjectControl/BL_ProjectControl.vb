@@ -145,6 +145,7 @@ Namespace BQWebSuite_ProjectControl
             ElseIf ControlType = DORVEDOR_ProjectControlType.Expense Then
                 SaveExpensesIntoProjectControl(AssignedItem, UnAssignedItem)
             End If
+            Return True
         End Function
 
         'Save the Employee Control
@@ -177,6 +178,7 @@ Namespace BQWebSuite_ProjectControl
             ElseIf ControlType = DORVEDOR_EmployeeControlType.Expense Then
                 SaveExpensesIntoEmployeeControl(AssignedItem, UnAssignedItem)
             End If
+            Return True
         End Function
 
 #End Region
@@ -196,10 +198,9 @@ Namespace BQWebSuite_ProjectControl
         Private Function EmployeeQuery() As String
             If _DatabaseType = DORVEDOR_DataBaseType.MSAccess Then
                 If _ShowOnlyAssigned = True Then
-                    ' AND binds before OR, so the filter reads: ProjectID matches, OR (ProjectID
-                    ' IS NULL AND ControlType=1). IIf returns the Access Booleans True and False,
-                    ' which the grid reads as -1 and 0.
-                    _SqlQuery = "SELECT Employee.EmployeeID as ItemID,Employee.IsSub as Billable,'0'as ControlBillable, Employee.EmpFName + '  ' + Employee.EmpLName as Item1, IIf((ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' AND ProjectControl.ControlType=1 ),True,False) AS IsAssigned FROM ProjectControl RIGHT JOIN Employee ON ProjectControl.ControlID=Employee.EmployeeID WHERE " & " (ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' OR ProjectControl.ProjectID IS NULL AND ProjectControl.ControlType=1) AND (Employee.STATUS='Active' "
+                    ' IIf returns the Access Booleans True and False, which the grid reads as -1
+                    ' and 0.
+                    _SqlQuery = "SELECT Employee.EmployeeID as ItemID,Employee.IsSub as Billable,'0'as ControlBillable, Employee.EmpFName + '  ' + Employee.EmpLName as Item1, IIf((ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' AND ProjectControl.ControlType=1 ),True,False) AS IsAssigned FROM ProjectControl RIGHT JOIN Employee ON ProjectControl.ControlID=Employee.EmployeeID WHERE " & " (ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' AND ProjectControl.ControlType=1) AND (Employee.STATUS='Active' "
                 ElseIf _ShowOnlyUnAssigned = True Then
                     ' Both arms of the IIf give False, so every row in this list shows as
                     ' unassigned; the column only keeps the same shape as the other branches. NOT
@@ -215,7 +216,7 @@ Namespace BQWebSuite_ProjectControl
                 If _ShowOnlyAssigned = True Then
                     ' SQL Server has no Boolean literals, so CASE yields -1 and 0 to match the
                     ' values Access gives for True and False.
-                    _SqlQuery = "SELECT Employee.EmployeeID as ItemID,Employee.IsSub as Billable,'0'as ControlBillable, Employee.EmpFName + '  ' + Employee.EmpLName as Item1, (CASE WHEN (ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' AND ProjectControl.ControlType=1 ) THEN -1 ELSE 0 END) AS IsAssigned FROM ProjectControl RIGHT JOIN Employee ON ProjectControl.ControlID=Employee.EmployeeID WHERE " & " (ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' OR ProjectControl.ProjectID IS NULL AND ProjectControl.ControlType=1) AND (Employee.STATUS='Active' "
+                    _SqlQuery = "SELECT Employee.EmployeeID as ItemID,Employee.IsSub as Billable,'0'as ControlBillable, Employee.EmpFName + '  ' + Employee.EmpLName as Item1, (CASE WHEN (ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' AND ProjectControl.ControlType=1 ) THEN -1 ELSE 0 END) AS IsAssigned FROM ProjectControl RIGHT JOIN Employee ON ProjectControl.ControlID=Employee.EmployeeID WHERE " & " (ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' AND ProjectControl.ControlType=1) AND (Employee.STATUS='Active' "
                 ElseIf _ShowOnlyUnAssigned = True Then
                     ' Both CASE arms give 0, the SQL Server form of the always-unassigned column
                     ' above.
@@ -266,9 +267,9 @@ Namespace BQWebSuite_ProjectControl
                     If _ShowOnlyAssigned = True Then
                         ' Billable is compared with the text '-1', the form CInt(Checked) is saved
                         ' in. Any other stored value reads as not billable.
-                        _SqlQuery = "SELECT Activity.ActivityID as ItemID,Activity.ActivityBillable as Billable, Activity.ActivityDescription as Item1, (CASE WHEN ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' THEN -1 ELSE 0 END) AS IsAssigned,(CASE WHEN ProjectControl.Billable='-1' THEN -1 ELSE 0 END) AS ControlBillable FROM ProjectControl RIGHT JOIN Activity ON ProjectControl.ControlID=Activity.ActivityID WHERE " & " (ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' OR ProjectControl.ProjectID IS NULL AND ProjectControl.ControlType=2 AND ACTIVITY.IsInActive=0)"
+                        _SqlQuery = "SELECT Activity.ActivityID as ItemID,Activity.ActivityBillable as Billable, Activity.ActivityDescription as Item1, (CASE WHEN ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' THEN -1 ELSE 0 END) AS IsAssigned,(CASE WHEN ProjectControl.Billable='-1' THEN -1 ELSE 0 END) AS ControlBillable FROM ProjectControl RIGHT JOIN Activity ON ProjectControl.ControlID=Activity.ActivityID WHERE " & " (ProjectControl.ProjectID='" & SqlText(_ProjectID) & "' AND ProjectControl.ControlType=2 AND ACTIVITY.IsInActive=0)"
                     ElseIf _ShowOnlyUnAssigned = True Then
-                        _SqlQuery = "SELECT Activity.ActivityID as ItemID,Activity.ActivityBillable as Billable, Activity.ActivityDescription as Item1, (CASE WHEN ACTIVITY.IsInActive=0 THEN 0 ELSE 0 END) AS IsAssigned,'0' as ControlBillable FROM  Activity where Activity.ActivityID  NOT IN (select  ProjectControl.ControlID from ProjectControl WHERE ( ProjectControl.ProjectID='" & SqlText(_ProjectID) & "'  AND ProjectControl.ControlType=2 ) and ACTIVITY.IsInActive=0)"
+                        _SqlQuery = "SELECT Activity.ActivityID as ItemID,Activity.ActivityBillable as Billable, Activity.ActivityDescription as Item1, (CASE WHEN ACTIVITY.IsInActive=0 THEN 0 ELSE 0 END) AS IsAssigned,'0' as ControlBillable FROM  Activity where Activity.ActivityID  NOT IN (select  ProjectControl.ControlID from ProjectControl WHERE ( ProjectControl.ProjectID='" & SqlText(_ProjectID) & "'  AND ProjectControl.ControlType=2 )) and ACTIVITY.IsInActive=0"
                     Else
                         _SqlQuery = "SELECT DISTINCT Activity.ActivityID as ItemID,Activity.ActivityBillable as Billable, Activity.ActivityDescription as Item1, (SELECT -1 From ProjectControl WHERE ProjectID='" & SqlText(_ProjectID) & "' AND ProjectControl.ControlType=2 AND Activity.ActivityID=ProjectControl.ControlID ) AS IsAssigned,(SELECT Billable From ProjectCOntrol WHERE ProjectID='" & SqlText(_ProjectID) & "' AND ProjectControl.ControlType=2 AND Activity.ActivityID=ProjectControl.ControlID ) AS ControlBillable FROM ProjectControl RIGHT JOIN Activity ON ProjectControl.ControlID = Activity.ActivityID WHERE (((Activity.IsInActive)=0))"
                     End If
@@ -465,8 +466,8 @@ Namespace BQWebSuite_ProjectControl
             Dim i, RowCount As Integer
             ReDim strItemToRemove(UnAssignedActivities.Length - 1)
             DT = _obj_DL_ProjCtrl.GetDataTable(GetConnection, "SELECT * FROM ProjectControl WHERE (ControlType=2 AND ProjectID='" & SqlText(_ProjectID) & "')", CurrentPage, PageSize, GetAllRows)
-            ' Any exception while matching, deleting or inserting ends this save without raising
-            ' an error to the caller.
+            ' Any exception while matching, deleting or inserting ends this save and is passed
+            ' on to the caller.
             Try
                 For Each DR In DT.Rows
                     For i = 0 To UnAssignedActivities.Length - 1
@@ -511,6 +512,7 @@ Namespace BQWebSuite_ProjectControl
                     _obj_DL = Nothing
                 End If
             Catch ex As Exception
+                Throw
 
             End Try
         End Sub
@@ -682,7 +684,7 @@ Namespace BQWebSuite_ProjectControl
         Private Function ProjectQuery() As String
             If _DatabaseType = DORVEDOR_DataBaseType.MSAccess Then
                 If _ShowOnlyAssigned = True Then
-                    _SqlQuery = "SELECT  Project.ProjectID AS ITEMID,'0'as Billable,'0'as ControlBillable,Project.ProjectName as Item1,IIf((EmployeeControl.EmployeeID='" & SqlText(_EmployeeID) & "' AND EmployeeControl.ControlType=1 ),True,False) AS IsAssigned FROM  EmployeeControl RIGHT JOIN Project ON EmployeeControl.ControlID = Project.ProjectID WHERE  (EmployeeControl.EmployeeID='" & SqlText(_EmployeeID) & "' OR EmployeeControl.EmployeeID IS NULL AND EmployeeControl.ControlType=1) AND (Project.ProjectStatus='Active' "
+                    _SqlQuery = "SELECT  Project.ProjectID AS ITEMID,'0'as Billable,'0'as ControlBillable,Project.ProjectName as Item1,IIf((EmployeeControl.EmployeeID='" & SqlText(_EmployeeID) & "' AND EmployeeControl.ControlType=1 ),True,False) AS IsAssigned FROM  EmployeeControl RIGHT JOIN Project ON EmployeeControl.ControlID = Project.ProjectID WHERE  (EmployeeControl.EmployeeID='" & SqlText(_EmployeeID) & "' AND EmployeeControl.ControlType=1) AND (Project.ProjectStatus='Active' "
                 ElseIf _ShowOnlyUnAssigned = True Then
                     ' Both IIf arms give False, so every project here shows as unassigned. NOT IN
                     ' leaves out projects already linked to this employee.
