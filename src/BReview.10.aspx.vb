@@ -310,6 +310,7 @@ Partial Public Class BReview
                 lblTo.Enabled = False
             Else
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.BReview), "Alert Message", "<script language=Javascript> alert('Please choose a ClientID.'); </script>")
+                Exit Sub
             End If
         End If
         Session("BR_ENTRIES_UPDATED") = ""
@@ -498,6 +499,7 @@ Partial Public Class BReview
                 End If
             Else
                 strTempSrtStr = e.SortExpression.ToString & " ASC"
+                Session("BRLastSortOrder") = "ASC"
             End If
 
             ' Only this binding is sorted; Session("dtBR") keeps its original order, so paging
@@ -510,7 +512,7 @@ Partial Public Class BReview
             ' Reload the fields:
             fp_FloodControls(gridBR.SelectedIndex)
         Catch Ex As Exception
-
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.BReview), "Alert Message", "<script language=Javascript> alert('Unable to sort the bills.'); </script>")
         Finally
             dsView.Dispose()
         End Try
@@ -559,6 +561,7 @@ Partial Public Class BReview
                 lblTo.Enabled = False
             Else
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.BReview), "Alert Message", "<script language=Javascript> alert('Please choose a ClientID.'); </script>")
+                Exit Sub
             End If
         End If
         Session("BR_ENTRIES_UPDATED") = ""
