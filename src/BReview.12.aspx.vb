@@ -19,6 +19,7 @@ Partial Public Class BReview
 
 
         Dim lbStillLooking As Boolean = False
+        Dim dr_Proj2 As OleDbDataReader = Nothing
         Try
 
             Dim strProjectID As String = String.Empty
@@ -167,7 +168,6 @@ Partial Public Class BReview
                 cmd.CommandText = strCmd
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@ProjectID", strProjectID)
-                Dim dr_Proj2 As OleDbDataReader
                 dr_Proj2 = cmd.ExecuteReader
 
                 dr("AmtBilled") = 0
@@ -298,7 +298,8 @@ SKIP_DETAIL:
             fp_ExceptionHandler(ex)
         Finally
             ds.Dispose()
-            tcmd.Dispose()
+            If dr_Proj2 IsNot Nothing AndAlso Not dr_Proj2.IsClosed Then dr_Proj2.Close()
+            If tcmd IsNot Nothing Then tcmd.Dispose()
             cmd.Dispose()
         End Try
 
@@ -311,10 +312,10 @@ SKIP_DETAIL:
         'Connect to the database (local)
         dbCnLocal = Session("cnGlobal")
         Dim strSQL As String
-        strSQL = "SELECT ProjectMemo FROM Project WHERE Project.ProjectID='" & Replace(pProjectID, "'", "''") & " ' AND Project.UseProjectMemoOnInv=-1"
+        strSQL = "SELECT ProjectMemo FROM Project WHERE Project.ProjectID='" & Replace(pProjectID, "'", "''") & "' AND Project.UseProjectMemoOnInv=-1"
         Dim dtExcept As DataTable = gf_GetDataTable(dbCnLocal, strSQL, 0, 10, 5000, False)
 
-        Return If(dtExcept Is Nothing, "", CStr(dtExcept.Rows(0)(0)))
+        Return If(dtExcept Is Nothing OrElse dtExcept.Rows.Count = 0 OrElse IsDBNull(dtExcept.Rows(0)(0)), "", CStr(dtExcept.Rows(0)(0)))
 
     End Function
 
