@@ -264,6 +264,7 @@ Partial Public Class BReview
             lda_Proj.Dispose()
 
         Catch excError As Exception
+            fp_ExceptionHandler(excError)
         End Try
         Return ls_ReturnInvNum.Trim
 
