@@ -283,7 +283,7 @@ Partial Public Class BReview
                 If Session("gs_DataProvider").ToString.Trim.ToUpper = "SQL" Then
                     strSql += "COALESCE(TransactionTable.TransactionInvBillAmt, 0) + COALESCE(TransactionTable.InvRetainerAmtApplied,0) "
                 Else
-                    strSql += "IIF(TransactionTable.TransactionInvBillAmt = NULL ,0,TransactionTable.TransactionInvBillAmt) + IIF(TransactionTable.InvRetainerAmtApplied = NULL ,0,TransactionTable.InvRetainerAmtApplied) "
+                    strSql += "IIF(TransactionTable.TransactionInvBillAmt IS NULL ,0,TransactionTable.TransactionInvBillAmt) + IIF(TransactionTable.InvRetainerAmtApplied IS NULL ,0,TransactionTable.InvRetainerAmtApplied) "
                 End If
 
                 strSql += ") > 0) "
