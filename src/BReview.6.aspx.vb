@@ -41,9 +41,9 @@ Partial Public Class BReview
                 If intDayDateDiff < 15 Then
                     Result = True
                 End If
-                If intMonthDateDiff >= 1 Then
-                    ' 3 month boundaries crossed gives a multiplier of 6.
-                    myRow("AmtNextDue") = CStr(Int(intMonthDateDiff * 2) * CDec(myRow("AmtNextDue")))
+                If intDayDateDiff > 30 Then
+                    ' Counts 15-day periods, so 45 days gives a multiplier of 3.
+                    myRow("AmtNextDue") = CStr(Int(intDayDateDiff / 15) * CDec(myRow("AmtNextDue")))
                 End If
             Case "Monthly"
                 If intMonthDateDiff < 1 Then
