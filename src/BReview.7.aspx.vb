@@ -267,8 +267,6 @@ Partial Public Class BReview
                 Next
             End If
 
-            chkChangePerChangeProj.Checked = True
-
         End If
 
     End Sub
