@@ -340,7 +340,7 @@ Partial Public Class BReview
                                 strLastBillInvNum = CType(.Rows(i).Item("TransactionInvNum"), String)
                                 strLastInvDate = CType(.Rows(i).Item("InvoiceDate"), String)
                                 'Get the last Bill Amt for Client/Liable party the invoice was billed for
-                                strTemp1 = CType(.Rows(i).Item("TransactionInvBillAmt"), String) & ""
+                                strTemp1 = .Rows(i).Item("TransactionInvBillAmt") & ""
                                 If strTemp1 = "" Then
                                     strTemp1 = "0"
                                 End If
@@ -378,7 +378,7 @@ Partial Public Class BReview
                                 ' in this case New payment is after last payment. So take payment amount of that payment.
                                 strLastPayDate = strPayDate
                                 lastPayId = CType(.Rows(i).Item("PayID"), Guid)
-                                dblLastBillPayAmt = .Rows(i).Item("TransactionPayAmtApplied")
+                                dblLastBillPayAmt = If(IsDBNull(.Rows(i).Item("TransactionPayAmtApplied")), 0, CDbl(.Rows(i).Item("TransactionPayAmtApplied")))
                             End If
 
 
@@ -425,11 +425,10 @@ Partial Public Class BReview
 
             strTemp1 = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
             If strTemp1 <> "" Then
-                ' CLng rounds to a whole number with banker's rounding before storing, so 7.5
-                ' hours becomes 8 and 6.5 becomes 6. Only entries with bill status 'P' count, and
-                ' an empty result leaves the total at 0.
+                ' The hours are stored with their fraction. Only entries with bill status 'P'
+                ' count, and an empty result leaves the total at 0.
                 lngAmount = CLng(strTemp1)
-                dblHoursWorked = lngAmount
+                dblHoursWorked = CDbl(strTemp1)
             End If
 
             'Now get the amount billed to date for time
@@ -440,7 +439,7 @@ Partial Public Class BReview
 
             strTemp1 = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
             If strTemp1 <> "" Then
-                ' The same whole-number rounding applies to the billable time amount.
+                ' The billable time amount is rounded to a whole number.
                 lngAmount = CLng(strTemp1)
                 dblAmtBillabletoDate = lngAmount
             End If
