@@ -33,12 +33,12 @@ Partial Public Class BReview
             ' The month and day lists are zero-based, so the 5th of March is month index 2 and day
             ' index 4; the year is compared by its value.
             If CDate(Rows(0)("InvDate")).Month - 1 <> ddInvMonth.SelectedIndex Or CDate(Rows(0)("InvDate")).Day - 1 <> ddInvDay.SelectedIndex Or CDate(Rows(0)("InvDate")).Year <> CDbl(ddInvYear.SelectedValue) Then
-                For i As Integer = 0 To JI_ModifiedBill.GetUpperBound(1)
+                For i As Integer = 0 To JI_ModifiedBill.GetUpperBound(0)
                     JI_ModifiedBill(i, 2) = gf_ConvertDateToString(ddInvDay.SelectedValue, ddInvMonth.SelectedValue, ddInvYear.SelectedValue)
                 Next
             Else
                 JI_ModifiedBill(CInt(DGRowNo), 2) = CDate(Rows(0)("InvDate"))
-                For i As Integer = 0 To JI_ModifiedBill.GetUpperBound(1)
+                For i As Integer = 0 To JI_ModifiedBill.GetUpperBound(0)
                     JI_ModifiedBill(i, 2) = CDate(Rows(0)("InvDate"))
                 Next
             End If
