@@ -403,9 +403,9 @@ Partial Class Billing_BillingSchedule
             Exit Sub
         Else
             If fp_SaveRecord() Then
+                fp_NewEL()
             End If
             ff_SummaryTotals()
-            fp_NewEL()
         End If
     End Sub
     Function fp_SaveRecord() As Boolean
@@ -455,6 +455,8 @@ Partial Class Billing_BillingSchedule
             newRecordCreate.ExecuteNonQuery()
             newRecordCreate.Dispose()
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
+            Return False
         Finally
             ff_Bindgrid()
         End Try
@@ -554,9 +556,9 @@ Partial Class Billing_BillingSchedule
             Exit Sub
         Else
             If fp_SaveRecord() Then
+                fp_NewEL()
             End If
             ff_SummaryTotals()
-            fp_NewEL()
         End If
     End Sub
     Protected Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdDelete.Click
@@ -722,6 +724,7 @@ Partial Class Billing_BillingSchedule
                 End If
             Else
                 ls_SortOrderNew = e.SortExpression.ToString & " ASC"
+                Session("LastSortOrder_BS") = "ASC"
             End If
             ' *** Get the column to sort
             Session("LastSortField_BS") = e.SortExpression.ToString
