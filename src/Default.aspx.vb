@@ -63,7 +63,7 @@ Partial Class Mobile_Default
         If Txt_Userid.Text.Trim = "" Then
             lblStatus.Text = "Status: Please enter a valid User ID."
             Exit Sub
-        ElseIf Txt_Userid.Text.ToUpper = "SUPERVISOR" Then
+        ElseIf Txt_Userid.Text.Trim.ToUpper = "SUPERVISOR" Then
             lblStatus.Text = "Status: Supervisor is not allowed to login. Enter a valid Wed Suite User ID."
             Exit Sub
         End If
@@ -121,6 +121,7 @@ Partial Class Mobile_Default
                         Response.Redirect("mNavigator.aspx", True)
                     Else
                         lblStatus.Text = Session("gsMessage")
+                        If Session("gsMessage") & "" <> "" Then Msg = Session("gsMessage")
                         ' On failure the user ID and password are cleared so no half-built login
                         ' stays in the session.
                         Session("gs_UserID") = ""
@@ -157,7 +158,7 @@ Partial Class Mobile_Default
 
         Dim cn As OleDbConnection = Session("cnGlobal")
         If Not cn Is Nothing Then
-            If cn.State = ConnectionState.Open Then If Err.Number <> 0 Then cn.Close()
+            If cn.State = ConnectionState.Open Then cn.Close()
         End If
 
         ' Deletes the export folder and everything in it.
