@@ -137,6 +137,7 @@ Public Class ExpDetails
             Session("ExpenseDetails") = dtRec
 
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "LoadError", "alert('The entries could not be loaded.');", True)
 
         Finally
             strFields = Nothing
@@ -290,6 +291,7 @@ Public Class ExpDetails
             fp_PopulateGrid()
 
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "SaveError", "alert('The changes could not be saved.');", True)
 
         Finally
 
@@ -406,6 +408,7 @@ Public Class ExpDetails
                 End If
             Else
                 strSortExpression = e.SortExpression.ToString & " ASC"
+                Session("EDLastSortOrder") = "ASC"
             End If
             DV = New DataView(CType(Session("ExpenseDetails"), DataTable))
             DV.Sort = strSortExpression
@@ -440,11 +443,12 @@ Public Class ExpDetails
             Dim dtSelected As DataTable = Session("ExpenseDetails")
             Dim drSelected As DataRow = Nothing
 
-            ' PreviousEL holds the index of the row whose memo is in the text box. That memo is
+            ' PreviousEL holds the ELID of the row whose memo is in the text box. That memo is
             ' stored into its row before the newly selected row's memo is loaded.
             If Not Session("PreviousEL") Is Nothing Then
 
-                drSelected = dtSelected.Select("ELID='" & gridED.Items(CType(Session("PreviousEL").ToString, Integer)).Cells(1).Text & "'")(0)
+                Dim drPrevious() As DataRow = dtSelected.Select("ELID='" & Session("PreviousEL").ToString & "'")
+                If drPrevious.Length > 0 Then drSelected = drPrevious(0)
 
                 If Not drSelected Is Nothing Then
                     drSelected.BeginEdit()
@@ -460,7 +464,7 @@ Public Class ExpDetails
 
             If Not gridED.SelectedItem Is Nothing Then
 
-                Session("PreviousEL") = gridED.SelectedItem.ItemIndex
+                Session("PreviousEL") = gridED.SelectedItem.Cells(1).Text
 
                 'Populate the memo textbox from the selected row
                 Try
