@@ -229,7 +229,9 @@ Partial Public Class ExpenseLogPage2
         Catch ex As Exception
 
         Finally
-            dtrCustomLabel.Close()
+            If dtrCustomLabel IsNot Nothing Then
+                dtrCustomLabel.Close()
+            End If
             dtrCustomLabel = Nothing
             cmdCustomLabel.Dispose()
             cmdCustomLabel = Nothing
