@@ -212,7 +212,9 @@ Partial Public Class ExpenseLogPage2
                 ExpenseTaxLabel3.Visible = True
             End If
 
-            chkBillable.Checked = dt.Rows(0).Item("ELBillable") & ""
+            If Not IsDBNull(dt.Rows(0).Item("ELBillable")) Then
+                chkBillable.Checked = dt.Rows(0).Item("ELBillable") & ""
+            End If
 
             TxtCstm1.Text = dt.Rows(0).Item("Other1") & ""
             TxtCstm2.Text = dt.Rows(0).Item("Other2") & ""
@@ -330,6 +332,7 @@ Partial Public Class ExpenseLogPage2
             End If
         Else
             sTmp = e.SortExpression.ToString() & " ASC"
+            Me.Session("EL_LastSortOrder") = "ASC"
         End If
         '---Get the sort command and put it in a session variable
         Me.Session("EL_OrderByEL") = "ORDER BY " & sTmp
