@@ -299,7 +299,7 @@ Partial Public Class ExpenseLogPage2
         ' ShowSubmitted is a one-shot flag and is cleared together with ApprovedBy after its value
         ' is appended.
         If Session("ShowSubmitted") = True Then
-            Session("TCSV_Where") += Session("ApprovedBy")
+            Session("EL_Where") += Session("ApprovedBy")
             Session("ShowSubmitted") = False
             Session("ApprovedBy") = ""
         End If
