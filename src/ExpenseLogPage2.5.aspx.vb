@@ -208,10 +208,11 @@ Partial Public Class ExpenseLogPage2
                     dr2.Close()
                     sSQLBud = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail "
                     sSQLBud = sSQLBud & "ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE "
-                    sSQLBud = sSQLBud & "((BudgetExpense.BudgetID = ?));"
+                    sSQLBud = sSQLBud & "((BudgetExpense.BudgetID = ?) AND (EmployeeGroupDetail.EmployeeID = ?));"
                     cmd.CommandText = sSQLBud
                     cmd.Parameters.Clear()
                     cmd.Parameters.AddWithValue("BudgetID", sBudgetID)
+                    cmd.Parameters.AddWithValue("EmployeeID", pEmployeeID & "")
                     dr2 = cmd.ExecuteReader
                     If Not dr2.Read Then
                         If Not dr2.IsClosed Then dr2.Close()
