@@ -377,7 +377,10 @@ Partial Public Class ExpenseLogPage2
             End If
 
         Catch ex As Exception
-            'no action
+            If txtELTax1.Text.Trim <> "" AndAlso Not IsNumeric(gf_ConvertUSNumToGlobalDecimal(txtELTax1.Text)) Then
+                lcErrorFound = True
+                lcError &= "Invalid value for Tax field." & Chr(13) & Chr(10)
+            End If
         End Try
 
 
@@ -451,7 +454,10 @@ Partial Public Class ExpenseLogPage2
             End If
 
         Catch ex As Exception
-            'no action
+            If txtELTax2.Text.Trim <> "" AndAlso Not IsNumeric(gf_ConvertUSNumToGlobalDecimal(txtELTax2.Text)) Then
+                lcErrorFound = True
+                lcError &= "Invalid value for Tax field." & Chr(13) & Chr(10)
+            End If
         End Try
 
         'Tax3
@@ -521,7 +527,10 @@ Partial Public Class ExpenseLogPage2
             End If
 
         Catch ex As Exception
-            'no action
+            If txtELTax3.Text.Trim <> "" AndAlso Not IsNumeric(gf_ConvertUSNumToGlobalDecimal(txtELTax3.Text)) Then
+                lcErrorFound = True
+                lcError &= "Invalid value for Tax field." & Chr(13) & Chr(10)
+            End If
         End Try
 
         '/////////////
@@ -584,6 +593,9 @@ Partial Public Class ExpenseLogPage2
         Catch ex As OverflowException
             lcErrorFound = True
             lcError &= "Value is too large for Mark Up field." & Chr(13) & Chr(10)
+        Catch ex As InvalidCastException
+            lcErrorFound = True
+            lcError &= "Invalid value for Mark Up field." & Chr(13) & Chr(10)
         End Try
 
         'Check if Expense Sheet available, else proceed normally
@@ -624,6 +636,7 @@ Partial Public Class ExpenseLogPage2
 
             objFsReader = objFsCmd.ExecuteReader
 
+            Try
             If objFsReader.HasRows Then
                 Do While objFsReader.Read()
                     If pIsExisting Then
@@ -869,6 +882,12 @@ Partial Public Class ExpenseLogPage2
 
             End If
 
+            Finally
+                If Not objFsReader Is Nothing Then
+                    objFsReader.Close()
+                End If
+            End Try
+
         Else 'The view is without FS
 
             Session("OldExp") = lcExpID.ToString
@@ -1009,6 +1028,7 @@ Partial Public Class ExpenseLogPage2
         If lcErrorFound Then
             txtMsg.Text = lcError
             txtMsg.Visible = True
+            Return False
         Else
             txtMsg.Visible = False
         End If
@@ -1068,6 +1088,8 @@ Partial Public Class ExpenseLogPage2
                 End If
 
                 lcChgAmt = Convert.ToDecimal(lcCostRate * lcAmount * (1 + (lcMarkUp / 100)) * (1 + ((lcTax1 + lcTax2 + lcTax3) / 100)))
+                lcChgAmt = Math.Round(lcChgAmt, Session("No_Decimals"))
+                txtchgAmt.Text = lcChgAmt
 
             End If
 
@@ -1491,7 +1513,7 @@ Partial Public Class ExpenseLogPage2
 
         If fp_updateEL = True And Session("TurnOffSaveUpdateMsgAlerts") = -1 Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(ExpenseLogPage2), "Alert Message", "<script language=Javascript>window.status='" & lcUpdateMessage & "' </script>")
-        Else
+        ElseIf fp_updateEL = True Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(ExpenseLogPage2), "Alert Message", "<script language=Javascript>alert('" & lcUpdateMessage & "') </script>")
         End If
 
