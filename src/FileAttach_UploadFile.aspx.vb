@@ -16,7 +16,9 @@ Partial Class FileAttach_UploadFile
 
                 Dim myFileB As System.Web.HttpPostedFile = myFile.PostedFile
 
-                If Not myFileB.FileName = "" Then
+                If Not myFileB.FileName = "" AndAlso String.IsNullOrEmpty(CStr(Session("LinkedFilePath"))) Then
+                    ShowUploadError("The upload folder is not set. Please log in again.")
+                ElseIf Not myFileB.FileName = "" Then
                     Dim sPath As String
                     Dim sFilename As String
                     Dim sFName As String
@@ -30,7 +32,9 @@ Partial Class FileAttach_UploadFile
                     End If
 
                     sFilename = myFileB.FileName.Substring( _
-                        myFileB.FileName.LastIndexOf("\") + 1)
+                        myFileB.FileName.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
+                    sFilename = sFilename.TrimEnd("."c, " "c)
+                    If IsServerScriptName(sFilename) Then sFilename &= ".txt"
 
                     sFullPath = sPath & sFilename
                     Dim iDot As Integer = sFilename.LastIndexOf(".")
@@ -83,11 +87,12 @@ Partial Class FileAttach_UploadFile
                         Try
                             gf_ExecuteQuery(CType(Session("CnGlobal"), System.Data.OleDb.OleDbConnection), sSQL)
                         Catch ex As Exception
-
+                            ShowUploadError("The file record could not be saved.")
+                            File.Delete(sFullPath)
                         End Try
 
                     Catch ex As Exception
-
+                        ShowUploadError("The file could not be saved.")
                     End Try
 
                 End If
@@ -104,5 +109,21 @@ Partial Class FileAttach_UploadFile
         (GetType(FileAttach_UploadFile), "Alert Message", _
         "<script language=Javascript> LogoutNavigator(); </script>")
     End Sub
+
+    Private Sub ShowUploadError(ByVal sMsg As String)
+        Page.ClientScript().RegisterClientScriptBlock _
+        (GetType(FileAttach_UploadFile), "Upload Error", _
+        "<script language=Javascript> alert('" & sMsg & "'); </script>")
+    End Sub
+
+    Private Shared Function IsServerScriptName(ByVal sName As String) As Boolean
+        Dim iDot As Integer = sName.LastIndexOf(".")
+        If iDot < 0 Then Return False
+        Dim sExt As String = sName.Substring(iDot).ToLowerInvariant()
+        Dim aBlocked() As String = {".asp", ".aspx", ".asa", ".asax", ".ascx", ".ashx", ".asmx", _
+            ".axd", ".cshtml", ".vbhtml", ".cer", ".cdx", ".shtml", ".shtm", ".stm", _
+            ".svc", ".soap", ".rem", ".master", ".php"}
+        Return Array.IndexOf(aBlocked, sExt) >= 0
+    End Function
 
 End Class
