@@ -186,7 +186,7 @@ Public Class ListNavigator
 
     ''' <summary>
     ''' Sets AllowToUse_Client and AllowToUse_ClientCon from the user's client security string. Any
-    ''' error is swallowed and leaves whatever values were already set.
+    ''' error is swallowed and denies both rights.
     ''' </summary>
     Private Sub fp_GetClientSecurity(ByVal UID As String)
         ' Upper bound 16 gives 17 flags, indexes 0 to 16.
@@ -194,8 +194,7 @@ Public Class ListNavigator
         Dim SecurityBits As String
         Dim i, iTo, j As Short
         Try
-            ' Both rights default to allowed. The supervisor, security off, or an early failure
-            ' all leave them True.
+            ' Both rights default to allowed. The supervisor or security off leave them True.
             Session("AllowToUse_Client") = True
             Session("AllowToUse_ClientCon") = True
             ' Every flag starts as 1, so a field the string does not supply counts as allowed.
@@ -243,7 +242,8 @@ Public Class ListNavigator
 
             End If
         Catch ex As Exception
-
+            Session("AllowToUse_Client") = False
+            Session("AllowToUse_ClientCon") = False
         End Try
     End Sub
 End Class
