@@ -18,13 +18,13 @@ Partial Class ManagementNavExp_ManagementNavExp
         If Not IsPostBack Then
 
             lblVersion.Text = CStr(Session("ls_Version"))
-            ' If a session value is missing, ToString throws here and on the next two label lines,
+            ' If a session value is missing, CStr leaves this and the next two label texts empty,
             ' while the & joins on the Control and Journal labels give just " Control" or "
             ' Journal".
-            lnkProject.Text = Session("gs_Project_CusLabels_0").ToString()
+            lnkProject.Text = CStr(Session("gs_Project_CusLabels_0"))
             lnkProjectControl.Text = Session("gs_Project_CusLabels_0") & " Control"
-            lnkBudget.Text = Session("Budget_CustomLabel").ToString()
-            lnkEstimate.Text = Session("Estimate_CustomLabel").ToString()
+            lnkBudget.Text = CStr(Session("Budget_CustomLabel"))
+            lnkEstimate.Text = CStr(Session("Estimate_CustomLabel"))
             lnkProjectJournal.Text = Session("gs_Project_CusLabels_0") & " Journal"
             ' Each handler returns the script's result, so a false return cancels the link's
             ' postback. The ids and URLs here must match the cases below.
