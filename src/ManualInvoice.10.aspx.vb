@@ -104,7 +104,7 @@ Partial Public Class ManualInvoice
                 If Session("gs_DataProvider").ToString.Trim.ToUpper = "SQL" Then
                     ls_QueryStr += "COALESCE(TETax1, 0) + COALESCE(TETax2, 0) + COALESCE(TETax3, 0)"
                 Else
-                    ls_QueryStr += "IIF(TETax1 = NULL ,0,TETax1) + IIF(TETax2 = NULL ,0,TETax2) + IIF(TETax3 = NULL ,0,TETax3)"
+                    ls_QueryStr += "IIF(TETax1 IS NULL ,0,TETax1) + IIF(TETax2 IS NULL ,0,TETax2) + IIF(TETax3 IS NULL ,0,TETax3)"
                 End If
                 ls_QueryStr += ")/100))*WUD) AS pChargeAmount "
                 ls_QueryStr = ls_QueryStr & "FROM TimeEntry WHERE TEBillStatus='L' AND ProjectID=? AND TEPosted=-1 AND (TEDate BETWEEN "
@@ -171,7 +171,7 @@ Partial Public Class ManualInvoice
                     ' Add item ID and item type done
                     myTable.Rows.Add(lrow_Add)
 
-                    fs_MIDescription(li_tmp) = ls_String
+                    fs_MIDescription(li_tmp) = ls_String & "Extra Time"
                     InvoiceItemAmounts(li_tmp) = 0
                     fs_PercentComplete(li_tmp) = ""
                     InvoiceItemTaxRates(li_tmp) = 0
@@ -298,6 +298,7 @@ Partial Public Class ManualInvoice
 
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "TELoadError", "<script language=Javascript> alert('Web Suite could not load the time entries. Please try again.') </script>")
 
         Finally
 
@@ -402,6 +403,10 @@ Partial Public Class ManualInvoice
 
             ' Bug ID GL #2012
 
+            Dim lbln_METNoItemTax As Boolean = False
+            If CDbl(gf_ExecuteQueryScalar("SELECT METNoItemTax FROM Project WHERE ProjectID = '" + txtProjectID.Text.Trim.Replace("'", "''") + "'", Session("cnGlobal"))) = True Then
+                lbln_METNoItemTax = True
+            End If
             cmdDetail = New OleDb.OleDbCommand(ls_QueryStr, CType(Session("cnGlobal"), OleDb.OleDbConnection))
             cmdDetail.Parameters.AddWithValue("?", txtProjectID.Text.Trim())
             datareader = cmdDetail.ExecuteReader
@@ -409,10 +414,6 @@ Partial Public Class ManualInvoice
             li_tmp = fi_RowNum
             Dim lb_Flag As Boolean = True ' Flag to display the BS item total first
             Dim ls_tmp As String
-            Dim lbln_METNoItemTax As Boolean = False
-            If CDbl(gf_ExecuteQueryScalar("SELECT METNoItemTax FROM Project WHERE ProjectID = '" + txtProjectID.Text.Trim.Replace("'", "''") + "'", Session("cnGlobal"))) = True Then
-                lbln_METNoItemTax = True
-            End If
 
             While datareader.Read
                 If chkShowDates.Checked = True Then
@@ -438,7 +439,7 @@ Partial Public Class ManualInvoice
                     ' Add item ID and item type done
                     myTable.Rows.Add(lrow_Add)
 
-                    fs_MIDescription(li_tmp) = ls_String
+                    fs_MIDescription(li_tmp) = ls_String & "Expenses"
                     InvoiceItemAmounts(li_tmp) = 0
                     fs_PercentComplete(li_tmp) = ""
                     InvoiceItemTaxRates(li_tmp) = 0
@@ -570,6 +571,7 @@ Partial Public Class ManualInvoice
             fi_LastRowNum = fi_RowNum
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "ELLoadError", "<script language=Javascript> alert('Web Suite could not load the expenses. Please try again.') </script>")
 
         Finally
 
