@@ -17,7 +17,14 @@ Imports CrystalDecisions.ReportAppServer.Controllers
 Partial Public Class ManualInvoice
     Inherits System.Web.UI.Page
 
-    Private Shared fs_CurrClientID As String
+    Private Shared Property fs_CurrClientID As String
+        Get
+            Return DirectCast(HttpContext.Current.Session("MInvCurrClientID"), String)
+        End Get
+        Set(ByVal value As String)
+            HttpContext.Current.Session("MInvCurrClientID") = value
+        End Set
+    End Property
     'Usage : It used to become true when Manual invoice time and expense details link
     'Check this var. in the page-load event
 
@@ -167,6 +174,7 @@ Partial Public Class ManualInvoice
         Dim ls_Message As String
         Dim li_Count As Integer
         Dim lb_NewInv As Boolean
+        Dim lb_Logged As Boolean
 
 
         ff_process = False
@@ -237,6 +245,7 @@ Partial Public Class ManualInvoice
             ls_UpdateQuery = "UPDATE ProjectJournal SET LinkID='" & txtInv.Text.Replace("'", "''") & "' WHERE LinkID='ManInv{}'"
             If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_UpdateQuery) > 0 Then
                 WriteToEventLogFile(Session("gs_UserID").ToString(), "Manual Invoice", "Bill", txtProjectID.Text)
+                lb_Logged = True
             End If
         End If
         ' The invoice is counted as processed once fp_AddNewInv and the relink have run. A failure
@@ -259,7 +268,9 @@ Partial Public Class ManualInvoice
         End If
 
         Try
-            WriteToEventLogFile(Session("gs_UserID").ToString(), "Manual Invoice", "Bill", txtProjectID.Text)
+            If lb_Logged = False Then
+                WriteToEventLogFile(Session("gs_UserID").ToString(), "Manual Invoice", "Bill", txtProjectID.Text)
+            End If
         Catch ex As Exception
 
         End Try
