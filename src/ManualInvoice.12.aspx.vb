@@ -38,7 +38,7 @@ Partial Public Class ManualInvoice
                                                            Me.ddYear.SelectedValue)
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         Dim ldr_row As DataRow = Nothing
@@ -409,7 +409,7 @@ Partial Public Class ManualInvoice
             '*****************************************
 
         Catch excCollection As Exception
-            Exit Try
+            Throw
 
         Finally
             'Cleanup
@@ -475,7 +475,7 @@ Partial Public Class ManualInvoice
                 Exit Sub
             End If
         Catch excdbe As Exception
-            Exit Try
+            Throw
         Finally
         End Try
     End Sub
