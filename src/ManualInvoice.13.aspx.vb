@@ -14,7 +14,7 @@ Imports CrystalDecisions.Shared
 
 Partial Public Class ManualInvoice : Inherits System.Web.UI.Page
 
-    Private Shared fg_CurrTransID As Guid
+    Private fg_CurrTransID As Guid
 
     Private Sub fp_CalcInvTotals(ByRef transaction As Guid, ByRef project As String, ByRef rsTrans2 As DataTable)
         Dim rsData As New DataSet()
@@ -46,7 +46,7 @@ Partial Public Class ManualInvoice : Inherits System.Web.UI.Page
         Dim gsngTotRetAmtApplied As Double
         Dim dblOwedToDate As Double
         Dim dbHoursBilltoDate As Double
-        Dim lngTotalHoursBilled As Long
+        Dim lngTotalHoursBilled As Double
         Dim gsngServiceChargeBilledToDate As Double
         Dim gsngExpensesBilledToDate As Double
         Dim gsngServiceTaxBilledToDate As Double
@@ -131,7 +131,7 @@ Partial Public Class ManualInvoice : Inherits System.Web.UI.Page
                         If (CDate(dtLastBill) < rsData.Tables("Trans").Rows(i).Item("InvoiceDate")) Or ((dtLastBill = CStr(rsData.Tables("Trans").Rows(i).Item("InvoiceDate"))) And (UCase(gstrLastInvNum) <= UCase(rsData.Tables("Trans").Rows(i).Item("TransactionInvNum")))) Then
                             gstrLastInvNum = rsTrans.Rows(i).Item("TransactionInvNum")
                             dtLastBill = rsTrans.Rows(i).Item("InvoiceDate")
-                            tempstr = CStr(rsTrans.Rows(i).Item("TransactionInvBillAmt")) & ""
+                            tempstr = rsTrans.Rows(i).Item("TransactionInvBillAmt") & ""
                             If tempstr = "" Then tempstr = "0"
                             gsngLastAmountBilled = tempstr
                             strLastBillDate = dtLastBill
@@ -203,6 +203,7 @@ Partial Public Class ManualInvoice : Inherits System.Web.UI.Page
             sSql = sSql & "From ExpenseLog "
             sSql = sSql & "WHERE (((ExpenseLog.TransactionID)= '" & transaction.ToString & "') AND "
             sSql = sSql & "((ExpenseLog.ElBilled)='P'));"
+            cmdPayment.CommandText = sSql
             If Not IsDBNull(cmdPayment.ExecuteScalar()) Then
                 lngTotalHoursBilled = cmdPayment.ExecuteScalar()
                 dblServiceCharge = dblServiceCharge + lngTotalHoursBilled
