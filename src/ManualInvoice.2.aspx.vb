@@ -227,9 +227,8 @@ Partial Public Class ManualInvoice
         If Session("MInvdtBudget") Is Nothing Then
 
             Try
-                ' AND binds before OR, so rows with NULL status are listed whatever isEstimate
-                ' holds.
-                ls_sqlText = "SELECT BudgetID FROM Budget WHERE (status IS NULL OR status = 'Active' and isEstimate = 0) ORDER BY BudgetID;"
+                ' Rows with NULL or Active status are listed only when they are not estimates.
+                ls_sqlText = "SELECT BudgetID FROM Budget WHERE (status IS NULL OR status = 'Active') and isEstimate = 0 ORDER BY BudgetID;"
                 With sql_cmd
                     .Connection = CType(Session("cnGlobal"), OleDbConnection)
                     .CommandType = CommandType.Text
@@ -254,6 +253,8 @@ Partial Public Class ManualInvoice
                 ' Cached only after a successful bind.
                 Session("MInvdtBudget") = dtBudget
             Catch ex As Exception
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "BudgetLoadError", "<script language=Javascript> alert('" & _
+                    "Web Suite could not load the Budgets. Please try again.') </script>")
             End Try
         Else
             With ddBudget
@@ -344,6 +345,8 @@ Partial Public Class ManualInvoice
                 lb_OK = True
                 Session("MInvdtProject") = dtProject
             Catch ex As Exception
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "ProjectLoadError", "<script language=Javascript> alert('" & _
+                    "Web Suite could not load the Projects. Please try again.') </script>")
             End Try
         End If
     End Sub
