@@ -89,6 +89,7 @@ Partial Public Class ManualInvoice
             If laSecurity(8) = 0 Then Session("AllowPrint_BR") = False
             If laSecurity(9) = 0 Then Session("ApplyRetainer_BR") = False
             If laSecurity(10) = 0 Then Session("ApplyDiscount_BR") = False
+            If laSecurity(11) = 0 Then Session("AllowCreateDraftInv_BR") = False
             ' With fewer than 5 paid users, employee control is always skipped, whatever flag
             ' 12 says. Otherwise any nonzero flag 12 means skip.
             If TimeLockRegLic.gvi_NumOfPaidUsers < 5 Then
@@ -166,9 +167,9 @@ Partial Public Class ManualInvoice
         If Session("MInvdtEstimate") Is Nothing Then
             Try
 
-                ' AND binds tighter than OR, so rows with a NULL status are listed whatever
-                ' their isEstimate value.
-                lcsql = "SELECT BudgetID,BudgetGroupDesc FROM Budget WHERE (status IS NULL OR status = 'Active' AND isEstimate = -1) ORDER BY BudgetID;"
+                ' Rows with a NULL or Active status are listed only when they are
+                ' estimates.
+                lcsql = "SELECT BudgetID,BudgetGroupDesc FROM Budget WHERE ((status IS NULL OR status = 'Active') AND isEstimate = -1) ORDER BY BudgetID;"
                 With cmdTemp
                     .Connection = Session("cnGlobal")
                     .CommandType = CommandType.Text
@@ -203,6 +204,8 @@ Partial Public Class ManualInvoice
 
             Catch ex As Exception
                 ' IGNORE ERROR
+            Finally
+                If llrstemp IsNot Nothing AndAlso Not llrstemp.IsClosed Then llrstemp.Close()
             End Try
         Else
 
