@@ -97,7 +97,7 @@ Partial Class ManualInvoice
         Dim dblLaborAmt As Double
         Dim dblLaborTot As Double
 
-        Do While dReader.Read
+        Do While dReader IsNot Nothing AndAlso dReader.Read
             'Labor Items
             'Initialize Values
             dblLaborAmt = 0
@@ -197,7 +197,7 @@ Partial Class ManualInvoice
         Dim dblStdMargin As Double
         Dim rowExp As DataRow
 
-        Do While dReader.Read
+        Do While dReader IsNot Nothing AndAlso dReader.Read
             'Expense Items
             'Initialize Values
             dblExpUnits = 0
@@ -342,6 +342,8 @@ Partial Class ManualInvoice
                 End If
             End If
 
+            fs_ItemID.Item(i) = dReader("ExpID") & ""
+            fs_ItemType.Item(i) = "0"
             fb_ExpFlag.Item(i) = True
             fb_Memo.Item(i) = ""
 
