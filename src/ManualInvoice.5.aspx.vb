@@ -5,8 +5,6 @@ Imports System.Data.OleDb
 Partial Public Class ManualInvoice
     Inherits System.Web.UI.Page
 
-    Private Shared bToggle As Boolean
-
     Private Sub fp_CreateInvFromEstimate(ByVal pstrEstimateID As String)
 
         'Populate table with budget activities and expenses from a certain estimate.  This really can't happen in the middle of an actual invoice because everything is tracked by row index number to allow deletion of lines in the grid but this is still implemented for usability incase the change is made to allow a budgetid to be an invoice number.
@@ -166,8 +164,8 @@ Partial Public Class ManualInvoice
                 Else
 
                     dblMIAmt = CDbl(dtrManualInv2("BEUnits")) * CDbl(dtrManualInv2("BEAmt"))
-                    dblMIPercentTot = dblMIAmt
                     If IsDBNull(dtrManualInv2("BEMarkUp")) = False Then dblMIAmt = dblMIAmt * (1 + (dtrManualInv2("BEMarkUp") / 100))
+                    dblMIPercentTot = dblMIAmt
                     If IsDBNull(dtrManualInv2("BETax1_Rate")) = False Then dblMIRate = dtrManualInv2("BETax1_Rate")
                     If IsDBNull(dtrManualInv2("BETax2_Rate")) = False Then dblMIRate = dblMIRate + dtrManualInv2("BETax2_Rate")
                     If IsDBNull(dtrManualInv2("BETax3_Rate")) = False Then dblMIRate = dblMIRate + dtrManualInv2("BETax3_Rate")
@@ -389,12 +387,12 @@ Partial Public Class ManualInvoice
             dv = myTable.DefaultView
 
             If sortField <> "" Then
-                If bToggle Then
+                If CBool(ViewState("SortToggle")) Then
                     dv.Sort = sortField & " DESC "
                 Else
                     dv.Sort = sortField & " ASC "
                 End If
-                bToggle = Not bToggle
+                ViewState("SortToggle") = Not CBool(ViewState("SortToggle"))
 
             End If
 
