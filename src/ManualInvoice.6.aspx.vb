@@ -151,14 +151,14 @@ Partial Public Class ManualInvoice
                     Dim dCalc As Decimal = Decimal.Parse((Decimal.Divide(Decimal.Parse(sPercent, System.Globalization.NumberStyles.Currency), 100) * (CDec(lblTotal.Text) + CDec(txtRetainage.Text))), System.Globalization.NumberStyles.Currency)
 
                     ' A MaxRetainageAmt of 0 means there is no cap. The cap test compares the new
-                    ' amount with the full max, not with what remains. For example, with max 80,
+                    ' amount with what remains of the max. For example, with max 80,
                     ' calc 93 and 20 already retained, the field becomes 60.
-                    If Decimal.Parse(sMaxRetainage, System.Globalization.NumberStyles.Currency) = 0 OrElse dCalc <= Decimal.Parse(sMaxRetainage, System.Globalization.NumberStyles.Currency) Then
+                    If Decimal.Parse(sMaxRetainage, System.Globalization.NumberStyles.Currency) = 0 OrElse dCalc <= Decimal.Parse(sMaxRetainage, System.Globalization.NumberStyles.Currency) - CDec(sRetained) Then
                         'Percent is less than max or there is no max, use percent
                         txtRetainage.Text = Decimal.Parse(dCalc, System.Globalization.NumberStyles.Currency)
                     Else
                         'Percent is greater than max, use what remains of the max
-                        txtRetainage.Text = Decimal.Parse(CDec(sMaxRetainage) - CDec(sRetained), System.Globalization.NumberStyles.Currency)
+                        txtRetainage.Text = Decimal.Parse(Math.Max(0D, CDec(sMaxRetainage) - CDec(sRetained)), System.Globalization.NumberStyles.Currency)
 
                     End If
 
@@ -279,20 +279,17 @@ Partial Public Class ManualInvoice
 
             End With 'End OledbCmds
 
-            'Get the project retainer from the project data table; this should already be available
-            Dim dProRet As Double = dr(0)("ProjectConRetainer")
-
             'Calculate the available amounts
             Dim dProjRetAva As Double = dRetInvPaid - dRetAmtApp
 
-            ' Available = paid - applied. For example, 1000 - 650 = 350. A DBNull
-            ' ProjectConRetainer above throws before this point and leaves both fields unchanged.
+            ' Available = paid - applied. For example, 1000 - 650 = 350.
             txtRetAva.Text = FormatCurrency(dProjRetAva)
             txtClientRetainer.Text = FormatCurrency(CStr(dCliRetInvPaid - dCliRetAmtApp))
 
 
         Catch ex As Exception
-
+            txtRetAva.Text = FormatCurrency(0)
+            txtClientRetainer.Text = FormatCurrency(0)
         Finally
             ' Disposing the command leaves the shared session connection open for other calls.
             OleCmd.Dispose()
@@ -502,7 +499,7 @@ Partial Public Class ManualInvoice
 
                     sngLine1 = sngLine3 & sngLine1
 
-                    lblClient.Text = sngLine1.Replace("&", "&&")
+                    lblClient.Text = sngLine1
                 End While
 
             End With
