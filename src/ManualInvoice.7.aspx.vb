@@ -52,10 +52,10 @@ Partial Public Class ManualInvoice
             lblBalDue.Text = ""
             txtMemo.Text = ""
 
-            ' If the session holds no table, Clear throws and the outer Catch silently ends the
-            ' reset, skipping the permission and journal steps below.
+            ' If the session holds no table, there is nothing to clear and the reset continues
+            ' with the permission and journal steps below.
             myTable = CType(Session("MInvmyTable"), DataTable)
-            myTable.Clear()
+            If myTable IsNot Nothing Then myTable.Clear()
 
             fp_ResetGlobalVariables(False)
 
@@ -72,7 +72,11 @@ Partial Public Class ManualInvoice
             fi_CurrBSProcessed = 0
 
             'Allow User to modify invoice # if the user has access rights
-            GetNewInvNumberMI()
+            Try
+                GetNewInvNumberMI()
+            Catch ex As Exception
+
+            End Try
             ' The proposed number is filled in before editing rights decide whether the user may
             ' change it.
             txtInv.Enabled = CBool(Session("AllowUpdate_BR"))
@@ -258,7 +262,11 @@ Partial Public Class ManualInvoice
 
             txtProjectID.Text = CStr(Session("TEProjID"))
             txtInv.Text = CStr(Session("TEInvNO"))
-            ddInvNum.SelectedValue = CStr(Session("TransID"))
+            Try
+                ddInvNum.SelectedValue = CStr(Session("TransID"))
+            Catch ex As Exception
+
+            End Try
             txtInv.Attributes("InvNoWithBraces") = CStr(Session("TEInvNoBraces"))
 
             ' Each checkbox restore has its own Try, so an unconvertible session value leaves that
@@ -284,12 +292,16 @@ Partial Public Class ManualInvoice
             ddMonth.SelectedValue = CInt(Today.Month).ToString
             ddday.SelectedValue = CInt(Today.Day).ToString
             ddYear.SelectedValue = CInt(Today.Year).ToString
-            ddTEDayFrom.SelectedValue = CInt(ldt_From.Day).ToString
-            ddTEMonthFrom.SelectedValue = CInt(ldt_From.Month).ToString
-            ddTEYearFrom.SelectedValue = CInt(ldt_From.Year).ToString
-            ddTEDayTo.SelectedValue = CInt(ldt_TO.Day).ToString
-            ddTEMonthTo.SelectedValue = CInt(ldt_TO.Month).ToString
-            ddTEYearTo.SelectedValue = CInt(ldt_TO.Year).ToString
+            Try
+                ddTEDayFrom.SelectedValue = CInt(ldt_From.Day).ToString
+                ddTEMonthFrom.SelectedValue = CInt(ldt_From.Month).ToString
+                ddTEYearFrom.SelectedValue = CInt(ldt_From.Year).ToString
+                ddTEDayTo.SelectedValue = CInt(ldt_TO.Day).ToString
+                ddTEMonthTo.SelectedValue = CInt(ldt_TO.Month).ToString
+                ddTEYearTo.SelectedValue = CInt(ldt_TO.Year).ToString
+            Catch ex As Exception
+
+            End Try
             ddPrevInvoice.SelectedValue = ""
             lblTotal.Text = FormatCurrency("0")
             lblsubtotal.Text = FormatCurrency("0")
@@ -298,8 +310,8 @@ Partial Public Class ManualInvoice
             mskDisc.Text = ""
             mskPaidToday.Text = ""
             mskRetainer.Text = ""
-            txtRetAva.Text = ""
-            txtClientRetainer.Text = ""
+            txtRetAva.Text = Session("MIProjRetAva") & ""
+            txtClientRetainer.Text = Session("MIClientRet") & ""
             txtServiceAmt.Text = ""
             txtExpAmt.Text = ""
             lblBalDue.Text = ""
