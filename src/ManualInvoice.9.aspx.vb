@@ -181,6 +181,7 @@ Partial Public Class ManualInvoice
             fp_CalcArrayTotsLoop()
 
         Catch ex As Exception
+            Throw
         Finally
             tRow = Nothing
             drInv = Nothing
@@ -312,6 +313,7 @@ Partial Public Class ManualInvoice
             OleCmd.ExecuteNonQuery()
 
         Catch ex As Exception
+            Throw
 
         Finally
             OleCmd.Dispose()
@@ -360,6 +362,7 @@ Partial Public Class ManualInvoice
             OleCmd.ExecuteNonQuery()
 
         Catch ex As Exception
+            Throw
 
         Finally
             OleCmd.Dispose()
