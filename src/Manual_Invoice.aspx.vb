@@ -103,7 +103,7 @@ Partial Public Class ManualInvoice
                 fp_CreateInvFromBudget(ddBudget.Text)
                 DoOnceFlg = False
             End If
-            FoundRow = CType(Session("MInvdtProject"), DataTable).Select("ProjectID = '" & Trim(txtProjectID.Text) & "'")
+            FoundRow = CType(Session("MInvdtProject"), DataTable).Select("ProjectID = '" & Replace(Trim(txtProjectID.Text), "'", "''") & "'")
             Me.txtExemptItemTax.Text = "0"
             If FoundRow.Length > 0 Then
                 fp_GetClientInfo(Trim(FoundRow(0)("ClientID")), "")
@@ -169,6 +169,7 @@ Partial Public Class ManualInvoice
     End Sub
 
     Protected Sub lnkClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkClose.Click
+        fp_SaveDisplaySettings()
         MaintainScrollPositionOnPostBack = False
         Dim cs As ClientScriptManager = Page.ClientScript
         cs.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language=Javascript> LogoutNavigator(); </script>")
@@ -372,7 +373,7 @@ Partial Public Class ManualInvoice
         Dim ssql As String
         Dim GetTransID As String
         ssql = "SELECT TransactionID FROM TransactionTable WHERE (TransactionInvNum = '" & Replace(txtInv.Text.Trim, "'", "''") & "') "
-        ssql = ssql & "AND (PAYID IS NULL) AND (TransactionManInv = -1);"
+        ssql = ssql & "AND (PAYID IS NULL) AND (TransactionManInv = -1 or TransactionManInv = 1);"
         GetTransID = gf_ExecuteQueryScalar(ssql, Session("cnGlobal"))
 
         If GetTransID = "" Then Exit Function
