@@ -117,6 +117,18 @@ Partial Public Class MoreReports
 
         Catch ex As Exception
             Session("fb_SkipEmployeeControl") = False
+            Session("AllowToUse_MoreReport") = False
+            Session("AllowUpdate_MoreReport") = False
+            Session("AllowDelete_MoreReport") = False
+            Session("AllowAddNew_MoreReport") = False
+            If Not TypeOf ex Is System.Threading.ThreadAbortException Then
+                MaintainScrollPositionOnPostBack = False
+                Response.Write("<center><font face=Arial><b>You don't have Web Suite permissions " & _
+                "to access this page" & _
+                "<br>Please contact your System Administrator." & _
+                "<br>Thank You!")
+                Response.End()
+            End If
         End Try
     End Sub
     Private Sub fp_subFillReportGrps(ByVal strReportDir As String)
@@ -160,8 +172,8 @@ Partial Public Class MoreReports
         objCurNode = ReportTree.SelectedNode
         Dim strSelectedReportPath As String = objCurNode.ValuePath
         ' ValuePath joins node values with "/", e.g. "Reports/Billing/Invoice.rpt". The root
-        ' "Reports" has no separator and is ignored.
-        If strSelectedReportPath.IndexOf("/") < 0 Then
+        ' "Reports" has no separator and is ignored, as are folder nodes below it.
+        If strSelectedReportPath.IndexOf("/") < 0 OrElse objCurNode.Depth < 2 Then
             Exit Sub
         End If
         ' Keeping the leading separator gives "\Billing\Invoice.rpt", which appends directly to
@@ -558,11 +570,12 @@ Partial Public Class MoreReports
         conTemp = CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection).GetSchema("Tables")
         With oReportController
             For liCnt1 = 0 To .Database.Tables.Count - 1
+                intArrayNum = 0
                 For li_Cnt2 = 0 To conTemp.Rows.Count - 1
                     ' Column 2 of the OLE DB "Tables" schema holds the table name.
                     If .Database.Tables(liCnt1).Name = conTemp.Rows(li_Cnt2)(2) Then
-                        ' Once a match sets intArrayNum to 99 it is not reset. Only a report table
-                        ' that misses before any match reaches the handler, with code 99 (the
+                        ' intArrayNum is cleared for each report table, so any report table
+                        ' without a match reaches the handler, with code 99 (the
                         ' array size).
                         intArrayNum = 99
                         Exit For
@@ -646,6 +659,11 @@ NextField:
         Exit Sub
 
 ErrorHandler:
+        If oReportController IsNot Nothing Then
+            oReportController.Close()
+            oReportController.Dispose()
+            oReportController = Nothing
+        End If
         If intErrorCode = 504 Then
             strErrorString = " BillQuick could not locate the following file" & vbLf & vbLf
             strErrorString = strErrorString & strCurrentReportPath & vbLf & vbLf
@@ -656,6 +674,7 @@ ErrorHandler:
             strErrorString = strErrorString & New String(CType("Not a BillQuick compatible Report file", Char())) & _
             ".Please ask your system administrator to contact technical support immediately."
         End If
+        ClientScript.RegisterStartupScript(Me.GetType(), "ReportError", "alert('" & strErrorString.Replace("\", "\\").Replace("'", "\'").Replace(vbLf, "\n") & "');", True)
 
     End Sub
 
