@@ -69,9 +69,9 @@ Partial Public Class MoreReports
                     ' drops rows that come out identical from both tables.
                     lcSrcFld &= " ORDER BY ID;"
                 Else
-                    lcSrcFld = "SELECT ActivityID +' |. ' +  ActivityDescription as ID FROM Activity WHERE isInActive=0 "
+                    lcSrcFld = "SELECT ActivityID +' |. ' +  ActivityDescription as ID FROM Activity WHERE (isInActive=0 OR isInActive IS NULL) "
                     lcSrcFld &= "UNION "
-                    lcSrcFld &= "SELECT ExpID +' |. ' + ExpDescription as ID FROM Expense WHERE isInActive=0 ORDER BY ID;"
+                    lcSrcFld &= "SELECT ExpID +' |. ' + ExpDescription as ID FROM Expense WHERE (isInActive=0 OR isInActive IS NULL) ORDER BY ID;"
                 End If
 
 
@@ -90,7 +90,7 @@ Partial Public Class MoreReports
                     lcSrcFld &= " AND (isInActive = 0 OR isInActive IS NULL) "
                     lcSrcFld &= " ORDER BY ActivityID "
                 Else
-                    lcSrcFld = "SELECT ActivityID +' |. ' + ActivityDescription AS ID FROM Activity WHERE isInActive=0 ORDER BY ActivityID;"
+                    lcSrcFld = "SELECT ActivityID +' |. ' + ActivityDescription AS ID FROM Activity WHERE (isInActive=0 OR isInActive IS NULL) ORDER BY ActivityID;"
                 End If
 
                 Key = "ActivityID"
