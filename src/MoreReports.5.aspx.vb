@@ -261,6 +261,7 @@ CompleteEntry:
         Dim fieldFound As Boolean
         ' The report file is loaded anew on every call, once per filter checked.
         Dim crReportDocument As New ReportDocument()
+        Try
         crReportDocument.Load(ReportFile)
         Dim crReportClientDoc As ISCDReportClientDocument
         crReportClientDoc = crReportDocument.ReportClientDocument
@@ -282,6 +283,9 @@ CompleteEntry:
 
         ' Matches the alias the report uses for the table, not necessarily its database name.
         Dim crDBTableIndex As Short = crDBTables.FindByAlias(tableName)
+        If crDBTableIndex = -1 Then
+            Return False
+        End If
 
         Dim crDBTable As CrystalDecisions.ReportAppServer.DataDefModel.Table
         crDBTable = crDBTables.Item(crDBTableIndex)
@@ -296,9 +300,11 @@ CompleteEntry:
         Else
             fieldFound = True
         End If
+        Finally
         crReportDocument.Dispose()
         crReportDocument.Close()
         crReportDocument = Nothing
+        End Try
         Return fieldFound
     End Function
 
