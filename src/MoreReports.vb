@@ -378,7 +378,7 @@ Partial Public Class MoreReports
                     ' rows to a single row.
                     ls_SQL = "Select DISTINCT ParentProjectID,Q.ProjectName"
                     ls_SQL = ls_SQL & ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValueNeeded & " as CustomValues, " & li_UseNumericComboValue & " as IsNumericValue "
-                    ls_SQL = ls_SQL & " FROM Project INNER JOIN (Select ProjectID,ProjectName FROM Project ) AS Q ON Project.ParentProjectID=Q.ProjectID WHERE ProjectIsPhase IS NOT NULL OR ProjectIsPhase = 0 ;"
+                    ls_SQL = ls_SQL & " FROM Project INNER JOIN (Select ProjectID,ProjectName FROM Project ) AS Q ON Project.ParentProjectID=Q.ProjectID WHERE ProjectIsPhase IS NULL OR ProjectIsPhase = 0 ;"
 
                 Case "Fee Schedule ID", "Project Fee Schedule"
 
