@@ -88,7 +88,7 @@ Partial Public Class MoreReports
         OptDiscrete1.Checked = False
         OptDiscrete2.Checked = False
         OptDiscrete3.Checked = False
-        OptDiscrete3.Checked = False
+        OptDiscrete4.Checked = False
 
         ' No DataBind follows, so rows already bound stay in the grid's view state; hiding pnlgrid
         ' below keeps them from rendering.
