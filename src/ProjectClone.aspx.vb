@@ -182,6 +182,7 @@ Partial Public Class ProjectClone
 
                 'Start of CloneCarrying child Phase 
 
+                If ff_IsDuplicateProjectID(txtCloneCode.Text.Trim & ":") Then Exit Sub
                 dr = dt.NewRow
                 ' Every column is copied from the source row first, then the identity, status,
                 ' name and memo columns are overwritten.
@@ -200,7 +201,7 @@ Partial Public Class ProjectClone
                 dt.Rows.Add(dr)
                 ' Rows loaded by Fill are unchanged, so Update inserts only the newly added row.
                 odaCloneProj.Update(dt)
-                gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), txtCloneID.Text, "Project", Session("gs_DataProvider"), "")
+                gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), txtCloneCode.Text.Trim & ":", "Project", Session("gs_DataProvider"), "")
 
                 Dim strNewPCloneID As String = Trim(Session("ProjectID").ToString)
 
@@ -226,6 +227,11 @@ Partial Public Class ProjectClone
                 ' The builder is recreated so its insert command follows the new select text.
                 ocb = New OleDbCommandBuilder(odaCloneProj)
                 odaCloneProj.Fill(dt)
+                Dim dicNewIDs As New Dictionary(Of String, String)
+                Dim lstNewIDs As New List(Of String)
+                For intCnt1 = 0 To dt.Rows.Count - 1
+                    dicNewIDs(dt.Rows(intCnt1)("ProjectID").ToString) = txtCloneCode.Text & ":" & intCnt1 + 1
+                Next
                 For intCnt1 = 0 To dt.Rows.Count - 1
                     dr = dt.NewRow
                     dr.ItemArray = dt.Rows(intCnt1).ItemArray
@@ -249,10 +255,12 @@ Partial Public Class ProjectClone
                         Exit For
                     Next j
                     ' A count of 1 means the parent was the main project, so the copy hangs under
-                    ' "ABC:". Otherwise, with a count of 2, the parent becomes "ABC:2" and the
-                    ' row's own ID becomes "ABC:21".
+                    ' "ABC:". Otherwise the parent becomes the new ID given to the copied parent
+                    ' row, and the row keeps its own numbered ID.
                     If ParentCnt = 1 Then
                         dr("ParentProjectID") = strAnms & ":"
+                    ElseIf dicNewIDs.ContainsKey(strOldID) Then
+                        dr("ParentProjectID") = dicNewIDs(strOldID)
                     Else
                         dr("ParentProjectID") = txtCloneCode.Text & ":" & ParentCnt
                         dr(0) = txtCloneCode.Text & ":" & ParentCnt & CStr(1)
@@ -265,10 +273,13 @@ Partial Public Class ProjectClone
                         dr("ProjectMemo") = ""
                     End If
                     dt.Rows.Add(dr)
-                    gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), txtCloneCode.Text & ":" & intCnt1, "Project", Session("gs_DataProvider"), "")
+                    lstNewIDs.Add(dr(0).ToString)
                 Next
                 ' All copied phases are inserted in one Update after the loop.
                 odaCloneProj.Update(dt)
+                For Each strNewID As String In lstNewIDs
+                    gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), strNewID, "Project", Session("gs_DataProvider"), "")
+                Next
                 dt.Clear()
             Else
                 dt.Clear()
@@ -416,6 +427,7 @@ Partial Public Class ProjectClone
                             build.Append("'" & Replace(drChildren1("ProjectID").ToString, "'", "''") & "',")
                         Loop
                     End If
+                    drChildren1.Close()
                 Loop
                 ' Resetting the index and clearing the list ends the outer loop after one pass, so
                 ' the walk only goes two levels deep.
@@ -430,6 +442,7 @@ Partial Public Class ProjectClone
             strOutID = build.ToString()
             Return strOutID
         Catch ex As Exception
+            Throw
         Finally
             ' The readers are closed here because both share the session connection, and an open
             ' reader would block later commands on it.
