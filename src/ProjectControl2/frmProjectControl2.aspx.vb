@@ -53,6 +53,20 @@ Namespace ProjectControl2
             Obj_ProjCtrl2.ProjectID = txtProject.Text
             Obj_ProjCtrl2.ExpenseID = txtExpense.Text
             Obj_ProjCtrl2.ActivityID = txtActivity.Text
+            If txtActivity.Text <> "" Then
+                If txtIsGroup.Text.Trim = "IsGroup" Then
+                    Obj_ProjCtrl2.IsGroup = True
+                Else
+                    Obj_ProjCtrl2.IsGroup = False
+                End If
+            End If
+            If txtExpense.Text <> "" Then
+                If txtIsGroup.Text.Trim = "IsGroup" Then
+                    Obj_ProjCtrl2.IsExpGroup = True
+                Else
+                    Obj_ProjCtrl2.IsExpGroup = False
+                End If
+            End If
             If Not txtControlHours.Text.Trim.Equals(String.Empty) Then
                 Obj_ProjCtrl2.ControlHours = txtControlHours.Text
             End If
@@ -103,6 +117,12 @@ Namespace ProjectControl2
                 Exit Sub
             End If
             'END: AA-206
+            If Session("gb_SecurityOn") = True Then
+                If Session("PCSecurity")(0) = 0 Then
+                    Response.Write("<left><font face=Arial><b>You don't have Web Suite Permissions to access this page.<br>Please contact your System Administrator.<br>Thank You!")
+                    Response.End()
+                End If
+            End If
             If Obj_ProjCtrl2 Is Nothing Then
                 If Session("gs_DataProvider").ToUpper = "JET" Then
                     Obj_ProjCtrl2 = New EmployeeProjectData(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), DORVEDOR_DataBaseType.MSAccess)
@@ -500,6 +520,7 @@ Namespace ProjectControl2
                 lnkUpdate.Enabled = False
             End If
             Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Alert1Message", "<script language=Javascript>alert('" & Obj_ProjCtrl2.ConfirmationMessage & "') </script>")
+            WriteToEventLogFile(Session("gs_UserID").ToString, "Project Control", "Delete", txtProject.Text)
         End Sub
         Protected Sub txtProject_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtProject.TextChanged
 
@@ -518,7 +539,7 @@ Namespace ProjectControl2
                 txtActivity.Text = String.Empty
                 txtEmployee.Text = String.Empty
                 txtControlUnits.Text = String.Empty
-                txtControlUnits.Text = String.Empty
+                txtControlHours.Text = String.Empty
                 btnSave.Enabled = True
                 lnkSave.Enabled = True
                 Session("ProjCtrl2EV") = objp.GetDataTable(DORVEDOR_TableName.EmpVen, DORVEDOR_Status.Active, DORVEDOR_CallingPage.TimeCardPage)
