@@ -87,11 +87,13 @@ Partial Public Class PurchaseOrder_PurchaseOrder
                 drGetR1 = cmdGetR1.ExecuteReader()
                 ' The first matching row wins and ends the function. The row order is not set by
                 ' the query, so overlapping direct and group rows can give either rate.
+                Using drGetR1
                 While drGetR1.Read()
                     billRate = drGetR1.Item("FSBillRate")
                     CostRate = drGetR1.Item("FSCostRate")
                     Return True
                 End While
+                End Using
 
             End If
             sSql = "Select AC_CostRate, AC_BillRate from Activity where ActivityID='" & Replace(ActivityId, "'", "''") & "'"
@@ -99,11 +101,13 @@ Partial Public Class PurchaseOrder_PurchaseOrder
             Dim drGetR As OleDbDataReader
             cmdGetR = New OleDbCommand(sSql, Session("cnGlobal"))
             drGetR = cmdGetR.ExecuteReader()
+            Using drGetR
             While drGetR.Read()
                 ' Null standard rates become 0 rather than raising inside the Try.
                 billRate = IIf(IsDBNull(drGetR.Item("AC_BillRate")), 0, drGetR.Item("AC_BillRate"))
                 CostRate = IIf(IsDBNull(drGetR.Item("AC_CostRate")), 0, drGetR.Item("AC_CostRate"))
             End While
+            End Using
 
             Return False
 
@@ -156,6 +160,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
                 cmdGetR1 = New OleDbCommand(sSql, Session("cnGlobal"))
                 drGetR1 = cmdGetR1.ExecuteReader()
                 ' The first matching schedule row wins and returns True at once.
+                Using drGetR1
                 While drGetR1.Read()
                     billRate = drGetR1.Item("Amount")
                     CostRate = drGetR1.Item("ExpCost")
@@ -166,6 +171,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
                     Reimbur = drGetR1.Item("Reimbursable")
                     Return True
                 End While
+                End Using
             End If
 
             sSql = "Select ExpCost, ExpMarkup, Tax1_Rate, Tax2_Rate, Tax3_Rate from Expense where ExpID='" & Replace(ExpenseId, "'", "''") & "'"
@@ -173,15 +179,16 @@ Partial Public Class PurchaseOrder_PurchaseOrder
             Dim drGetR As OleDbDataReader
             cmdGetR = New OleDbCommand(sSql, Session("cnGlobal"))
             drGetR = cmdGetR.ExecuteReader()
-            ' Unlike ExpCost, these columns get no null check. A null here raises and is swallowed
-            ' by the Catch below.
+            ' Like ExpCost, null markup and tax rates become 0 rather than raising inside the Try.
+            Using drGetR
             While drGetR.Read()
                 CostRate = IIf(IsDBNull(drGetR.Item("ExpCost")), 0, drGetR.Item("ExpCost"))
-                MU = drGetR.Item("ExpMarkup")
-                TAx1 = drGetR.Item("Tax1_Rate")
-                tax2 = drGetR.Item("Tax2_Rate")
-                tax3 = drGetR.Item("Tax3_Rate")
+                MU = IIf(IsDBNull(drGetR.Item("ExpMarkup")), 0, drGetR.Item("ExpMarkup"))
+                TAx1 = IIf(IsDBNull(drGetR.Item("Tax1_Rate")), 0, drGetR.Item("Tax1_Rate"))
+                tax2 = IIf(IsDBNull(drGetR.Item("Tax2_Rate")), 0, drGetR.Item("Tax2_Rate"))
+                tax3 = IIf(IsDBNull(drGetR.Item("Tax3_Rate")), 0, drGetR.Item("Tax3_Rate"))
             End While
+            End Using
 
             Return False
 
