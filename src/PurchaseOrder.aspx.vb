@@ -323,7 +323,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
 
         OldPNum = GeneralProcedures.gf_GetSettings(Session("cnGlobal"), "LASTPONUM", " ", False, "")
 
-        If OldPNum Is String.Empty Then
+        If Trim(CStr(OldPNum)) = "" Then
             ' On this branch 1000 is saved and 1001 becomes the first candidate.
             OldPNum = 1000
             GeneralProcedures.gf_WriteSettings(Session("cnGlobal"), "LASTPONUM", OldPNum, False, "")
