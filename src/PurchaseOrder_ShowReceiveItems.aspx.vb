@@ -8,7 +8,14 @@ Partial Class PurchaseOrder_ShowReceiveItems
 
 
 
-    Private Shared toggle As Boolean
+    Private Property toggle As Boolean
+        Get
+            Return Session("toggle_ShowRecieveItems") IsNot Nothing AndAlso CBool(Session("toggle_ShowRecieveItems"))
+        End Get
+        Set(ByVal value As Boolean)
+            Session("toggle_ShowRecieveItems") = value
+        End Set
+    End Property
     Private sortfield As String = ""
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' A session whose stored ID differs from the current SessionID is treated as expired, and
@@ -98,7 +105,7 @@ Partial Class PurchaseOrder_ShowReceiveItems
     End Sub
 
     Protected Sub chkShowAll_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkShowAll.CheckedChanged
-        fp_BindGridRI(gridShowReceiveItems.CurrentPageIndex)
+        fp_BindGridRI()
     End Sub
 
     Sub fp_CheckSecurityRI(ByVal UID As String)
