@@ -71,6 +71,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
                 TxtBxAjxListPON.Visible = False
                 Session("OprsnMode") = "new"
                 fp_NewMode()
+                Session("NewPOCloneID") = ""
                 Exit Sub
             Else
                 fp_ToggleShipToLabelText()
