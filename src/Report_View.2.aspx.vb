@@ -23,7 +23,7 @@ Partial Public Class Report_View
                 Dim CacheReportID As String = Request("ID")
 
 
-                Dim cachedReport As New CrystalDecisions.CrystalReports.Engine.ReportDocument
+                Dim cachedReport As CrystalDecisions.CrystalReports.Engine.ReportDocument
                 Dim ReportObjects As New ArrayList
                 ReportObjects = CType(Session("ReportObjects"), ArrayList)
 
@@ -181,6 +181,10 @@ Partial Public Class Report_View
                         ' item-limit message is shown instead of the report.
                         If Not gp_CheckEmployeeControl(CType(Session("currentReport"), CrystalDecisions.CrystalReports.Engine.ReportDocument)) Then
                             fp_HandleRASAPIFilterLimit_Access()
+                            If Session("gs_DataProvider_Original") = "SQL" Then
+                                Session("gs_DataProvider_Original") = ""
+                                Session("gs_DataProvider") = "SQL"
+                            End If
                             Exit Sub
                         End If
                     Else
@@ -232,7 +236,7 @@ Partial Public Class Report_View
                     End If
                     ' The title and file name are placed inside single-quoted JavaScript
                     ' arguments.
-                    ListEmail.Attributes.Add("onchange", "JavaScript:OpenEmail('ListEmail','" & strTitle & "','" & strFileName & "');")
+                    ListEmail.Attributes.Add("onchange", "JavaScript:OpenEmail('ListEmail','" & (strTitle & "").Replace("\", "\\").Replace("'", "\'") & "','" & (strFileName & "").Replace("\", "\\").Replace("'", "\'") & "');")
                     ListEmail.Attributes.Add("onblur", "JavaScript:HideObject('ListEmail');")
                     cmdEmail.Attributes.Add("onclick", "JavaScript:ShowObject('ListEmail');return false")
                     cmbSort.Attributes.Add("onchange", "JavaScript:resetbuttons();return false")
@@ -285,7 +289,7 @@ Partial Public Class Report_View
             ' pLimit is decremented only for slots that held a report, so empty slots do not count
             ' toward the number closed. Because it is ByRef, the caller's argument is changed too.
             If CInt(pLimit) <> 0 Then
-                Dim cachedReport As New CrystalDecisions.CrystalReports.Engine.ReportDocument
+                Dim cachedReport As CrystalDecisions.CrystalReports.Engine.ReportDocument
                 cachedReport = CType(sArray(i), CrystalDecisions.CrystalReports.Engine.ReportDocument)
 
                 If (cachedReport Is Nothing) = False Then
