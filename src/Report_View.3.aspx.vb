@@ -61,7 +61,7 @@ Partial Public Class Report_View
                 .Item("Tag with column collation when possible") = "0"
                 .Item("Use Encryption for Data") = "0"
             End With
-            With DirectCast(DirectCast(DirectCast(cri_CurrentCons, ISCRConnectionInfos)(0), ISCRConnectionInfo).Attributes, ISCRPropertyBag)
+            With DirectCast(DirectCast(DirectCast(cri_CurrentCons, ISCRConnectionInfos)(i), ISCRConnectionInfo).Attributes, ISCRPropertyBag)
                 If fs_ArchiveConnectString = "" Then
                     .Item("QE_DatabaseName") = Session("gs_InitialCatalog")
                 Else
