@@ -216,7 +216,8 @@ Partial Public Class Report_View
             While (i < Sel_Formula.Length - 1)
                 If Sel_Formula.Substring(i, 2) = ">=" Or Sel_Formula.Substring(i, 2) = "<=" Then
                     If Sel_Formula.Substring(i - 1, 1) <> " " Then
-                        Sel_Formula.Insert(i, " ")
+                        Sel_Formula = Sel_Formula.Insert(i, " ")
+                        i = i + 1
                     End If
                     If Sel_Formula.Substring(i + 2, 1) <> " " Then
                         Sel_Formula = Sel_Formula.Insert(i + 2, " ")
@@ -294,7 +295,7 @@ Partial Public Class Report_View
                             FromValue_Array(J) = Tab_Fld_Array(i).Substring(Tab_Fld_Array(i).IndexOf(">=") + 3, Tab_Fld_Array(i).IndexOf(" AND ") - Tab_Fld_Array(i).IndexOf(">=") - 3)
                         End If
 
-                        If (Tab_Fld_Array(i).Length - Tab_Fld_Array(i).IndexOf("<=") - 3) > 0 Then
+                        If Tab_Fld_Array(i).IndexOf("<=") >= 0 AndAlso (Tab_Fld_Array(i).Length - Tab_Fld_Array(i).IndexOf("<=") - 3) > 0 Then
                             ToValue_Array(J) = Tab_Fld_Array(i).Substring(Tab_Fld_Array(i).IndexOf("<=") + 3, Tab_Fld_Array(i).Length - Tab_Fld_Array(i).IndexOf("<=") - 3)
                         End If
                     End If
@@ -312,9 +313,9 @@ Partial Public Class Report_View
                         ToValue_Array(J) = CStr(ToDateValue)
 
                     Else
-                        If (Tab_Fld_Array(i).Length - Tab_Fld_Array(i).IndexOf("<") - 3) > 0 Then
+                        If (Tab_Fld_Array(i).Length - Tab_Fld_Array(i).IndexOf("<") - If(Tab_Fld_Array(i).Contains("<="), 3, 2)) > 0 Then
                             FromValue_Array(J) = " --- "
-                            ToValue_Array(J) = Tab_Fld_Array(i).Substring(Tab_Fld_Array(i).IndexOf("<") + 3, Tab_Fld_Array(i).Length - Tab_Fld_Array(i).IndexOf("<") - 3)
+                            ToValue_Array(J) = Tab_Fld_Array(i).Substring(Tab_Fld_Array(i).IndexOf("<") + If(Tab_Fld_Array(i).Contains("<="), 3, 2), Tab_Fld_Array(i).Length - Tab_Fld_Array(i).IndexOf("<") - If(Tab_Fld_Array(i).Contains("<="), 3, 2))
                         End If
                     End If
 
