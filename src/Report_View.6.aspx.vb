@@ -266,7 +266,7 @@ Partial Public Class Report_View
                 crParameterField.AllowNullValue = False
                 crParameterField.Description = "BRINOMEX_RUNTIME_PARAMETER"
                 crParameterField.ParameterType = CrystalDecisions.ReportAppServer.DataDefModel.CrParameterFieldTypeEnum.crParameterFieldTypeReportParameter
-                crParameterField.ValueRangeKind = CrystalDecisions.ReportAppServer.DataDefModel.CrParameterValueRangeKindEnum.crParameterValueRangeKindRange
+                crParameterField.ValueRangeKind = CrystalDecisions.ReportAppServer.DataDefModel.CrParameterValueRangeKindEnum.crParameterValueRangeKindDiscrete
                 crParameterField.Name = strParamName
                 ' The flag is stored as the text "False" or "True" and converted back to Boolean
                 ' here. Callers in this file always pass False, so parameters are string-typed.
@@ -383,7 +383,7 @@ Partial Public Class Report_View
             System.Web.HttpContext.Current.Session("crReportDocument").Close()
             System.Web.HttpContext.Current.Session("crReportDocument").Dispose()
             Session("crReportDocument") = Nothing
-        Else
+        ElseIf Session("currentReport") IsNot Nothing Then
             System.Web.HttpContext.Current.Session("currentReport").Close()
             System.Web.HttpContext.Current.Session("currentReport").Dispose()
             Session("currentReport") = Nothing

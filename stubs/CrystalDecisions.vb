@@ -687,6 +687,7 @@ Namespace Global.CrystalDecisions.ReportAppServer.DataDefModel
 
     Public Enum CrParameterValueRangeKindEnum
         crParameterValueRangeKindRange
+        crParameterValueRangeKindDiscrete
     End Enum
 
     Public Enum CrFieldDisplayNameTypeEnum
