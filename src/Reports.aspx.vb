@@ -393,7 +393,7 @@ Partial Class BReview
                     Dim drProjectInfo As DataRow = Nothing
                     Dim foundRowsProj() As DataRow
 
-                    foundRowsProj = dtProject.Select("ProjectID = '" & strProjTbProjectID.Trim & "'")
+                    foundRowsProj = dtProject.Select("ProjectID = '" & strProjTbProjectID.Trim.Replace("'", "''") & "'")
 
                     If Not foundRowsProj Is Nothing Then
                         If foundRowsProj.Length > 0 Then
@@ -436,7 +436,7 @@ Partial Class BReview
                     If dsRetrieveBills.Tables("PTE").Rows.Count > 0 Then
                         Dim drTimeInfo() As DataRow
 
-                        drTimeInfo = dsRetrieveBills.Tables("PTE").Select("ProjectID = '" & strProjTbProjectID & "'")
+                        drTimeInfo = dsRetrieveBills.Tables("PTE").Select("ProjectID = '" & strProjTbProjectID.Replace("'", "''") & "'")
                         If drTimeInfo.Length > 0 Then
 
                             bAlwaysInBR = True
@@ -489,7 +489,7 @@ Partial Class BReview
                     If dsRetrieveBills.Tables("PEL").Rows.Count <> 0 Then
                         Dim drTimeInfo() As DataRow
 
-                        drTimeInfo = dsRetrieveBills.Tables("PEL").Select("ProjectID = '" & strProjTbProjectID & "'")
+                        drTimeInfo = dsRetrieveBills.Tables("PEL").Select("ProjectID = '" & strProjTbProjectID.Replace("'", "''") & "'")
                         If drTimeInfo.Length > 0 Then
                             If Not bAlwaysInBR Then
                                 iRowID = iRowID + 1
@@ -520,7 +520,7 @@ Partial Class BReview
                     If dsRetrieveBills.Tables("VTE").Rows.Count > 0 Then
                         Dim drTimeInfo() As DataRow
 
-                        drTimeInfo = dsRetrieveBills.Tables("VTE").Select("ProjectID = '" & strProjTbProjectID & "'")
+                        drTimeInfo = dsRetrieveBills.Tables("VTE").Select("ProjectID = '" & strProjTbProjectID.Replace("'", "''") & "'")
                         If drTimeInfo.Length > 0 Then
 
                             If Not IsDBNull(drTimeInfo(0)("VenAmtBillable")) Then
@@ -542,7 +542,7 @@ Partial Class BReview
                     If dsRetrieveBills.Tables("VEL").Rows.Count <> 0 Then
                         Dim drTimeInfo() As DataRow
 
-                        drTimeInfo = dsRetrieveBills.Tables("VEL").Select("ProjectID = '" & strProjTbProjectID & "'")
+                        drTimeInfo = dsRetrieveBills.Tables("VEL").Select("ProjectID = '" & strProjTbProjectID.Replace("'", "''") & "'")
                         If drTimeInfo.Length > 0 Then
                             If Not IsDBNull(drTimeInfo(0)("VenExp")) Then
                                 If Not IsDBNull(drTimeInfo(0)("VenExpAmt")) Then
@@ -608,7 +608,7 @@ Partial Class BReview
                     If dsRetrieveBills.Tables("Pay").Rows.Count <> 0 Then
                         Dim drTimeInfo() As DataRow
 
-                        drTimeInfo = dsRetrieveBills.Tables("Pay").Select("ProjectID = '" & strProjTbProjectID & "'")
+                        drTimeInfo = dsRetrieveBills.Tables("Pay").Select("ProjectID = '" & strProjTbProjectID.Replace("'", "''") & "'")
                         If drTimeInfo.Length > 0 Then
                             If Not IsDBNull(drTimeInfo(0)("RetPayAmt")) Then
                                 drDataRow("RetPaid") = drTimeInfo(0)("RetPayAmt")
@@ -620,7 +620,7 @@ Partial Class BReview
                     If dsRetrieveBills.Tables("Transac").Rows.Count <> 0 Then
                         Dim drTimeInfo() As DataRow
 
-                        drTimeInfo = dsRetrieveBills.Tables("Transac").Select("ProjectID = '" & strProjTbProjectID & "'")
+                        drTimeInfo = dsRetrieveBills.Tables("Transac").Select("ProjectID = '" & strProjTbProjectID.Replace("'", "''") & "'")
                         If drTimeInfo.Length > 0 Then
                             If Not IsDBNull(drTimeInfo(0)("RetAmtApplied")) Then
                                 drDataRow("RetApply") = drTimeInfo(0)("RetAmtApplied")
@@ -1068,7 +1068,7 @@ ProjectSkiped:
 
                     Dim drProjectInfo As DataRow = Nothing
                     Dim foundRowsProj() As DataRow
-                    foundRowsProj = dtProject.Select("ProjectID='" & drDataRow("ProjectID").ToString & "'")
+                    foundRowsProj = dtProject.Select("ProjectID='" & drDataRow("ProjectID").ToString.Replace("'", "''") & "'")
                     If Not foundRowsProj Is Nothing Then
                         If foundRowsProj.Length > 0 Then
                             drProjectInfo = foundRowsProj(0)
@@ -1082,7 +1082,7 @@ ProjectSkiped:
                             Dim dblFixedFeePercentage As String = "0"
 
                             ' Determine How much to bill out as the FixedFee 
-                            If drProjectInfo("ProjectConType").ToString.Trim.ToUpper = "COST + FIXED FEE" Then
+                            If drProjectInfo("ProjectConType").ToString.Trim.ToUpper = "COST + FIXED FEE" AndAlso Decimal.Parse(CStr(drProjectInfo("ProjectConAmt")), NumberStyles.Currency) <> 0 Then
                                 dblFixedFeePercentage = Decimal.Parse(CStr(drProjectInfo("FixedFee")), NumberStyles.Currency) / Decimal.Parse(CStr(drProjectInfo("ProjectConAmt")), NumberStyles.Currency)
                             ElseIf (drProjectInfo("ProjectConType").ToString.Trim.ToUpper = "COST + PERCENTAGE") AndAlso (drProjectInfo("FixedFeePercentage").ToString.Trim <> "") Then
                                 dblFixedFeePercentage = (Decimal.Parse(drProjectInfo("FixedFeePercentage").ToString, NumberStyles.Currency) / 100)
@@ -1110,13 +1110,13 @@ ProjectSkiped:
                     drDataRow("AmtNextDue") = CDbl(Decimal.Parse(drDataRow("AmtNextDue").ToString, NumberStyles.Currency) + Decimal.Parse(drDataRow("FixedFee").ToString, NumberStyles.Currency)) + CDbl(decMSTAmt)
 
                     'Retainage, limited by the maximum retainage amount
-                    Dim sMaxRet As String = drProjectInfo("MaxRetainageAmt").ToString
+                    Dim sMaxRet As String = If(drProjectInfo Is Nothing, "", drProjectInfo("MaxRetainageAmt").ToString)
                     Dim sRetBilled As String = dsRetrieveBills.Tables("PTran").Rows(i)("RetainageAmountToDate").ToString
 
                     If sMaxRet.Trim = "" Then sMaxRet = "0"
                     If sRetBilled.Trim = "" Then sRetBilled = "0"
 
-                    Dim sRetPct As String = drProjectInfo("RetainagePercent")
+                    Dim sRetPct As String = If(drProjectInfo Is Nothing, "", drProjectInfo("RetainagePercent").ToString)
                     If sRetPct.Trim = "" Then
                         sRetPct = "0"
                     End If
@@ -1174,10 +1174,10 @@ ProjectSkiped:
                                     (Convert.ToDecimal(drDataRow("MainExpenseTax")) / 100))
 
                                 Dim decExpenseTax As Decimal = decPostExpAmt - decPreExpAmt
-                                If CDec(txtMETCeil.Text) > 0 Then
-                                    If decExpenseTax > CDec(txtMETCeil.Text) Then
-                                        decPostExpAmt = decPostExpAmt - decExpenseTax + CDec(txtMETCeil.Text)
-                                        decExpenseTax = CDec(txtMETCeil.Text)
+                                If CDec(dblMETCeil) > 0 Then
+                                    If decExpenseTax > CDec(dblMETCeil) Then
+                                        decPostExpAmt = decPostExpAmt - decExpenseTax + CDec(dblMETCeil)
+                                        decExpenseTax = CDec(dblMETCeil)
                                     End If
                                 End If
 
@@ -1187,10 +1187,10 @@ ProjectSkiped:
 
                                 Dim decMainServiceTax As Decimal = decPreSvcAmt - decPostSvcAmt
 
-                                If CDec(txtMSTCeil.Text) > 0 Then
-                                    If decMainServiceTax > CDec(txtMSTCeil.Text) Then
-                                        decPostSvcAmt = decPostSvcAmt + (decMainServiceTax - CDec(txtMSTCeil.Text))
-                                        decMainServiceTax = CDec(txtMSTCeil.Text)
+                                If CDec(dblMSTCeil) > 0 Then
+                                    If decMainServiceTax > CDec(dblMSTCeil) Then
+                                        decPostSvcAmt = decPostSvcAmt + (decMainServiceTax - CDec(dblMSTCeil))
+                                        decMainServiceTax = CDec(dblMSTCeil)
                                     End If
                                 End If
 
@@ -1236,14 +1236,14 @@ ProjectSkiped:
                                     (Convert.ToDecimal(drDataRow("MainServiceTax")) / 100))
                                 Dim decMainServiceTax As Decimal = decPostSvcAmt - decPreSvcAmt
 
-                                If CDec(txtMSTCeil.Text) > 0 Then
-                                    If decMainServiceTax > CDec(txtMSTCeil.Text) Then _
-                                           decMainServiceTax = CDec(txtMSTCeil.Text)
+                                If CDec(dblMSTCeil) > 0 Then
+                                    If decMainServiceTax > CDec(dblMSTCeil) Then _
+                                           decMainServiceTax = CDec(dblMSTCeil)
                                 End If
 
-                                If CDec(txtMETCeil.Text) > 0 Then
-                                    If decExpenseTax > CDec(txtMETCeil.Text) Then _
-                                           decExpenseTax = CDec(txtMETCeil.Text)
+                                If CDec(dblMETCeil) > 0 Then
+                                    If decExpenseTax > CDec(dblMETCeil) Then _
+                                           decExpenseTax = CDec(dblMETCeil)
                                 End If
                                 drDataRow("MainExpenseTaxAmt") = FormatNumber(decExpenseTax, Session("No_Decimals")).ToString
                                 drDataRow("MainServiceTaxAmt") = FormatNumber(decMainServiceTax, Session("No_Decimals")).ToString
