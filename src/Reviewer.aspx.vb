@@ -32,11 +32,10 @@ Partial Class Reviewer
     ''' </summary>
     Private sortField As String = String.Empty
     ''' <summary>
-    ''' Shared means one value for every user and request in the application. Each sort request
-    ''' flips it, so the direction alternates across all sorting requests, not per user or per
-    ''' column.
+    ''' Sort direction for this user's grid, kept in ViewState between requests. Each sort request
+    ''' flips it, so the direction alternates per user, not per column.
     ''' </summary>
-    Private Shared bToggle As Boolean
+    Private bToggle As Boolean
     Private ls_tempdatefrom As String
     Private ls_tempdateto As String
     Private ls_SelectedListAll As String = String.Empty
@@ -757,9 +756,9 @@ Partial Class Reviewer
                 ' units column is "Units", but with expenses only it is "Unit". Both SELECTs must
                 ' keep the same column count and order.
                 strSQL = ff_getTEQuery() & " UNION " & ff_getELQuery()
-            ElseIf Session("TEAllowRead") = False Then
+            ElseIf Session("TEAllowRead") = False And Session("ELAllowRead") = True Then
                 strSQL = ff_getELQuery()
-            ElseIf Session("ELAllowRead") = False Then
+            ElseIf Session("ELAllowRead") = False And Session("TEAllowRead") = True Then
                 strSQL = ff_getTEQuery()
             End If
 
@@ -800,6 +799,7 @@ Partial Class Reviewer
             sourceView.Sort = "dDate DESC "
             If sortField <> "" Then
                 sourceView.Sort = ""
+                If ViewState("bToggle") IsNot Nothing Then bToggle = CBool(ViewState("bToggle"))
 
                 If bToggle = True Then 'if sort button is clicked again change the ascending/descending mode
                     sourceView.Sort = sortField & " DESC "
@@ -807,6 +807,7 @@ Partial Class Reviewer
                     sourceView.Sort = sortField & " ASC "
                 End If
                 bToggle = Not bToggle
+                ViewState("bToggle") = bToggle
             End If
             grdReviewer.DataSource = Nothing
             dt = Nothing
@@ -822,7 +823,7 @@ Partial Class Reviewer
             fp_Bind_VendorBillImage()
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Reviewer), "Grid Error", "<script language=Javascript> alert('The list could not be refreshed.'); </script>")
         End Try
 
     End Sub
@@ -1508,6 +1509,7 @@ Partial Class Reviewer
             gf_ExecuteQuery(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), lstrELRejectQuery)
 
         Catch
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Reviewer), "Approve Error", "<script language=Javascript> alert('The selected records could not be approved.'); </script>")
         End Try
 
 
@@ -1691,7 +1693,7 @@ Partial Class Reviewer
 
         ' SubmitTo is looked up only when From and To hold the same non-empty ID. Otherwise
         ' Session("SubmitTowhome") keeps whatever it held before.
-        If cmbViewBy.SelectedValue <> Session("gs_Project_CusLabels_0") And txtFrom.Text.Trim = txtTo.Text.Trim And txtFrom.Text.Trim <> "" Then
+        If cmbViewBy.SelectedValue <> Session("gs_Project_CusLabels_0") & "s" And txtFrom.Text.Trim = txtTo.Text.Trim And txtFrom.Text.Trim <> "" Then
             Session("SubmitTowhome") = gf_ExecuteQueryScalar("SELECT SubmitTo FROM Employee WHERE EmployeeID = '" & ff_SqlText(txtFrom.Text.Trim) & "';", CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
         End If
 
