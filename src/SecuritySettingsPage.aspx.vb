@@ -167,7 +167,7 @@ Public Class SecuritySettingsPage
         If l_user.ToString.ToUpper = "SUPERVISOR" Then
             Page.MaintainScrollPositionOnPostBack = False
             Page.ClientScript.RegisterClientScriptBlock(GetType(SecuritySettingsPage), "Alert Message", "<script language=Javascript> alert('Cannot Change Security for SUPERVISOR.'); </script>")
-            Page.ClientScript.RegisterClientScriptBlock(GetType(SecuritySettingsPage), "Alert Message", "<script language=Javascript> LogoutNavigator(); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(SecuritySettingsPage), "Logout Message", "<script language=Javascript> LogoutNavigator(); </script>")
         Else
             'Open the connection and update the user's records in 'SecurityTable' and 'Employee' tables.
             Try
@@ -218,7 +218,11 @@ Public Class SecuritySettingsPage
                 cmdt.Parameters.AddWithValue("@EmployeeID", l_user)
                 cmdt.ExecuteNonQuery()
             Catch ex As Exception
+                Page.MaintainScrollPositionOnPostBack = False
+                Page.ClientScript.RegisterClientScriptBlock(GetType(SecuritySettingsPage), "Alert Message", "<script language=Javascript> alert('Unable to load the Security Template.'); </script>")
+                Exit Sub
             Finally
+                If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
             End Try
             Page.MaintainScrollPositionOnPostBack = False
             Page.ClientScript.RegisterClientScriptBlock(GetType(SecuritySettingsPage), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
@@ -295,6 +299,7 @@ Public Class SecuritySettingsPage
                     cmdt.Parameters.AddWithValue("@SettingName", cmdTemplate.Text)
                     cmdt.ExecuteNonQuery()
                 Catch ex As Exception
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(SecuritySettingsPage), "Alert Message", "<script language=Javascript> alert('Unable to delete the Security Template.'); </script>")
                 Finally
                     da = Nothing
                     dt.Dispose()
@@ -328,9 +333,9 @@ Public Class SecuritySettingsPage
             newRow(0) = "Custom"
             table.Rows.InsertAt(newRow, 0)
             cmdTemplate.DataSource = table
-            cmdTemplate.DataBind()
             cmdTemplate.DataTextField = "myText"
             cmdTemplate.DataValueField = "myText"
+            cmdTemplate.DataBind()
         Catch myerror As Exception
 
         End Try
