@@ -130,16 +130,16 @@ Public Class SettingsNavigator
             Dim str As String
             ' Cuts the request URL at its last slash to get the site folder. For example,
             ' ".../app/SettingsNavigator.aspx" becomes ".../app".
-            Dim strWebsitePath As String = Request.Url.OriginalString.Substring(0, (Request.Url.OriginalString().LastIndexOf("/")))
+            Dim strWebsitePath As String = Request.Url.GetLeftPart(UriPartial.Path).Substring(0, (Request.Url.GetLeftPart(UriPartial.Path).LastIndexOf("/")))
             Dim strReturnPath As String = strWebsitePath & "/default.aspx"
             ' This is the physical folder of this page with backslashes made forward, for
             ' example C:\sites\app to C:/sites/app.
             Dim strPath As String = Server.MapPath(".").Replace("\", "/")
-            Dim strQString As String = "ReturnURL=" & strReturnPath & "&ReturnPath=" & strPath
+            Dim strQString As String = "ReturnURL=" & HttpUtility.UrlEncode(strReturnPath) & "&ReturnPath=" & HttpUtility.UrlEncode(strPath)
 
             ' The startup options page gets the return URL and physical path. Each company
             ' file link then adds its own OpenAs value.
-            str = strWebsitePath & "/Admin/frmStartupOptions.aspx?" & strQString
+            str = HttpUtility.JavaScriptStringEncode(strWebsitePath & "/Admin/frmStartupOptions.aspx?" & strQString)
 
             ' Removing onclick means these links open no window for other users.
             ' Page_PreRender also disables them on every request.
@@ -170,7 +170,7 @@ Public Class SettingsNavigator
             ' For non-supervisors without company permission, the window.open handler added
             ' above is also removed, so the disabled link cannot open frmComp. SUPERVISOR
             ' keeps the handler even when lnkCompany.Enabled is False.
-            If Session("gs_UserID") <> "SUPERVISOR" Then
+            If Session("gs_UserID").ToString().ToUpper() <> "SUPERVISOR" Then
                 If Session("MainSecurity_COMPANY") = False Then
                     lnkCompany.Attributes.Remove("onclick")
                 End If
@@ -209,7 +209,7 @@ Public Class SettingsNavigator
 
             ' SUPERVISOR keeps Manage Web Users and all five filter links enabled whatever the
             ' MainSecurity flags say. Everyone else gets them per flag.
-            If Session("gs_UserID") <> "SUPERVISOR" Then
+            If Session("gs_UserID").ToString().ToUpper() <> "SUPERVISOR" Then
                 btnWebUsers.Enabled = False
                 lblWebUsers.Enabled = False
                 lnkEmployeeFilter.Enabled = Session("MainSecurity_EMPLOYEE")
