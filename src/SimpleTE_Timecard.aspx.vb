@@ -26,7 +26,7 @@ Partial Public Class TimeExpense_SimpleTE
         Dim sPreferences As String = String.Empty
 
         Session("TCWV_EmployeeListSortField") = gf_GetSettings(Session("cnGlobal"), "TCWV_EMP_SORTFLD", "EmployeeID", True, sUserID)
-        sPreferences = gf_GetSettings(Session("cnGlobal"), "TCWV_GRD_SORTFLD", "ASC", True, Session(""))
+        sPreferences = gf_GetSettings(Session("cnGlobal"), "TCWV_GRD_SORTFLD", "ASC", True, sUserID)
         Session("TCWV_GridSortOrder") = sPreferences
         Session("TCWV_ProjectListSortField") = gf_GetSettings(Session("cnGlobal"), "TCWV_PROJ_SORTFLD", "ProjectID", True, sUserID)
         Session("TCWV_ActivityListSortField") = gf_GetSettings(Session("cnGlobal"), "TCWV_ACTIVITY_SORTFLD", "ActivityID", True, sUserID)
@@ -330,9 +330,9 @@ Partial Public Class TimeExpense_SimpleTE
         ' A new row is added whether or not a save ran.
         fp_AddNewRow()
 
-        ' The last row is taken as the new row. With only one row, the stored focus ID keeps its
+        ' The last row is taken as the new row. With no rows, the stored focus ID keeps its
         ' earlier value.
-        If gridTESimple.Rows.Count > 1 Then
+        If gridTESimple.Rows.Count > 0 Then
             Session("gs_STFocusID") = CType(gridTESimple.Rows(gridTESimple.Rows.Count - 1).FindControl("txtProjectID"), TextBox).ClientID
         End If
 
