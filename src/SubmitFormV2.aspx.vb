@@ -153,6 +153,7 @@ Public Class SubmitForm
         If submitToName.IndexOf(" |. ") >= 0 Then
             submitToName = submitToName.Substring(0, submitToName.IndexOf(" |. "))
         End If
+        submitToName = submitToName.Replace("\", "\\").Replace("'", "\'").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace("<", "\x3C")
         rbSubmitTo.Attributes.Add("onclick", "javascript:document.getElementById('imgbtnOK').onclick=function(){return confirm('Are you sure you want to Submit the Entries ?')};document.getElementById('lnkOK').onclick=function(){return confirm('Are you sure you want to Submit the Entries To " & submitToName & "')};EnableRB()")
         rbUnSubmit.Attributes.Add("onclick", "javascript:document.getElementById('imgbtnOK').onclick=function(){return confirm('Are you sure you want to UnSubmit the Entries ?')};document.getElementById('lnkOK').onclick=function(){return confirm('Are you sure you want to UnSubmit the Entries ?')};EnableRB()")
     End Sub
@@ -310,10 +311,10 @@ Public Class SubmitForm
 
                         If rbSubmitTo.Checked Then
                             If cmbEmp.Items.Count = 0 Then Exit Sub
-                            Dim CMEMGR2 As String = cmbEmp.SelectedValue.ToString.ToUpper.Trim
+                            Dim CMEMGR2 As String = cmbEmp.SelectedValue.ToString.Trim
 
                             If CMEMGR2 <> "SUPERVISOR" Then
-                                CMEMGR2 = CMEMGR2.Substring(0, CMEMGR2.IndexOf("|. "))
+                                CMEMGR2 = CMEMGR2.Substring(0, CMEMGR2.IndexOf(" |. "))
                             End If
 
 
@@ -460,7 +461,7 @@ Public Class SubmitForm
                                         rows(0)("ApprovedBy") = CMEMGR
                                     Else
                                         If rows(0)("ApprovalStatus") = 1 Then
-                                            If CMEMGR <> rows(0)("ApprovedBy") Then
+                                            If CMEMGR <> rows(0)("ApprovedBy") & "" Then
                                                 rows(0)("ApprovalStatus") = 3
                                                 rows(0)("ApprovedBy") = CMEMGR
                                             End If
@@ -476,10 +477,10 @@ Public Class SubmitForm
 
                             If rbSubmitTo.Checked Then
                                 If cmbEmp.Items.Count = 0 Then Exit Sub
-                                Dim CMEMGR2 As String = cmbEmp.SelectedValue.ToString.ToUpper.Trim
+                                Dim CMEMGR2 As String = cmbEmp.SelectedValue.ToString.Trim
 
                                 If CMEMGR2 <> "SUPERVISOR" Then
-                                    CMEMGR2 = CMEMGR2.Substring(0, CMEMGR2.IndexOf("|. "))
+                                    CMEMGR2 = CMEMGR2.Substring(0, CMEMGR2.IndexOf(" |. "))
                                 End If
 
 
@@ -492,7 +493,7 @@ Public Class SubmitForm
                                         rows(0)("ApprovedBy") = CMEMGR2
                                     Else
                                         If rows(0)("ApprovalStatus") = 1 Then
-                                            If CMEMGR2 <> rows(0)("ApprovedBy") Then
+                                            If CMEMGR2 <> rows(0)("ApprovedBy") & "" Then
                                                 rows(0)("ApprovalStatus") = 3
                                             End If
                                             rows(0)("ApprovedBy") = CMEMGR2
@@ -523,6 +524,7 @@ Public Class SubmitForm
 
         Catch ex As Exception
             Dim text As String = ex.Message
+            Throw
         End Try
 
     End Sub
@@ -586,6 +588,7 @@ Public Class SubmitForm
         ElseIf Session("TEReviewer") = True Then
 
             cmdSubmit_ClickTC(conn)
+            cmdSubmit_ClickEL(conn)
             Session("TEReviewer") = False
             Response.Redirect("..\TimeExpense\Reviewer.aspx")
 
