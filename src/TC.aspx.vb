@@ -63,7 +63,7 @@ Partial Public Class TimeEntryPage
 
             fp_NewTE()
 
-            On Error Resume Next
+            On Error GoTo 0
 
 
             lsDate = gf_ConvertDateToString(ddDay.SelectedValue, ddMonth.SelectedValue, ddYear.SelectedValue)
@@ -126,9 +126,9 @@ Partial Public Class TimeEntryPage
         Dim li_PreviousTEIDCol As Short
         Dim li_PreviousRow As Short
         Dim li_BackColor As System.Drawing.Color
-        ' The earlier highlight is restored only when a previous click was stored and its row lies
-        ' above the clicked one. The three colored cells skip the TEID cell itself.
-        If Session("PreviousTEIDCol") <> 0 And Session("PreviousRow") < lgRow Then
+        ' The earlier highlight is restored whenever a previous click was stored and its row is
+        ' still in the grid. The three colored cells skip the TEID cell itself.
+        If Session("PreviousTEIDCol") <> 0 And Session("PreviousRow") < gridTE.Items.Count Then
             li_PreviousTEIDCol = CShort(Session("PreviousTEIDCol"))
             li_PreviousRow = CShort(Session("PreviousRow"))
             gridTE.Items(li_PreviousRow).Cells(li_PreviousTEIDCol - 1).BackColor = Session("PreviousCellColor")
@@ -299,7 +299,7 @@ Partial Public Class TimeEntryPage
                     Case 1 'Employee View
                         ls_WVEmp = dt.Rows(lgIndex).Item("EmployeeID") & ""
                     Case 2 'Project View (for the employee )
-                        ls_WVEmp = dt.Rows(lgIndex).Item("EmployeeID") & ""
+                        ls_WVEmp = dt.Rows(lgIndex).Item("ProjectID") & ""
                 End Select
                 ldTEDate = dt.Rows(lgIndex).Item("TEDate")
                 ' A line is closed when the key changes, or when this entry has the same date as
