@@ -29,7 +29,7 @@ Partial Class TimeEntryPage
         Dim arrFilterLines() As String = Nothing
         Dim strFilterLine As String = String.Empty
         Session("TCWV_EmployeeListSortField") = GeneralProcedures.gf_GetSettings(Session("cnGlobal"), "TCWV_EMP_SORTFLD", "EmployeeID", True, strUserID)
-        strFilterLine = GeneralProcedures.gf_GetSettings(Session("cnGlobal"), "TCWV_GRD_SORTFLD", "ASC", True, Session(""))
+        strFilterLine = GeneralProcedures.gf_GetSettings(Session("cnGlobal"), "TCWV_GRD_SORTFLD", "ASC", True, strUserID)
         Session("TCWV_GridSortOrder") = strFilterLine
         Session("TCWV_ProjectListSortField") = GeneralProcedures.gf_GetSettings(Session("cnGlobal"), "TCWV_PROJ_SORTFLD", "ProjectID", True, strUserID)
         Session("TCWV_ActivityListSortField") = GeneralProcedures.gf_GetSettings(Session("cnGlobal"), "TCWV_ACTIVITY_SORTFLD", "ActivityID", True, strUserID)
@@ -230,7 +230,8 @@ Partial Class TimeEntryPage
         Else
             obj_GetDataTable.CurrentEmployeeID = txtEmpProj2.Text
             obj_GetDataTable.CurrentProjectID = txtEmpProj.Text
-            If CType(sender, System.Web.UI.WebControls.TextBox).ID = "txtEmpProj" Then
+            If sender Is Nothing Then
+            ElseIf CType(sender, System.Web.UI.WebControls.TextBox).ID = "txtEmpProj" Then
                 Session("gs_TC2FocusID") = "txtEmpProj2"
             Else
                 Session("gs_TC2FocusID") = "txtActivity"
