@@ -77,15 +77,15 @@ Partial Public Class TimeEntryPage
             End Select
         End If
 
-        If Session("AllowNegTE") = False And (txtaHours.Text.Trim < 0 Or txtTEHours.Text.Trim < 0) Then
-            Return False
-        End If
-
         If txtaHours.Text = "" Then
             txtaHours.Text = txtTEHours.Text
         End If
         If txtTEHours.Text = "" Then
             txtTEHours.Text = txtaHours.Text
+        End If
+
+        If Session("AllowNegTE") = False And (txtaHours.Text.Trim < 0 Or txtTEHours.Text.Trim < 0) Then
+            Return False
         End If
 
         'Dates Code End.
@@ -127,6 +127,10 @@ Partial Public Class TimeEntryPage
             tcTE.ActivityTable = gf_GetDataTable(Session("cnGlobal"), "Select * FROM Activity WHERE ActivityID='" & txtActivity.Text.Replace("'", "''") & "'", 0, 10, 10, False)
         Else
             tcTE.ActivityTable = gf_GetDataTable(Session("cnGlobal"), "Select * FROM Activity WHERE ActivityID='" & txtActivity.Text.Replace("'", "''") & "'", 0, 10, 10, False)
+            If tcTE.ActivityTable.Rows.Count = 0 Then
+                Page.ClientScript.RegisterStartupScript(GetType(TimeEntryPage), "Alert1Message", "<script language=Javascript>alert('The activity ID entered does not exist.') </script>")
+                Return False
+            End If
             'GET TAXES FROM ACTIVITY.
             If Not IsDBNull(tcTE.ActivityTable.Rows(0)("Tax1_Rate")) Then
                 tcTE.Tax1 = tcTE.ActivityTable.Rows(0)("Tax1_Rate")
@@ -222,7 +226,7 @@ Partial Public Class TimeEntryPage
         tcTE.ApprovedBy = UCase(Session("gs_UserID"))
         tcTE.TEDate = "#" & DateX & "#"
         tcTE.Memo = txtTEMemo.Text
-        IIf(chkSubmit.Checked, tcTE.ApprovalStatus = 1, tcTE.ApprovalStatus = 0)
+        tcTE.ApprovalStatus = IIf(chkSubmit.Checked, 1, 0)
 
         If Session("HasCustomField1") = "True" Then
             tcTE.TEOther1 = txtTEOther1.Text
