@@ -151,7 +151,7 @@ Public Class TEDetails
             Session("TimeDetails") = loTable
 
         Catch ex As Exception
-
+            fp_ShowError("The time entry details could not be loaded.")
         Finally
             loTable.Dispose()
         End Try
@@ -288,7 +288,7 @@ Public Class TEDetails
             fp_PopulateGrid()
 
         Catch ex As Exception
-
+            fp_ShowError("The changes could not be saved. Please check the hours and rates and try again.")
         Finally
             lotempTable.Dispose()
             Adp.Dispose()
@@ -321,6 +321,10 @@ Public Class TEDetails
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdSave.Click
         fp_UpdateTimeEntries()
+    End Sub
+
+    Private Sub fp_ShowError(ByVal sMessage As String)
+        ClientScript.RegisterStartupScript(Me.GetType(), sMessage, "alert('" & sMessage & "');", True)
     End Sub
 
     Private Sub gridTD_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles gridTD.SortCommand
@@ -376,8 +380,9 @@ Public Class TEDetails
 
             'Update the previously selected record
             If Not Session("PreviousTE") Is Nothing Then
-                ' PreviousTE is an item index into the current grid, not a TEID.
-                dr = lotempTable.Select("TEID='" & gridTD.Items(CInt(Session("PreviousTE").ToString)).Cells(1).Text & "'")(0)
+                ' PreviousTE holds the TEID of the previously selected row.
+                Dim drPrevious() As DataRow = lotempTable.Select("TEID='" & Session("PreviousTE").ToString & "'")
+                If drPrevious.Length > 0 Then dr = drPrevious(0)
                 If Not dr Is Nothing Then
                     dr.BeginEdit()
                     dr("TEMemo") = txtTEMemo.Text.Trim
@@ -392,7 +397,7 @@ Public Class TEDetails
 
             If Not gridTD.SelectedItem Is Nothing Then
                 'Save the current record for future updates
-                Session("PreviousTE") = gridTD.SelectedItem.ItemIndex
+                Session("PreviousTE") = gridTD.SelectedItem.Cells(1).Text
 
                 Try
                     'Fill up the details of the selected rows
@@ -409,7 +414,7 @@ Public Class TEDetails
             End If
 
         Catch ex As Exception
-
+            fp_ShowError("The memo of the previously selected entry could not be updated.")
         End Try
 
     End Sub
