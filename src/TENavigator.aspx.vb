@@ -253,8 +253,8 @@ Public Class TENavigator
         If Not Session("gs_UserID").ToString.ToUpper = "SUPERVISOR" Then
             cmGetData.Parameters.AddWithValue("?", Session("gs_UserID").ToString)
         End If
-        ' A failed query throws out of the page. An error while reading ends the loop and keeps
-        ' the rows already added.
+        ' A failed query throws out of the page. An error while reading ends the loop, keeps the
+        ' rows already added and tells the user that the list may be incomplete.
         Dim drGetData As OleDbDataReader = cmGetData.ExecuteReader()
 
         Try
@@ -269,6 +269,7 @@ Public Class TENavigator
             End While
 
         Catch ex As Exception
+            ClientScript.RegisterClientScriptBlock(GetType(Object), "ELLoadError", "<script language=Javascript>alert('Some expense entries could not be loaded. The list may be incomplete.')</script>")
 
         Finally
             ' The first reader is closed here, before the second command runs on the same session
@@ -311,6 +312,7 @@ Public Class TENavigator
             End While
 
         Catch ex As Exception
+            ClientScript.RegisterClientScriptBlock(GetType(Object), "TELoadError", "<script language=Javascript>alert('Some time entries could not be loaded. The list may be incomplete.')</script>")
 
         Finally
             If Not drGet Is Nothing Then
