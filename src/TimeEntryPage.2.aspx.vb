@@ -362,6 +362,7 @@ Partial Public Class TimeEntryPage
             ddMonth2.SelectedValue = Month(Now())
             ddDay2.SelectedValue = Day(Now())
             ddYear2.SelectedValue = Year(Now())
+            On Error GoTo 0
 
             'Set First Date Of Week
             Session("FirstDayOfWeek") = gf_ConvertWeekDayToNumber(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, ""))
