@@ -111,7 +111,6 @@ Partial Class TimeEntryPage
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
         Else
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = False
-            Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = False
         End If
         'end code =====
 
@@ -231,6 +230,11 @@ Partial Class TimeEntryPage
 
         If Not txtTECostRate.Text = "" Then TimeEntry.CostRate = CDbl(txtTECostRate.Text)
 
+        If txtaHours.Text.Trim = "" And txtTEHours.Text.Trim = "" Then
+            saveTimeEntry = False
+            Exit Function
+        End If
+
         If txtaHours.Text <> "" Then
             TimeEntry.aHours = CDbl(txtaHours.Text)
         Else
@@ -274,7 +278,8 @@ Partial Class TimeEntryPage
         TimeEntry.ShowMemoOnJournal = If(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARDMEMO_MEMOONJOURNAL", "0", False, ""), True, False)
         TimeEntry.ShowMemoOnInvoice = If(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARDMEMO_MEMOONINVOICES", "-1", False, ""), True, False)
 
-        Dim iapp As Boolean = IIf(chkSubmit.Checked = True, TimeEntry.ApprovalStatus = 1, TimeEntry.ApprovalStatus = 0)
+        Dim iapp As Boolean = chkSubmit.Checked
+        TimeEntry.ApprovalStatus = If(iapp, 1, 0)
 
         If Session("HasCustomField1") = "True" Then TimeEntry.TEOther1 = txtTEOther1.Text
 
