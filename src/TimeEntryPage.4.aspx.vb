@@ -285,10 +285,10 @@ Partial Public Class TimeEntryPage
         y(1) = Session("Other2TypeAct").ToString
         y(2) = Session("Other3TypeAct").ToString
 
-        ' A failed custom-field check only moves focus to the first field. The save still goes
-        ' ahead.
+        ' A failed custom-field check moves focus to the first field and stops the save.
         If fp_ValidateActivity_CustomFields(x, y) = False Then
             txtOther1.Focus()
+            Exit Sub
         End If
 
         If txtaHours.Visible = False Then txtaHours.Text = txtTEHours.Text
@@ -497,8 +497,7 @@ Partial Public Class TimeEntryPage
         End If
 
         If Session("gs_ClosingDate").ToString.Trim = "" OrElse CDate(m_TEdeletedDate) > Session("gs_ClosingDate") Then
-            ' Any error in the lookup or the delete is swallowed without a message, and the form
-            ' is still cleared below.
+            ' Any error in the lookup or the delete shows a message and leaves the form as it is.
             Try
                 Dim strSql As String
                 ' Parsing through Guid rejects text that is not a GUID by throwing. It also means
@@ -521,6 +520,8 @@ Partial Public Class TimeEntryPage
                     m_TE.DeleteTimeEntry(txtTEID.Text)
                 End If
             Catch ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(TimeEntryPage), "Alert Message", "<script language=Javascript> alert('Time entry could not be deleted.'); </script>")
+                Exit Sub
             End Try
         Else
             Page.ClientScript.RegisterClientScriptBlock(GetType(TimeEntryPage), "Alert Message", "<script language=Javascript> alert('Time Entries with date prior to the closing date cannot be deleted.'); </script>")
