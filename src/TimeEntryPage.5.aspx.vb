@@ -5,7 +5,7 @@ Partial Public Class TimeEntryPage
 
     Private Sub fp_CompOTCheck(ByVal ls_TEDate As Date, ByVal pEmployeeID As String, ByVal pHours As Decimal, ByVal pActivityID As String)
         Dim lo_Cmd As New OleDbCommand
-        Dim lb_AutoOTCheck As String = String.Empty
+        Dim lb_AutoOTCheck As String = "False"
         Dim ls_SQL As String
         Dim ls_AutoSumHours As String
         Dim li_HoursMax As Single
@@ -21,7 +21,7 @@ Partial Public Class TimeEntryPage
         lo_Cmd.Connection = Session("cnGlobal")
         ls_SQL = "SELECT AutoOTCheck FROM Employee WHERE EmployeeID = '" & ls_EmpIDSql & "';"
         lo_Cmd.CommandText = ls_SQL
-        ' A DBNull AutoOTCheck leaves lb_AutoOTCheck as an empty string.
+        ' A DBNull AutoOTCheck leaves lb_AutoOTCheck as "False".
         If Not IsDBNull(lo_Cmd.ExecuteScalar) Then
             lb_AutoOTCheck = lo_Cmd.ExecuteScalar
         End If
@@ -30,9 +30,9 @@ Partial Public Class TimeEntryPage
         ls_AutoSumHours = gf_ExecuteQueryScalar(ls_SQL, Session("cnGlobal"))
         If ls_AutoSumHours = "" Then ls_AutoSumHours = "0"
 
-        ' CInt rounds to a whole number with banker's rounding, so 37.5 standard hours becomes 38
-        ' and fractions of an hour are dropped from the limit.
-        li_HoursMax = CInt(ls_AutoSumHours)
+        ' CSng keeps fractions, so 37.5 standard hours stays 37.5
+        ' and fractions of an hour remain in the limit.
+        li_HoursMax = CSng(ls_AutoSumHours)
 
         '* START DAILY HOURS CHECK *
         If lb_AutoOTCheck Then
@@ -74,6 +74,7 @@ Partial Public Class TimeEntryPage
                 End If
             End If
             '*END OF AUTOMATIC DAILY OVERTIME CHECK*
+        End If
         '* END DAILY HOURS CHECK *
 
         '* START WEEKLY HOURS CHECK *
@@ -106,7 +107,7 @@ Partial Public Class TimeEntryPage
                 ls_DateEnd = FormatDateTime(ls_DateEnd, DateFormat.ShortDate)
                 ls_SQL = "SELECT SUM(TimeEntry.aHours) " & _
                   "FROM TimeEntry WHERE EmployeeID = '" & ls_EmpIDSql & "' AND " & _
-                    "TimeEntry.TEDate BETWEEN #" & ls_DateStart & "# AND #" & ls_DateEnd & "#;"
+                    "TimeEntry.TEDate BETWEEN #" & ls_DateStart.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "# AND #" & ls_DateEnd.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#;"
             End If
             lo_Cmd.CommandText = ls_SQL
             If Not IsDBNull(lo_Cmd.ExecuteScalar) Then
@@ -128,7 +129,6 @@ Partial Public Class TimeEntryPage
             '*END OF WEEKLY HOURS CHECK*
         End If
         '* END WEEKLY HOURS CHECK *
-        End If
 
         '*CHECK FOR ENTRY IF TIME ENTRY IS COMPENSATORY TIME FOR THE WEEK HAVING ENDING DATE OF ls_TEDate*
         ls_DateStart = ls_TEDate
@@ -158,6 +158,8 @@ Partial Public Class TimeEntryPage
             lo_Cmd.CommandText = ls_SQL
             If Not IsDBNull(lo_Cmd.ExecuteScalar) Then
                 ll_HoursCalc = lo_Cmd.ExecuteScalar
+            Else
+                ll_HoursCalc = 0
             End If
             ll_HoursPrevious = ll_HoursCalc
             ll_HoursCalc += pHours
