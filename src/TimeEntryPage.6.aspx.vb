@@ -6,7 +6,7 @@ Inherits System.Web.UI.Page
         Dim sCurrEmpID As String = String.Empty
         Dim sCurrProjectID As String = String.Empty
         'Look for User not a Supervisor and if the Employee or Project Controls are Disabled.
-        If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString.ToUpper = "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Not Session("gs_UserID").ToString.ToUpper = "SUPERVISOR" Then
             If Session("giTERUDNUrTEs") = False Then
                 If Session("gi_TEAllow_RUD_EmpMNGR") <> True Then
                     If cmbViewBy.SelectedIndex = 0 Or cmbViewBy.SelectedIndex = 2 Then
