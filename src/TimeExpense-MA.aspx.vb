@@ -81,8 +81,8 @@ Partial Public Class TimeExpense_SimpleEL
             End Select
         End If
 
-        ' Negative units are rejected without setting rtnMessage.
-        If Session("AllowNegTE") = False And (CDbl(pUnits) < 0 Or CDbl(pUnits) < 0) Then
+        ' Negative units or cost are rejected without setting rtnMessage.
+        If Session("AllowNegTE") = False And (CDbl(pUnits) < 0 Or (pCost <> "" AndAlso CDbl(pCost) < 0)) Then
             Return False
         End If
 
@@ -111,13 +111,17 @@ Partial Public Class TimeExpense_SimpleEL
         End If
         If cmbViewBy.SelectedIndex = 0 Or cmbViewBy.SelectedIndex = 1 Then
             lo_ExpLog.EmployeeTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "Select * FROM Employee WHERE EmployeeID='" & Replace(pEmployee, "'", "''") & "'", 0, 10, 10, False)
-            lo_ExpLog.ProjectTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "Select * FROM Project WHERE ProjectID='" & Replace(pProject, "'", "''") & "'", 0, 10, 10, False)
+            Dim lo_ProjectTable As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "Select * FROM Project WHERE ProjectID='" & Replace(pProject, "'", "''") & "'", 0, 10, 10, False)
+            ' The ProjectTable setter reads Rows(0), so a pProject with no Project row is rejected first.
+            If lo_ProjectTable.Rows.Count = 0 Then
+                rtnMessage = "The " & Session("gs_Project_CusLabels_0") & " does not exist in the system. Please enter the approporiate value."
+                Return False
+            End If
+            lo_ExpLog.ProjectTable = lo_ProjectTable
         End If
 
         'Code to restrict expense entries to BX Owner and those listed on the filterset Tkt# 111058956
         If cmbViewBy.SelectedIndex = "0" Or cmbViewBy.SelectedIndex = "1" Then
-            ' Rows(0) of ProjectTable is read without a count check, so pProject must match a
-            ' Project row.
             Dim ls_BudgetID As String = lo_ExpLog.ProjectTable.Rows(0).Item("BudgetID") & ""
             Dim lsQuery As String
             Dim lo_UP_ReadCmd As OleDbCommand
@@ -139,10 +143,11 @@ Partial Public Class TimeExpense_SimpleEL
                 If lo_UP_Reader.Read = False Then
                     lo_UP_Reader.Close()
                     ' Fallback query. The entry is refused only when the budget's employee-group
-                    ' rows also return nothing.
+                    ' rows also do not include the employee.
                     lsQuery = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail "
                     lsQuery &= "ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE "
-                    lsQuery &= "((BudgetExpense.BudgetID = '" & Replace(ls_BudgetID, "'", "''") & "'));"
+                    lsQuery &= "((BudgetExpense.BudgetID = '" & Replace(ls_BudgetID, "'", "''") & "') AND "
+                    lsQuery &= "(EmployeeGroupDetail.EmployeeID = '" & Replace(lo_ExpLog.EmployeeID, "'", "''") & "'));"
                     lo_UP_ReadCmd.CommandText = lsQuery
                     lo_UP_Reader = lo_UP_ReadCmd.ExecuteReader()
                     If lo_UP_Reader.Read = False Then
