@@ -217,7 +217,7 @@ Partial Class TimeExpense_SimpleEL
                                     ldr_row("ProjectID") = dt.Rows(li_RC).Item("MaxofProjectID") & ""
                                     ldr_row("ExpID") = dt.Rows(li_RC).Item("MaxofExpID") & ""
                                     ldr_row("ELDescription") = dt.Rows(li_RC).Item("MaxofELDescription") & ""
-                                    ldrArray = dtNew.Select("ProjectID = '" & ldr_row("ProjectID") & "' AND ExpID = '" & ldr_row("ExpID") & "' AND ELDescription = '" & gf_CleanString(CStr(ldr_row("ELDescription"))) & "'")
+                                    ldrArray = dtNew.Select("ProjectID = '" & Replace(CStr(ldr_row("ProjectID")), "'", "''") & "' AND ExpID = '" & Replace(CStr(ldr_row("ExpID")), "'", "''") & "' AND ELDescription = '" & gf_CleanString(CStr(ldr_row("ELDescription"))) & "'")
                                     If ldrArray.Length = 0 Then
                                         dtNew.Rows.Add(ldr_row)
                                         li_counter = CShort(li_counter - dt.Rows.Count - 1)
