@@ -68,7 +68,7 @@ Partial Class TimeExpense_SimpleEL
             End Select
         End If
 
-        If (Session("AllowNegTE") = False And (pUnits < 0 Or pUnits < 0)) Then
+        If (Session("AllowNegTE") = False And (pUnits < 0 Or (pCost <> "" AndAlso pCost < 0))) Then
             Return False
         ElseIf rtnMessage <> "" Then
             Return False
