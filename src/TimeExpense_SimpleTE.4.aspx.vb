@@ -74,12 +74,12 @@ Partial Public Class TimeExpense_SimpleTE
         Dim lDiffDate As Integer
         lDiffDate = DateDiff(DateInterval.Day, Now, CDate(pdate))
         Try
-            If CBool(Session("giTEAdjustDateBeyondSystemSettings")) Then
+            If Not CBool(Session("giTEAdjustDateBeyondSystemSettings")) Then
                 'code to restrict if entered date  is more than allowed days
                 Try
                     ' A limit of 0 turns this check off.
                     If Session("DATE_ENT_OLDER") <> 0 Then
-                        If lDiffDate > CInt(Session("DATE_ENT_OLDER")) Then
+                        If 0 - lDiffDate > CInt(Session("DATE_ENT_OLDER")) Then
                             ls_Message = "You are not allowed to record more than " & Session("DATE_ENT_GREATER") & " days past."
                             Return ls_Message
                         End If
@@ -265,10 +265,11 @@ Partial Public Class TimeExpense_SimpleTE
                     lDataReader.Close()
                     lsSQLQuery = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail "
                     lsSQLQuery = lsSQLQuery & "ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE "
-                    lsSQLQuery = lsSQLQuery & "((BudgetActivity.BudgetID = ?));"
+                    lsSQLQuery = lsSQLQuery & "((BudgetActivity.BudgetID = ?) AND (EmployeeGroupDetail.EmployeeID = ?));"
                     lcCommand.CommandText = lsSQLQuery
                     lcCommand.Parameters.Clear()
                     lcCommand.Parameters.AddWithValue("@BudgetID", BudgetID)
+                    lcCommand.Parameters.AddWithValue("@EmployeeID", lc_Timecard.EmployeeID & "")
                     lDataReader = lcCommand.ExecuteReader
 
                     If Not lDataReader.Read Then
