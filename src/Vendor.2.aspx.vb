@@ -242,10 +242,10 @@ Partial Public Class Vendor_Vendor
         txtEmpCountry.Attributes.Add("onblur", "javascript:RemoveInvalidChrs(this)")
         txtEmpCountry.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
         ' Attributes.Add replaces an attribute that already has the same name. These two lines
-        ' therefore take the place of the validateEmail onblur and the OpenDefaultEmailClient
-        ' onkeypress set above, so their order matters.
-        txtEmpEmail.Attributes.Add("onblur", "javascript:RemoveInvalidChrs(this)")
-        txtEmpEmail.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
+        ' therefore keep the validateEmail onblur and the OpenDefaultEmailClient onkeypress set
+        ' above, so the email box is not limited to letters and digits.
+        txtEmpEmail.Attributes.Add("onblur", "javascript:validateEmail(this,false)")
+        txtEmpEmail.Attributes.Add("onkeypress", "javascript:return OpenDefaultEmailClient(this,event)")
         txtEmpOther1.Attributes.Add("onblur", "javascript:RemoveInvalidChrs(this)")
         txtEmpOther2.Attributes.Add("onblur", "javascript:RemoveInvalidChrs(this)")
         ddHireDay.Attributes.Add("onchange", "javascript:validateDates2('ddHireDay','ddHireMonth','ddHireYear')")
@@ -318,10 +318,16 @@ Partial Public Class Vendor_Vendor
             gridEmp.CurrentPageIndex = PageNumber
         End If
         gridEmp.PageSize = ddRows.SelectedValue
-        ' The count covers every IsSub = -1 row. It ignores the Active filter and the own-record
-        ' limit applied below, and the grid's pager is sized from it through VirtualItemCount.
-        Dim lcSQL = "SELECT COUNT(*) FROM Employee WHERE IsSub =-1;"
-        Dim lcCmd = New OleDb.OleDbCommand(lcSQL, Session("cnGlobal"))
+        ' The count covers the IsSub = -1 rows with the same Active filter and own-record limit
+        ' applied below, and the grid's pager is sized from it through VirtualItemCount.
+        Dim lcSQL = "SELECT COUNT(*) FROM Employee WHERE IsSub =-1"
+        If Session("AllowReadUpdateDel_For_Emp") = False Then
+            lcSQL = lcSQL & " AND Employee.EmployeeID = ?"
+        ElseIf chk_Status.Checked = True Then
+            lcSQL = lcSQL & " AND Status = 'Active'"
+        End If
+        Dim lcCmd = New OleDb.OleDbCommand(lcSQL & ";", Session("cnGlobal"))
+        If Session("AllowReadUpdateDel_For_Emp") = False Then lcCmd.Parameters.AddWithValue("?", CStr(Session("gs_UserID")))
         Dim lnRecCount As Integer
         Dim lcClause As String
         Try
@@ -377,12 +383,13 @@ Partial Public Class Vendor_Vendor
             Session("fs_EmpsSQL") = lcSQL & lcClause & ";"
 
             ' The page number and page size are passed through so only one page of rows is
-            ' fetched. Any error in this block is swallowed, and the grid keeps whatever it last
-            ' showed.
+            ' fetched. On any error in this block the grid is hidden and the user is alerted.
             dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("fs_EmpsSQL"), PageNumber, ddRows.SelectedValue, fs_MaxRecords, True)
             GeneralProcedures.BindGrid(gridEmp, dt)
 
         Catch myerror As Exception
+            gridEmp.Visible = False
+            ClientScript.RegisterStartupScript(Me.GetType(), "EmpGridLoadError", "alert('The vendor list could not be loaded.');", True)
         Finally
             lcSQL = Nothing
             lcClause = Nothing
