@@ -256,8 +256,8 @@ Partial Class Vendor_Vendor
     End Function
 
     ''' <summary>
-    ''' Counts matches on both the upper-cased and the entered ID. A database error is swallowed and
-    ''' reported as not duplicate.
+    ''' Counts matches on both the upper-cased and the entered ID. A database error is reported and
+    ''' treated as a duplicate.
     ''' </summary>
     Private Function ff_IsDuplicateEmployeeID(ByVal NewEmpID As String) As Boolean
         'if ID is found return True, assuming NO duplicates for emp id
@@ -275,8 +275,10 @@ Partial Class Vendor_Vendor
             Else
                 Return False
             End If
-        Catch
-            'Just return False
+        Catch ex As Exception
+            'Treat as duplicate so the save does not go ahead
+            gp_ExceptionHandler(ex)
+            Return True
         Finally
             cmdEmpFound.Dispose()
             cmdEmpFound = Nothing
@@ -286,8 +288,8 @@ Partial Class Vendor_Vendor
     End Function
 
     ''' <summary>
-    ''' Any error inside the Try is discarded, so the vendor save still reports success when the
-    ''' security rows fail.
+    ''' Any error inside the Try, including a failed security row write, is passed on to the
+    ''' caller.
     ''' </summary>
     Public Sub gp_SaveEmployeeSecurity()
         'Purpose:   Saves the security settings of the vendor, either the defaults or
@@ -356,18 +358,24 @@ Partial Class Vendor_Vendor
                     End If
 
                     'ff_setSecuritySettings will add/update record in table as needed
-                    ff_setSecuritySettings(CType(da_SecurityTemplate.Rows(liRow)(0), Integer), Session("txtEmpID").ToString, lsSettingSpecs, ls_Message)
+                    If ff_setSecuritySettings(CType(da_SecurityTemplate.Rows(liRow)(0), Integer), Session("txtEmpID").ToString, lsSettingSpecs, ls_Message) <> 0 Then
+                        Throw New Exception(ls_Message)
+                    End If
 
                 Next
 
             Catch ex As Exception
-
+                Throw
             Finally
-                odda_SeuritySetting.Dispose()
+                If Not odda_SeuritySetting Is Nothing Then
+                    odda_SeuritySetting.Dispose()
+                End If
                 odda_SeuritySetting = Nothing
                 da_SecurityTemplate.Dispose()
                 da_SecurityTemplate = Nothing
-                lcmdGetSecuritySettingID.Dispose()
+                If Not lcmdGetSecuritySettingID Is Nothing Then
+                    lcmdGetSecuritySettingID.Dispose()
+                End If
                 lcmdGetSecuritySettingID = Nothing
 
                 ' This records the template that was applied. It is set even when applying it
@@ -392,15 +400,15 @@ Partial Class Vendor_Vendor
         ' Default strings are written for modules 0 through 46, which is 47 rows, one per module.
         For i As Int32 = 0 To 46
             lsSecuritySettings = gf_getDefaultSecuritySettings(DoEncrypt(ls_EmpID), "H", i)
-            ff_setSecuritySettings(i, ls_EmpID, lsSecuritySettings, ls_Message)
+            If ff_setSecuritySettings(i, ls_EmpID, lsSecuritySettings, ls_Message) <> 0 Then Throw New Exception(ls_Message)
         Next
 
     End Sub
 
     ''' <summary>
     ''' Returns 0 on success and 1 on failure, with the error text placed in strErrMsg. The callers
-    ''' shown ignore both. An existing row for the module and ID is updated; otherwise one is
-    ''' inserted.
+    ''' throw that text on failure. An existing row for the module and ID is updated; otherwise one
+    ''' is inserted.
     ''' </summary>
     Function ff_setSecuritySettings(ByVal moduleID As Int32, ByVal EmpId As String, ByVal strSettings As String, ByRef strErrMsg As String) As Integer
         'Creates new row if one doesn't exist
