@@ -98,7 +98,7 @@ Partial Public Class Vendor_Vendor
             If Session("txtOverHeadMult") = "0" Then
                 Session("txtOverHeadMult") = "1"
             End If
-            lvt_SQLCommand = lvt_SQLCommand & "OverheadFactor = " & Math.Abs(CDbl(IIf(txtOverHeadMult.Text.Trim.Equals(String.Empty), 0.0, txtOverHeadMult.Text.Trim))) & ", "
+            lvt_SQLCommand = lvt_SQLCommand & "OverheadFactor = " & Math.Abs(CDbl(IIf(txtOverHeadMult.Text.Trim.Equals(String.Empty), 1.0, txtOverHeadMult.Text.Trim))) & ", "
 
             If (ddHireMonth.SelectedValue = "MM") Or (ddHireDay.SelectedValue = "DD") Or (ddHireYear.SelectedValue = "YYYY") Then
                 ls_empHireDate = gf_ConvertDateToString(Date.Today().Day(), Date.Today().Month(), Date.Today().Year())
