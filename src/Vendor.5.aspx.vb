@@ -8,10 +8,10 @@ Partial Public Class Vendor_Vendor
     Inherits System.Web.UI.Page
 
     Private Function ff_GeneralRequiredFieldsExists() As Boolean
-        If Trim(txtEmpID.Text) = "" Or txtEmpFName.Text = "" Or txtEmpLName.Text = "" Then
+        If Trim(txtEmpID.Text) = "" Or Trim(txtEmpFName.Text) = "" Or Trim(txtEmpLName.Text) = "" Then
             ' RegisterClientScriptBlock ignores a second block with the same type and key, so only
-            ' the first "Alert Message" in a request reaches the browser. Only the ID is trimmed,
-            ' so a name made only of spaces passes.
+            ' the first "Alert Message" in a request reaches the browser. The ID and names are
+            ' trimmed, so a value made only of spaces counts as blank.
             Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_Vendor), "Alert Message", "<script language=Javascript> alert('Employee ID ,Last Name, First Name are required field and cannot be left blank.'); </script>")
             Return False
         Else
@@ -103,10 +103,6 @@ Partial Public Class Vendor_Vendor
 
             cmdSubUpdate.ExecuteNonQuery()
 
-            ' This alert is registered before the group changes run. If a later step throws, the
-            ' empty Catch hides the error and the success message is still sent.
-            Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_Vendor), "Alert Message", "<script language=Javascript> alert('Vendor Converted to Employee Sucessfully.'); </script>")
-
             'delete employee from subcontractor group
             pv_SQLstr = String.Empty
             ' Every group membership is removed first, so the next call starts from none when it
@@ -119,10 +115,14 @@ Partial Public Class Vendor_Vendor
             'update employee in emp group
             GeneralProcedures.gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("txtEmpID").ToString(), "Employee", Session("gs_DataProvider"), "")
 
+            ' This alert is registered only after the group changes run, so a failed step does
+            ' not report success.
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_Vendor), "Alert Message", "<script language=Javascript> alert('Vendor Converted to Employee Sucessfully.'); </script>")
+
             fp_PopulateEmpGrid(gridEmp.CurrentPageIndex)
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_Vendor), "Alert Message", "<script language=Javascript> alert('Vendor could not be converted to Employee: " & HttpUtility.JavaScriptStringEncode(ex.Message) & "'); </script>")
         End Try
 
     End Sub
