@@ -36,7 +36,6 @@ Partial Public Class frmVendorBills
 
         Try
             Dim currentPosting As String
-            currentPosting = gf_ExecuteQueryScalar("SELECT AutoApproveTE FROM Project WHERE ProjectID='" & txtProj.Text.Replace("'", "''") & "';", Session("cnGlobal"))
             Dim ls_SQLstring As String
             If txtActivity.Text.Length > 0 And txtActivity.Text.IndexOf("|.") > 0 Then
                 txtActivity.Text = txtActivity.Text.Substring(0, txtActivity.Text.IndexOf("|."))
@@ -60,6 +59,7 @@ Partial Public Class frmVendorBills
             If txtProj.Text.Length > 0 And txtProj.Text.IndexOf(" |. ") > 0 Then
                 txtProj.Text = txtProj.Text.Substring(0, txtProj.Text.IndexOf(" |. "))
             End If
+            currentPosting = gf_ExecuteQueryScalar("SELECT AutoApproveTE FROM Project WHERE ProjectID='" & txtProj.Text.Replace("'", "''") & "';", Session("cnGlobal"))
             '--------------------------------------------------------------------------
             ' get the bill date from the drop-down lists
 
@@ -107,16 +107,17 @@ Partial Public Class frmVendorBills
                         ls_SQLstring &= "EmployeeID = '" & txtVendorID.Text.Replace("'", "''") & "', "
                         ls_SQLstring &= "TEDescription = '" & gf_CleanString(TxtDescription.Text) & "', "
                         ls_SQLstring &= "ActivityID = '" & gf_CleanString(txtActivity.Text) & "', "
-                        If CDbl(txtrate.Text) <> 0.0 And txtrate.Text <> "Infinity" Then
+                        If txtrate.Text <> "" AndAlso CDbl(txtrate.Text) <> 0.0 And txtrate.Text <> "Infinity" Then
                             If IsNumeric(CDec(txtrate.Text)) Then
                                 ls_SQLstring &= "TECostRate = " & CDec(txtrate.Text) & ", "
                             End If
-                        ElseIf CDbl(txtrate.Text) = 0.0 Or txtrate.Text = "" Then
+                        ElseIf txtrate.Text = "" OrElse CDbl(txtrate.Text) = 0.0 Then
                             ls_SQLstring &= "TECostRate = 0 , "
 
                         End If
 
                         ls_SQLstring &= "TEHours = '" & gf_CleanString(txtUnits.Text) & "', "
+                        ls_SQLstring &= "TEDate = " & ls_VBdate & ", "
                         ls_SQLstring &= "isSub ='-1',"
                         ls_SQLstring &= "TEXtraWork ='" & CInt(chkXtra.Checked) & "',"
                         ls_SQLstring &= "VendorBillID = '{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & txtBillNo.Text.Replace("'", "''") & "';", Session("cnGlobal")).Replace("'", "''") & "}', "
@@ -149,16 +150,17 @@ Partial Public Class frmVendorBills
                         ls_SQLstring &= "EmployeeID = '" & txtVendorID.Text.Replace("'", "''") & "', "
                         ls_SQLstring &= "TEDescription = '" & gf_CleanString(TxtDescription.Text) & "', "
                         ls_SQLstring &= "ActivityID = '" & gf_CleanString(txtActivity.Text) & "', "
-                        If CDbl(txtrate.Text) <> 0.0 And txtrate.Text <> "Infinity" Then
+                        If txtrate.Text <> "" AndAlso CDbl(txtrate.Text) <> 0.0 And txtrate.Text <> "Infinity" Then
                             If IsNumeric(CDec(txtrate.Text)) Then
                                 ls_SQLstring &= "TECostRate = " & CDec(txtrate.Text) & ", "
                             End If
-                        ElseIf CDbl(txtrate.Text) = 0.0 Or txtrate.Text = "" Then
+                        ElseIf txtrate.Text = "" OrElse CDbl(txtrate.Text) = 0.0 Then
                             ls_SQLstring &= "TECostRate = 0 , "
 
                         End If
 
                         ls_SQLstring &= "TEHours = '" & gf_CleanString(txtUnits.Text) & "', "
+                        ls_SQLstring &= "TEDate = " & ls_VBdate & ", "
                         ls_SQLstring &= "TEXtraWork ='" & CInt(chkXtra.Checked) & "',"
                         ls_SQLstring &= "isSub ='-1',"
                         ls_SQLstring &= "VendorBillID = '{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & txtBillNo.Text.Replace("'", "''") & "';", Session("cnGlobal")).Replace("'", "''") & "}', "
@@ -174,6 +176,7 @@ Partial Public Class frmVendorBills
                             ls_SQLstring &= "TEMemo = '" & txtNewMemo.Text.Replace("'", "''") & "', "
                             ls_SQLstring &= "TEMemoExists ='-1',"
                         Else
+                            ls_SQLstring &= "TEMemo = '', "
                             ls_SQLstring &= "TEMemoExists ='0',"
                         End If
                         ls_SQLstring &= "LastUpdated = '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
@@ -190,6 +193,8 @@ Partial Public Class frmVendorBills
                     Exit Sub
 
                 Catch oExcept As Exception
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The record could not be updated. Please try again.'); </script>")
+                    Exit Sub
                 End Try
             Else
                 dr("TEID") = System.Guid.NewGuid
@@ -271,6 +276,7 @@ Partial Public Class frmVendorBills
 
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The record could not be saved. Please try again.'); </script>")
         Finally
         End Try
 
