@@ -147,8 +147,8 @@ Partial Public Class frmVendorBills
         ' the parameter name is not used.
         objCommand.Parameters.AddWithValue("@BillNumber", txtBillNo.Text)
 
+        Dim objReader As OleDbDataReader = Nothing
         Try
-            Dim objReader As OleDbDataReader
             Dim txtdate As Date
             Dim sAddress As String
             objReader = objCommand.ExecuteReader
@@ -185,6 +185,8 @@ Partial Public Class frmVendorBills
             objReader = Nothing
 
         Catch ex As Exception
+        Finally
+            If objReader IsNot Nothing AndAlso Not objReader.IsClosed Then objReader.Close()
         End Try
 
     End Sub
@@ -272,9 +274,12 @@ Partial Public Class frmVendorBills
             Page.ClientScript.RegisterStartupScript(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('Vendor Bill with date prior to the closing date cannot be deleted..'); </script>")
             Exit Sub
         Else
-            ' fp_DeleteVb reports nothing back, so the log entry and the clearing below run even
-            ' when it declined to delete.
+            ' fp_DeleteVb reports nothing back, so the bill is looked up again and the log entry
+            ' and the clearing below run only when it is gone.
             fp_DeleteVb()
+            Dim sRemainingVbID As String
+            sRemainingVbID = gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & txtBillNo.Text.Replace("'", "''") & "';", Session("cnGlobal"))
+            If sRemainingVbID <> "" Then Exit Sub
             WriteToEventLogFile(Session("gs_UserID").ToString(), "Vendor Bills", "Delete", txtBillNo.Text)
             fp_ClearControls()
             txtBillNo.Text = ""
@@ -398,9 +403,10 @@ Partial Public Class frmVendorBills
                     Exit Sub
                 Else
                     fp_DeleteVb()
-                    ' The bill is gone by now, so the lookup finds nothing and the grid refills
-                    ' empty.
+                    ' A bill that fp_DeleteVb declined to delete is still found, and the form stays.
+                    ' Otherwise the lookup finds nothing and the grid refills empty.
                     sVbID = gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & txtBillNo.Text.Replace("'", "''") & "';", Session("cnGlobal"))
+                    If sVbID <> "" Then Exit Sub
                     fp_fillGrid(sVbID)
                     fp_ClearLineItem()
 
@@ -421,14 +427,14 @@ Partial Public Class frmVendorBills
                     ' This branch tests for "JET", not "SQL", so every other provider gets the
                     ' unbraced quoted key.
                     If Session("gs_DataProvider") = "JET" Then
-                        Strcmd = "Delete from TimeEntry where TEID='{" & Session("ls_GridGuid").ToString & "}'"
+                        Strcmd = "Delete from TimeEntry where TEID={guid {" & Session("ls_GridGuid").ToString & "}}"
                     Else
                         Strcmd = "Delete from TimeEntry where TEID='" & Session("ls_GridGuid").ToString & "'"
                     End If
 
                 ElseIf chkdServiceOrExp.Checked = False Then
                     If Session("gs_DataProvider") = "JET" Then
-                        Strcmd = "Delete from ExpenseLog where ELID='{" & Session("ls_GridGuid").ToString & "}'"
+                        Strcmd = "Delete from ExpenseLog where ELID={guid {" & Session("ls_GridGuid").ToString & "}}"
                     Else
                         Strcmd = "Delete from ExpenseLog where ELID='" & Session("ls_GridGuid").ToString & "'"
                     End If
@@ -443,7 +449,7 @@ Partial Public Class frmVendorBills
             End If
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterStartupScript(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The line item could not be deleted.'); </script>")
         End Try
 
     End Sub
