@@ -144,7 +144,7 @@ Partial Public Class frmVendorBills
         Session("giVB_AllowDelete") = True
         Session("giVB_AllowPrint") = True
         Session("giVB_SkipEmployeeControl") = True
-        ' If a step throws, each flag keeps the value it had reached, starting from True.
+        ' If a step throws while security is on, every flag is set to False and the page is refused.
         Try
 
             For Length = 0 To 6 ' NUmber of fields
@@ -160,7 +160,7 @@ Partial Public Class frmVendorBills
                 ' becomes "|1||" and only the next pass gives "|1|1|". Every empty field ends up
                 ' as 1, which grants the right.
                 SS = SS.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
-                If (Left(SS, 1) = "|") Then
+                If (Left(SS, 1) = "|") AndAlso SS.Length > 1 Then
                     ' Drops both the first and the last character, so "|1|0|" becomes "1|0". This
                     ' assumes a trailing pipe whenever there is a leading one.
                     SS = Mid(SS, 2, SS.Length - 2)
@@ -217,7 +217,23 @@ Partial Public Class frmVendorBills
                 End If
             End If
 
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
+            If Session("gb_SecurityOn") = True Then
+                Session("giVB_AllowRead") = False
+                Session("giVB_AllowUpdate") = False
+                Session("giVB_AllowAddNew") = False
+                Session("giVB_AllowDelete") = False
+                Session("giVB_AllowPrint") = False
+                Session("giVB_SkipEmployeeControl") = False
+                Me.MaintainScrollPositionOnPostBack = False
+                Response.Write("<center><font face=Arial><b>" & _
+                    "You don't have Web Suite permissions to access this page<br>" & _
+                    "Please contact your System Administrator.<br>" & _
+                    "Thank You!")
+                Response.End()
+            End If
         End Try
     End Function
     ''' <summary>
