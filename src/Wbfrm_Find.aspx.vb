@@ -416,7 +416,7 @@ Partial Public Class Wbfrm_Find
         If ls_Criteria = "" Then
             lblStatus1.Text = "Please select filters to search the data."
         Else
-            ls_Criteria = ls_Criteria & ls_AdditionalClause & ls_SortField
+            ls_Criteria = " WHERE (" & Mid(ls_Criteria, 8) & ")" & ls_AdditionalClause & ls_SortField
             Session("sSQl") = ls_SQLTemp
             Session("ls_criteria") = ls_Criteria
             Response.Redirect("Wbfrm_result.aspx")
@@ -543,10 +543,10 @@ Partial Public Class Wbfrm_Find
         Select Case tablewanted
             Case "Activity"
                 lSQLQuery = "SELECT ActivityID, ActivityDescription, "
-                lSQLQuery = lSQLQuery & "AC_BillRate FROM Activity WHERE 1=2;"
+                lSQLQuery = lSQLQuery & "AC_CostRate, AC_BillRate FROM Activity WHERE 1=2;"
             Case "Expense"
                 lSQLQuery = "SELECT ExpID, ExpDescription, "
-                lSQLQuery = lSQLQuery & "ExpMarkup FROM Expense WHERE 1=2;"
+                lSQLQuery = lSQLQuery & "ExpCost, ExpMarkup FROM Expense WHERE 1=2;"
             Case "Client"
                 lSQLQuery = "SELECT ClientID, ClientCompany, ClientFName, ClientLName, "
                 lSQLQuery = lSQLQuery & "ClientMainPhone, ClientMainFax, ClientEmail, "
@@ -554,7 +554,7 @@ Partial Public Class Wbfrm_Find
                 lSQLQuery = lSQLQuery & "ClientZip FROM Client WHERE 1=2;"
             Case "ExpenseLog"
                 lSQLQuery = "SELECT ELDate, ExpID, EmployeeID, ProjectID, ELUnits, "
-                lSQLQuery = lSQLQuery & "ELChgAmt,ELDescription FROM ExpenseLog WHERE 1=2;"
+                lSQLQuery = lSQLQuery & "ELChgAmt,ELCost,ELDescription FROM ExpenseLog WHERE 1=2;"
             Case "Project"
                 lSQLQuery = "SELECT Project.ProjectID, Project.ProjectName, Project.ProjectStreet, Project.ProjectCity, "
                 lSQLQuery = lSQLQuery & "Project.ProjectState, Project.ProjectZip, Project.ClientID, Project.EmployeeID, "
@@ -584,6 +584,21 @@ Partial Public Class Wbfrm_Find
                             Select Case FoundDataType
                                 Case System.Type.GetType("System.TimeSpan"), System.Type.GetType("System.String"), System.Type.GetType("System.DateTime")
                                 Case Else
+                                    If FoundField <> "" Then FoundField = FoundField & " OR "
+                                    TempName = "CONVERT(char(20),[" & Trim(dtCmbFields.Columns(intFor).Caption) & "])"
+                                    Select Case matchtype
+                                        Case "Any Part of Field"
+                                            TempName = TempName & " LIKE '%" & ValToFind & "%'"
+                                        Case "Whole Field"
+                                            If IsNumeric(ValToFind) Then
+                                                TempName = "[" & Trim(dtCmbFields.Columns(intFor).Caption) & "] = " & ValToFind
+                                            Else
+                                                TempName = TempName & " = '" & ValToFind & "'"
+                                            End If
+                                        Case "Start of Field"
+                                            TempName = TempName & " LIKE '" & ValToFind & "%'"
+                                    End Select
+                                    FoundField = FoundField & TempName
                                     Continue For
                             End Select
                         Case Else
