@@ -152,7 +152,8 @@ Partial Public Class WebiReports_frmGlobalEmail
                 End If
                 f_ReportObj.Export(l_ExportOptions)
             Catch ex As Exception
-
+                Page.ClientScript.RegisterClientScriptBlock(GetType(WebiReports_frmGlobalEmail), "Warning!", "<script language=Javascript> alert('Unable to export the report for email.'); </script>")
+                Exit Sub
             End Try
 
             Dim l_objSmtp As SmtpClient = New SmtpClient
@@ -164,7 +165,9 @@ Partial Public Class WebiReports_frmGlobalEmail
 
                 ' MailAddressCollection.Add parses a comma-separated list, so several recipients
                 ' can go in one box.
-                l_MailMsg.To.Add(l_strDetails(0))
+                If l_strDetails(0) <> "" Then
+                    l_MailMsg.To.Add(l_strDetails(0))
+                End If
 
                 If l_strDetails(1) <> "" Then
                     l_MailMsg.CC.Add(l_strDetails(1))
