@@ -172,6 +172,7 @@ Partial Public Class frmList
                         strVal = ReqObject
                 End Select
             Catch ex As Exception
+                lblTitle.Text = "Unable to load the list. Please try again."
             End Try
 
             gridlist.Columns(0).HeaderText = "ID"
