@@ -249,9 +249,12 @@ Partial Public Class frmVendorBills
 
     End Function
 
+    Private mb_LineSaved As Boolean = False
+
     Private Sub fp_SaveChanges()
         Dim ls_DeleteStmt As String = String.Empty
         Dim ls_Msg As String = String.Empty
+        mb_LineSaved = False
         If (txtVendorID.Text = "" Or txtBillNo.Text = "") Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('Please Enter Vendor Id and Bill No '); </script>")
             Exit Sub
@@ -315,6 +318,10 @@ Partial Public Class frmVendorBills
                     If Session("ls_GridGuid") Is Nothing Then
                         Session("ls_GridGuid") = ""
                     End If
+                    If Session("giVB_AllowUpdate") = False Then
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('You do not have  permissions to Update Record, Please contact your System Administrator.'); </script>")
+                        Exit Sub
+                    End If
                     If Session("gs_DataProvider") = "JET" Then
                         ls_DeleteStmt = "Delete from TimeEntry where TEID='{" & Replace(Session("ls_GridGuid").ToString, "'", "''") & "}'"
                     Else
@@ -330,12 +337,15 @@ Partial Public Class frmVendorBills
             End If
             fp_AddNew2EL()
         End If
+        mb_LineSaved = True
         WriteToEventLogFile(Session("gs_UserID").ToString, "Vendor Bills", "New", txtVendorID.Text)
     End Sub
     Protected Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdSave.Click
         Dim ls_VBid As String
         fp_SaveChanges()  ' Function to Save
-        fp_ClearLineItem()  ' CLears the Linr Item Area
+        If mb_LineSaved Then
+            fp_ClearLineItem()  ' CLears the Linr Item Area
+        End If
         cmdNew.Enabled = Session("giVB_AllowAddNew")
         lnkNew.Enabled = Session("giVB_AllowAddNew")
         cmdDelete.Enabled = Session("giVB_AllowDelete")
