@@ -54,7 +54,7 @@ Partial Public Class frmVendorBills
             If lsCount <> "" Then
                 If UCase(Session("gs_DataProvider")) = "JET" Then
                     ls_VBdate = "#" & MakeUSDATE(CDate(ls_VBdate.Replace("'", "").Replace(",", "")), False) & "#,"
-                    If ls_VBduedate <> "NULL" Then ls_VBduedate = "#" & MakeUSDATE(CDate(ls_VBduedate.Replace("'", "").Replace(",", "")), False) & "#,"
+                    If ls_VBduedate <> "NULL" Then ls_VBduedate = "#" & MakeUSDATE(CDate(ls_VBduedate.Replace("'", "").Replace(",", "").Replace("#", "")), False) & "#,"
                 Else
                     ls_VBdate = "'" & MakeUSDATE(CDate(ls_VBdate.Replace("'", "").Replace(",", "")), False) & "',"
                     If ls_VBduedate <> "NULL" Then ls_VBduedate = "'" & MakeUSDATE(CDate(ls_VBduedate.Replace("'", "").Replace(",", "")), False) & "',"
@@ -120,6 +120,7 @@ Partial Public Class frmVendorBills
                 End If
             End If
         Catch ex As Exception
+            Page.ClientScript.RegisterStartupScript(GetType(frmVendorBills), "Error Message", "<script language=Javascript> alert('Vendor Bill could not be saved.'); </script>")
         End Try
     End Sub
     '************************************************************************************************
