@@ -94,11 +94,11 @@ Partial Public Class frmVendorBills
                     ls_Select = ls_Select & "ELDescription = '" & gf_CleanString(TxtDescription.Text) & "', "
                     ls_Select = ls_Select & "ExpID = '" & gf_CleanString(txtActivity.Text) & "', "
 
-                    If Me.txtrate.Text <> 0 And Me.txtrate.Text <> "Infinity" Then
+                    If IsNumeric(Me.txtrate.Text) AndAlso Me.txtrate.Text <> 0 And Me.txtrate.Text <> "Infinity" Then
                         If IsNumeric(CDec(Me.txtrate.Text)) Then
                             ls_Select = ls_Select & "ELCost = " & CDec(Me.txtrate.Text) & ", "
                         End If
-                    ElseIf Me.txtrate.Text = 0 Or Me.txtrate.Text = "" Then
+                    ElseIf Me.txtrate.Text.Trim() = "" OrElse (IsNumeric(Me.txtrate.Text) AndAlso Me.txtrate.Text = 0) Then
                         ls_Select += "ELCost = 0 , "
                     End If
 
@@ -127,6 +127,7 @@ Partial Public Class frmVendorBills
                         ls_Select = ls_Select & "ELMemoFlag ='0',"
                     End If
                     ls_Select = ls_Select & "ELXtra = '" & CInt(chkXtra.Checked) & "', "
+                    ls_Select = ls_Select & "ELDate = " & ls_VBdate & ", "
                     ls_Select = ls_Select & "LastUpdated = '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                     ls_Select = ls_Select & " WHERE ELID ='" & Session.Item("ls_GridGuid").ToString() & "';"
 
@@ -136,11 +137,11 @@ Partial Public Class frmVendorBills
                     ls_Select = ls_Select & "ELDescription = '" & gf_CleanString(TxtDescription.Text) & "', "
                     ls_Select = ls_Select & "ExpID = '" & gf_CleanString(txtActivity.Text) & "', "
 
-                    If Me.txtrate.Text <> 0 And Me.txtrate.Text <> "Infinity" Then
+                    If IsNumeric(Me.txtrate.Text) AndAlso Me.txtrate.Text <> 0 And Me.txtrate.Text <> "Infinity" Then
                         If IsNumeric(CDec(Me.txtrate.Text)) Then
                             ls_Select = ls_Select & "ELCost = " & CDec(Me.txtrate.Text) & ", "
                         End If
-                    ElseIf Me.txtrate.Text = 0 Or Me.txtrate.Text = "" Then
+                    ElseIf Me.txtrate.Text.Trim() = "" OrElse (IsNumeric(Me.txtrate.Text) AndAlso Me.txtrate.Text = 0) Then
                         ls_Select += "ELCost = 0 , "
                     End If
 
@@ -171,6 +172,7 @@ Partial Public Class frmVendorBills
                     End If
                     'End Memo
                     ls_Select = ls_Select & "ELXtra = '" & CInt(chkXtra.Checked) & "', "
+                    ls_Select = ls_Select & "ELDate = " & ls_VBdate & ", "
                     ls_Select = ls_Select & "LastUpdated = '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                     ls_Select = ls_Select & " WHERE ELID =" & Session.Item("ls_GridGuid").ToString() & ";"
 
@@ -184,7 +186,9 @@ Partial Public Class frmVendorBills
                     gf_ExecuteQuery(CType(Session.Item("cnGlobal"), OleDbConnection), ls_Select)
                     Exit Sub
                 Catch ex As Exception
-
+                    Dim strMsg1 As String = "<script language=Javascript> alert('The record could not be updated. Please try again.'); </script>"
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", strMsg1)
+                    Exit Sub
                 End Try
             Else
                 drNewExpLogRow("ELID") = Guid.NewGuid()
@@ -288,6 +292,8 @@ Partial Public Class frmVendorBills
             dtExpLog.Dispose()
 
         Catch ex As Exception
+            Dim strMsg2 As String = "<script language=Javascript> alert('The record could not be saved. Please try again.'); </script>"
+            Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", strMsg2)
         End Try
     End Sub
 
