@@ -368,7 +368,7 @@ Partial Public Class frmVendorBills
                     Else
                         lstrSQL = "UPDATE ExpenseLog SET "
                         lstrSQL = lstrSQL & "VendorBillID = '{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & Replace(txtBillNo.Text, "'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection)) & "}' "
-                        lstrSQL = lstrSQL & " WHERE ELID ={" & dt.Rows(intCNT)("gID").ToString() & "};"
+                        lstrSQL = lstrSQL & " WHERE ELID ='{" & dt.Rows(intCNT)("gID").ToString() & "}';"
                     End If
 
                     Try
@@ -384,7 +384,7 @@ Partial Public Class frmVendorBills
                     Else
                         lstrSQL = "UPDATE TimeEntry SET "
                         lstrSQL = lstrSQL & "VendorBillID = '{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & Replace(txtBillNo.Text, "'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection)) & "}' "
-                        lstrSQL = lstrSQL & " WHERE TEID ={" & dt.Rows(intCNT)("gID").ToString() & "};"
+                        lstrSQL = lstrSQL & " WHERE TEID ='{" & dt.Rows(intCNT)("gID").ToString() & "}';"
                     End If
 
                     Try
@@ -406,7 +406,7 @@ Partial Public Class frmVendorBills
         Dim strSQL As String
         Dim cmd As OleDbCommand
         Dim objresult As Object
-        Dim oledbReader As OleDbDataReader
+        Dim oledbReader As OleDbDataReader = Nothing
 
         Try
             ' The project's FSID is found only if its fee schedule is not 'InActive'.
@@ -444,6 +444,7 @@ Partial Public Class frmVendorBills
                     CostRate = oledbReader.Item("FSCostRate")
                     Return True
                 End While
+                oledbReader.Close()
 
             End If
 
@@ -461,6 +462,10 @@ Partial Public Class frmVendorBills
             Return False
         Catch ex As Exception
 
+        Finally
+            If oledbReader IsNot Nothing AndAlso Not oledbReader.IsClosed Then
+                oledbReader.Close()
+            End If
         End Try
 
     End Function
