@@ -13,9 +13,9 @@ Partial Public Class frmVendorBills
 #End Region
 
     Private Function fp_getRatesfromEFS(ByVal sProjectID As String, ByVal sEmployeeID As String, ByVal ExpenseId As String, ByRef billRate As Double, ByRef CostRate As Double, ByRef MU As Double, ByRef TAx1 As Double, ByRef tax2 As Double, ByRef tax3 As Double, ByRef Reimbur As Integer) As Boolean
+        Dim rsTemp As OleDbDataReader = Nothing
         Try
             Dim strSQL As String = ""
-            Dim rsTemp As OleDbDataReader
             Dim cmd As OleDbCommand
 
             strSQL = " SELECT Project.FSExpID FROM Project INNER JOIN FeeScheduleExp "
@@ -66,6 +66,7 @@ Partial Public Class frmVendorBills
 
             Return False
         Catch ex As Exception
+            If rsTemp IsNot Nothing AndAlso Not rsTemp.IsClosed Then rsTemp.Close()
         End Try
 
     End Function
@@ -86,7 +87,9 @@ Partial Public Class frmVendorBills
             ElseIf chkdServiceOrExp.Checked = False Then
                 chkXtra.Enabled = True
                 Dim strSQL As String
-                strSQL = "SELECT ExpPartofContract from PROJECT WHERE PROJECTID= '" & Replace(txtProj.Text, "'", "''") & "'"
+                Dim sProjID As String = txtProj.Text
+                If sProjID.IndexOf(" |. ") > 0 Then sProjID = sProjID.Substring(0, sProjID.IndexOf(" |. "))
+                strSQL = "SELECT ExpPartofContract from PROJECT WHERE PROJECTID= '" & Replace(sProjID, "'", "''") & "'"
                 Dim PocStatus As String
                 PocStatus = gf_ExecuteQueryScalar(strSQL, Session("CnGlobal"))
                 If PocStatus = "-1" Then
@@ -299,7 +302,7 @@ Partial Public Class frmVendorBills
 
     Protected Sub lnkAttachFiles_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkAttachFiles.Click
         Dim sID As String = txtBillNo.Text
-        Dim strScript As String = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & sID
+        Dim strScript As String = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(sID))
         strScript = strScript & "&Type=" & S_FileAttachment.VendorBill & "'"
         If sID <> "" Then
             ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "MyWin", strScript & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
