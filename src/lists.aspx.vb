@@ -60,9 +60,9 @@ Partial Public Class frmList
                             ElseIf ls_BudgetID.Length <> 0 And b_UseEmpfromBudgetOnly = True Then
                                 Dim strEMPIDs As String = String.Empty
                                 If Reqfrm = "tc1" Or Reqfrm = "tc2" Or Reqfrm = "st" Or Reqfrm = "tmr" Then
-                                    strEMPIDs = " AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & ls_BudgetID & "')) "
+                                    strEMPIDs = " AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & ls_BudgetID & "'))) "
                                 ElseIf Reqfrm = "el" Then
-                                    strEMPIDs = " AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID = '" & ls_BudgetID & "')) "
+                                    strEMPIDs = " AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID = '" & ls_BudgetID & "'))) "
                                 End If
                                 strSQL += strEMPIDs
                             End If
@@ -109,9 +109,9 @@ Partial Public Class frmList
                         ElseIf ls_BudgetID.Length <> 0 And b_UseEmpfromBudgetOnly = True Then
                             Dim strEMPIDs As String = String.Empty
                             If Reqfrm = "tc1" Or Reqfrm = "tc2" Or Reqfrm = "st" Or Reqfrm = "tmr" Then
-                                strEMPIDs = " AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & ls_BudgetID & "')) "
+                                strEMPIDs = " AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & ls_BudgetID & "'))) "
                             ElseIf Reqfrm = "el" Then
-                                strEMPIDs = " AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID = '" & ls_BudgetID & "')) "
+                                strEMPIDs = " AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID = '" & ls_BudgetID & "'))) "
                             End If
                             strSQL += strEMPIDs
                         End If
@@ -158,9 +158,9 @@ Partial Public Class frmList
                         ElseIf ls_BudgetID.Length <> 0 And b_UseEmpfromBudgetOnly = True Then
                             Dim strEMPIDs As String = String.Empty
                             If Reqfrm = "tc1" Or Reqfrm = "tc2" Or Reqfrm = "st" Or Reqfrm = "tmr" Then
-                                strEMPIDs = " AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & ls_BudgetID & "')) "
+                                strEMPIDs = " AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & ls_BudgetID & "'))) "
                             ElseIf Reqfrm = "el" Then
-                                strEMPIDs = " AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID = '" & ls_BudgetID & "')) "
+                                strEMPIDs = " AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID = '" & ls_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID = '" & ls_BudgetID & "'))) "
                             End If
                             strSQL += strEMPIDs
                         End If
@@ -285,7 +285,7 @@ Partial Public Class frmList
 
                     If SkipEmployeeControl = True Then
                         If projectcontrol = True AndAlso Not pEmployeeID = "" Then
-                            strSQL = "SELECT Project.ProjectID + ' |. ' + Project.ProjectName as ID, Project.ProjectID, Project.ProjectName  FROM Project "
+                            strSQL = "SELECT Project.ProjectID, Project.ProjectID + ' |. ' + Project.ProjectName as ID FROM Project "
                             strSQL += " LEFT JOIN ProjectControl ON Project.ProjectID = ProjectControl.ProjectID "
                             Select Case status
                                 Case True
@@ -294,7 +294,7 @@ Partial Public Class frmList
                                     strSQL += "WHERE (ProjectStatus = 'InActive')  "
                             End Select
                             strSQL += " AND (((ProjectControl.ProjectID) Is Not Null) AND ((ProjectControl.ControlType)=1) AND ((ProjectControl.ControlID)='" & pEmployeeID & "')) "
-                            strSQL += " UNION SELECT Project.ProjectID + ' |. ' + Project.ProjectName as ID , Project.ProjectID, Project.ProjectName"
+                            strSQL += " UNION SELECT Project.ProjectID, Project.ProjectID + ' |. ' + Project.ProjectName as ID"
                             strSQL += " FROM Project LEFT JOIN (SELECT ProjectControl.ProjectID FROM ProjectControl WHERE ControlType=1) dProjectControl ON Project.ProjectID = dProjectControl.ProjectID "
                             Select Case status
                                 Case True
@@ -363,7 +363,7 @@ Partial Public Class frmList
                                     strSQL = strSQL & " INNER JOIN  EmployeeControl ON ExpenseGroupDetail.ExpID = EmployeeControl.ControlID "
                                     strSQL = strSQL & " WHERE (((EmployeeControl.EmployeeID)='" & pProjectID & "') AND ((EmployeeControl.ControlType)=3)) "
                                 Else
-                                    strSQL = "SELECT [Expense].[ExpID] & ' |. ' & [Expense].[ExpDescription]& ' |. ' & (IIf([EmployeeControl].[Billable]=-1,'B','NB')) & ' |. '& [ExpCost] & ' |. ' &  [ExpMarkUp] & ' |. ' & (IIf([Expense].[Reimbursable]=-1,'R','NR')) AS ID"
+                                    strSQL = "SELECT [Expense].[ExpID], [Expense].[ExpID] & ' |. ' & [Expense].[ExpDescription]& ' |. ' & (IIf([EmployeeControl].[Billable]=-1,'B','NB')) & ' |. '& [ExpCost] & ' |. ' &  [ExpMarkUp] & ' |. ' & (IIf([Expense].[Reimbursable]=-1,'R','NR')) AS ID"
                                     strSQL = strSQL & " FROM Expense INNER JOIN EmployeeControl ON [EmployeeControl].[ControlID]=[Expense].[ExpID]"
                                     strSQL = strSQL & " WHERE [EmployeeControl].[ControlType]=3 And [EmployeeControl].[EmployeeID]='" & Session("gs_UserID").ToString & "' AND (isInActive=0 OR isInActive Is Null) "
                                 End If
@@ -374,7 +374,7 @@ Partial Public Class frmList
                                     strSQL = strSQL & " INNER JOIN  EmployeeControl ON ExpenseGroupDetail.ExpID = EmployeeControl.ControlID "
                                     strSQL = strSQL & " WHERE (((EmployeeControl.EmployeeID)='" & pProjectID & "') AND ((EmployeeControl.ControlType)=3)) "
                                 Else
-                                    strSQL = "SELECT Expense.ExpID + ' |. ' + Expense.ExpDescription + ' |. ' + (CASE WHEN EmployeeControl.Billable= '-1' THEN 'B' ELSE 'NB' END)  + ' |. ' + CAST(ExpCost as varchar) + ' |. ' + CAST(ExpMarkUp as varchar)  + ' |. ' + (CASE WHEN Expense.Reimbursable= '-1' THEN 'R' ELSE 'NR' END) as ID "
+                                    strSQL = "SELECT Expense.ExpID, Expense.ExpID + ' |. ' + Expense.ExpDescription + ' |. ' + (CASE WHEN EmployeeControl.Billable= '-1' THEN 'B' ELSE 'NB' END)  + ' |. ' + CAST(ExpCost as varchar) + ' |. ' + CAST(ExpMarkUp as varchar)  + ' |. ' + (CASE WHEN Expense.Reimbursable= '-1' THEN 'R' ELSE 'NR' END) as ID "
                                     strSQL = strSQL & " FROM Expense INNER JOIN EmployeeControl ON [EmployeeControl].[ControlID]=[Expense].[ExpID]"
                                     strSQL = strSQL & " WHERE [EmployeeControl].[ControlType]=3 And [EmployeeControl].[EmployeeID]='" & Session("gs_UserID").ToString & "' AND (isInActive=0 OR isInActive Is Null) "
                                 End If
@@ -428,7 +428,7 @@ Partial Public Class frmList
                                                         "FROM Expense WHERE ([Expense].[IsInActive] = 0 Or [Expense].[IsInActive] Is Null) " & _
                                                         "AND ExpID IN (SELECT ControlID FROM employeeControl WHERE ControlType= 3 AND employeeID='" & pEmployeeID & "')"
 
-                                            strSQL = strSQL & "UNION SELECT DISTINCT (ExpenseGroupDetail.XGID) & ' |. ' & 'Expenses' & ' |. ' & 'IsGroup' AS ID,XGID AS ExpensesID"
+                                            strSQL = strSQL & "UNION SELECT DISTINCT XGID AS ExpensesID,(ExpenseGroupDetail.XGID) & ' |. ' & 'Expenses' & ' |. ' & 'IsGroup' AS ID"
                                             strSQL = strSQL & " FROM ExpenseGroupDetail INNER JOIN employeeControl ON ExpenseGroupDetail.ExpID = employeeControl.ControlID"
                                             strSQL = strSQL & " WHERE (((employeeControl.employeeID)='" & pEmployeeID & "') AND ((employeeControl.ControlType)=3)) "
 
@@ -449,7 +449,7 @@ Partial Public Class frmList
                                                                "FROM Expense WHERE (Expense.IsInActive = 0 OR Expense.IsInActive IS NULL) " & _
                                                                "AND ExpID IN (SELECT ControlID FROM EmployeeControl WHERE ControlType= 3 AND  EmployeeID='" & pEmployeeID & "')"
 
-                                            strSQL = strSQL & "UNION SELECT DISTINCT (ExpenseGroupDetail.XGID) + ' |. ' + 'Expenses' + ' |. ' + 'IsGroup' AS ID,XGID AS ExpensesID"
+                                            strSQL = strSQL & "UNION SELECT DISTINCT XGID AS ExpensesID,(ExpenseGroupDetail.XGID) + ' |. ' + 'Expenses' + ' |. ' + 'IsGroup' AS ID"
                                             strSQL = strSQL & " FROM ExpenseGroupDetail INNER JOIN  EmployeeControl ON ExpenseGroupDetail.ExpID =  EmployeeControl.ControlID"
                                             strSQL = strSQL & " WHERE ((( EmployeeControl.EmployeeID)='" & pEmployeeID & "') AND ((EmployeeControl.ControlType)=3)) "
                                         End If
@@ -459,8 +459,8 @@ Partial Public Class frmList
                         End If
                         If ls_PundExpID = 0 And Not ls_EBudgetID.Length = 0 And b_UseECfromBudgetOnly Then
 
-                            Dim strAnd As String = "AND (ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & ls_EBudgetID & "')) OR " & _
-                                                    "(ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID = '" & ls_EBudgetID & "')) "
+                            Dim strAnd As String = "AND ((ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & ls_EBudgetID & "')) OR " & _
+                                                    "(ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID = '" & ls_EBudgetID & "'))) "
 
                             strSQL = strSQL & strAnd
                         ElseIf ls_PundExpID = 0 And FiltersOn = True Then
@@ -499,7 +499,7 @@ Partial Public Class frmList
                                     strSQL = strSQL & " INNER JOIN  EmployeeControl ON ActivityGroupDetail.ActivityID = EmployeeControl.ControlID "
                                     strSQL = strSQL & " WHERE (((EmployeeControl.EmployeeID)='" & pEmployeeID & "') AND ((EmployeeControl.ControlType)=2)) "
                                 Else
-                                    strSQL = "SELECT Activity.ActivityID & ' |. ' & Activity.ActivityDescription & ' |. ' & (IIf(EmployeeControl.Billable=-1,'B','NB')) & ' |. ' &  AC_MinHours AS ID "
+                                    strSQL = "SELECT Activity.ActivityID, Activity.ActivityID & ' |. ' & Activity.ActivityDescription & ' |. ' & (IIf(EmployeeControl.Billable=-1,'B','NB')) & ' |. ' &  AC_MinHours AS ID "
                                     strSQL = strSQL & " FROM Activity INNER JOIN EmployeeControl ON [EmployeeControl].[ControlID]=[Activity].[ActivityID]"
                                     strSQL = strSQL & " WHERE [EmployeeControl].[ControlType]=2 And [EmployeeControl].[EmployeeID]='" & Session("gs_UserID").ToString & "' AND (isInActive=0 OR isInActive Is Null)"
                                 End If
@@ -510,7 +510,7 @@ Partial Public Class frmList
                                     strSQL = strSQL & " INNER JOIN  EmployeeControl ON ActivityGroupDetail.ActivityID = EmployeeControl.ControlID "
                                     strSQL = strSQL & " WHERE (((EmployeeControl.EmployeeID)='" & pEmployeeID & "') AND ((EmployeeControl.ControlType)=2)) "
                                 Else
-                                    strSQL = "SELECT Activity.ActivityID + ' |. ' + Activity.ActivityDescription + ' |. ' + (CASE WHEN EmployeeControl.Billable= '-1' THEN 'B' ELSE 'NB' END)  + ' |. ' +  cast(AC_MinHours as varchar) AS ID "
+                                    strSQL = "SELECT Activity.ActivityID, Activity.ActivityID + ' |. ' + Activity.ActivityDescription + ' |. ' + (CASE WHEN EmployeeControl.Billable= '-1' THEN 'B' ELSE 'NB' END)  + ' |. ' +  cast(AC_MinHours as varchar) AS ID "
                                     strSQL = strSQL & " FROM Activity INNER JOIN EmployeeControl ON [EmployeeControl].[ControlID]=[Activity].[ActivityID]"
                                     strSQL = strSQL & " WHERE [EmployeeControl].[ControlType]=2 And [EmployeeControl].[EmployeeID]='" & Session("gs_UserID").ToString & "' AND (isInActive=0 OR isInActive Is Null)"
                                 End If
@@ -551,7 +551,7 @@ Partial Public Class frmList
                                             strSQL = strSQL & " WHERE (((ProjectControl.ProjectID)='" & pProjectID & "') AND ((ProjectControl.ControlType)=2))"
                                         Else
                                             strSQL = "SELECT ActivityID,ActivityID & ' |. ' & ActivityDescription & ' |. ' & (IIf(Activity.ActivityBillable=-1,'B','NB')) & ' |. ' &  AC_MinHours AS ID FROM Activity  where IsInActive<>-1 AND ActivityID IN (SELECT ControlID AS ID FROM EmployeeControl WHERE ControlType= 2 AND EmployeeID='" & pEmployeeID & "')"
-                                            strSQL = strSQL & "UNION SELECT DISTINCT (ActivityGroupDetail.AGID) & ' |. ' & 'Service' & ' |. ' & 'IsGroup' AS ID,AGID AS ActivityID"
+                                            strSQL = strSQL & "UNION SELECT DISTINCT AGID AS ActivityID,(ActivityGroupDetail.AGID) & ' |. ' & 'Service' & ' |. ' & 'IsGroup' AS ID"
                                             strSQL = strSQL & " FROM ActivityGroupDetail INNER JOIN EmployeeControl ON ActivityGroupDetail.ActivityID = EmployeeControl.ControlID"
                                             strSQL = strSQL & " WHERE (((EmployeeControl.EmployeeID)='" & pEmployeeID & "') AND ((EmployeeControl.ControlType)=2))"
                                         End If
@@ -574,8 +574,8 @@ Partial Public Class frmList
                         End If
                         If ls_PundACID = "0" And ls_ABudgetID IsNot String.Empty And b_UseACfromBudgetOnly Then
 
-                            Dim strAnd As String = " AND (ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & ls_ABudgetID & "')) OR " & _
-                                                        "(ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & ls_ABudgetID & "'))"
+                            Dim strAnd As String = " AND ((ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & ls_ABudgetID & "')) OR " & _
+                                                        "(ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & ls_ABudgetID & "')))"
 
                             strSQL = strSQL & strAnd
                         ElseIf ls_PundACID = "0" And FiltersOn = True Then
@@ -646,8 +646,8 @@ Partial Public Class frmList
                                 strSQL = strSQL & " WHERE ([Activity].[IsInActive] = 0 Or [Activity].[IsInActive] Is Null) "
                             End If
                         ElseIf str_Pv1 = 0 And Not ls_BudgetID.Length = 0 And b_UseACfromBudgetOnly Then
-                            Dim strAnd As String = " AND (ActivityID IN (SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & ls_BudgetID & "')) OR " & _
-                                                       "(ActivityID IN ( SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & ls_BudgetID & "'))"
+                            Dim strAnd As String = " AND ((ActivityID IN (SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & ls_BudgetID & "')) OR " & _
+                                                       "(ActivityID IN ( SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & ls_BudgetID & "')))"
 
                             strSQL = strSQL & strAnd
                         End If
@@ -731,8 +731,8 @@ Partial Public Class frmList
                                 strSQL = strSQL & " WHERE ([Expense].[IsInActive] = 0 Or [Expense].[IsInActive] Is Null) "
                             End If
                         ElseIf str_Pv1 = 0 And Not ls_BudgetID.Length = 0 And b_UseECfromBudgetOnly Then
-                            Dim strAnd As String = " AND ( ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & ls_BudgetID & "')) OR " & _
-                                                    "(ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID = '" & ls_BudgetID & "'))"
+                            Dim strAnd As String = " AND (( ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & ls_BudgetID & "')) OR " & _
+                                                    "(ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID = '" & ls_BudgetID & "')))"
 
 
                             strSQL = strSQL & strAnd
