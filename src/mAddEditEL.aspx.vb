@@ -233,7 +233,7 @@ Public Class mAddEditEL
 
         fp_SetSecurity()
 
-        Me.chkBillable.Checked = dtTemp.Rows(0).Item("ELBillable")
+        If Not IsDBNull(dtTemp.Rows(0).Item("ELBillable")) Then Me.chkBillable.Checked = dtTemp.Rows(0).Item("ELBillable")
 
         dtTemp.Dispose()
     End Sub
@@ -572,6 +572,11 @@ Public Class mAddEditEL
                 msgAlert = msgAlert & "Value is too large for Mark Up field." & vbCrLf
             End Try
 
+            If hasErrors Then
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(System.Web.UI.Page), "Alert Message", "<script language=Javascript>window.status='" & msgAlert.Trim() & "' </script>")
+                Return False
+            End If
+
 
 
 
@@ -736,7 +741,8 @@ Public Class mAddEditEL
             End Select
         End If
 
-        If Session("AllowNegTE") = False And (pUnits < 0 Or pUnits < 0) Then
+        If Session("AllowNegTE") = False And (pUnits < 0 Or (pCost <> "" AndAlso mdlGProc.gf_ConvertUSNumToGlobalDecimal(pCost) < 0)) Then
+            rtnMessage = "Negative values are not allowed for expense entries."
             Return False
         ElseIf rtnMessage <> "" Then
             Return False
@@ -779,7 +785,7 @@ Public Class mAddEditEL
         ' Resolved.
         Dim blnUseEmpFromBudgetOnly As Short
 
-        blnUseEmpFromBudgetOnly = CShort(objELItem.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly") & "")
+        blnUseEmpFromBudgetOnly = CShort(IIf(IsDBNull(objELItem.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly")), 0, objELItem.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly") & ""))
 
         If blnUseEmpFromBudgetOnly = True And strExpBudgetID <> "" Then
 
@@ -808,7 +814,7 @@ Public Class mAddEditEL
 
                 strSQL = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail "
                 strSQL = strSQL & "ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE "
-                strSQL = strSQL & "((BudgetExpense.BudgetID = '" & fp_EscapeSql(strExpBudgetID) & "'));"
+                strSQL = strSQL & "((BudgetExpense.BudgetID = '" & fp_EscapeSql(strExpBudgetID) & "') AND (EmployeeGroupDetail.EmployeeID = '" & fp_EscapeSql(pEmployee) & "'));"
 
 
                 comm.CommandText = strSQL
@@ -851,7 +857,7 @@ Public Class mAddEditEL
             objELItem.Description = pELDescription
         End If
 
-        objELItem.Billable = CInt(objELItem.ExpenseTable.Rows(0).Item("ExpBillable"))
+        objELItem.Billable = CInt(IIf(chkBillable.Checked = True, "-1", "0"))
         objELItem.Tax1 = 0.0
         objELItem.Tax2 = 0.0
         objELItem.Tax3 = 0.0
@@ -946,7 +952,8 @@ Public Class mAddEditEL
 
         ' For negative timecard entries
 
-        If Session("AllowNegTE") = False And (pUnits < 0 Or pUnits < 0) Then
+        If Session("AllowNegTE") = False And (pUnits < 0 Or (pCost <> "" AndAlso mdlGProc.gf_ConvertUSNumToGlobalDecimal(pCost) < 0)) Then
+            rtnMessage = "Negative values are not allowed for expense entries."
             Return False
         ElseIf rtnMessage <> "" Then
             Return False
@@ -1009,7 +1016,7 @@ Public Class mAddEditEL
         If Session("gi_ELAllowDescriptionEdit") = True Then
             objELItem.Description = pELDescription
         Else
-            objELItem.Description = CStr(objELItem.ExpenseTable.Rows(0).Item("ExpenseDescription"))
+            objELItem.Description = CStr(objELItem.ExpenseTable.Rows(0).Item("ExpDescription"))
         End If
 
         If pUnits <> "" Then
@@ -1040,6 +1047,7 @@ Public Class mAddEditEL
         objELItem.ApprovedBy = UCase(Session("gs_UserID"))
 
         objELItem.ELDate = CDate("#" & strDate & "#")
+        objELItem.Markup = Convert.ToDouble(CDec(mdlGProc.gf_ConvertUSNumToGlobalDecimal(Me.txtMU.Text.Trim)))
         objELItem.ApprovalStatus = 0
 
         If pMemoUpdated = True Then
@@ -1066,7 +1074,7 @@ Public Class mAddEditEL
             Case "1"
                 MonthDay = 31
             Case "2"
-                MonthDay = 28
+                MonthDay = Date.DaysInMonth(CInt(Me.ddYear.SelectedValue), 2)
             Case "3"
                 MonthDay = 31
             Case "4"
@@ -1089,7 +1097,9 @@ Public Class mAddEditEL
                 MonthDay = 31
         End Select
 
+        Dim PrevDay As String = Me.ddDay.SelectedValue
         AddDays(MonthDay)
+        If Me.ddDay.Items.FindByValue(PrevDay) IsNot Nothing Then Me.ddDay.SelectedValue = PrevDay
 
     End Sub
 
