@@ -121,7 +121,7 @@ Partial Class Mobile_mExpViewer
         ' The page index is set before rebinding so the pager marks the new page. The selection is
         ' cleared so no row on the new page shows as selected.
         gridEL.CurrentPageIndex = e.NewPageIndex
-        fp_GetExpenseEntries(e.NewPageIndex, gridEL.PageSize)
+        fp_GetExpenseEntries(e.NewPageIndex, gridEL.PageSize, Convert.ToString(ViewState("ELSortClause")))
         gridEL.SelectedIndex = -1
     End Sub
 
@@ -171,6 +171,7 @@ Partial Class Mobile_mExpViewer
         End If
 
         strSortLevel = "ORDER BY " & strSortLevel & ";"
+        ViewState("ELSortClause") = strSortLevel
         fp_GetExpenseEntries(gridEL.CurrentPageIndex, gridEL.PageSize, strSortLevel)
         Session("TCSV_LastSortField") = e.SortExpression.ToString
         gridEL.SelectedIndex = -1
