@@ -337,16 +337,16 @@ Partial Public Class ExpenseLogPage2
                     dblTotal = CDbl(pArray(0)) * CDbl(pArray(1))
                 ElseIf Convert.ToBoolean(pArray(7)) = True And Convert.ToBoolean(pArray(6)) = False Then
                     ' The base is pArray(0)*pArray(1). pArray(2) is a percent markup on that base,
-                    ' and the sum of pArray(3..5) is a percent applied to the markup only, not to
-                    ' the base. For example, with 10 and 20 the base is 200; 15% gives 30;
-                    ' 10+5+5=20% of 30 gives 6; the total is 236.
-                    dblTotal = CDbl(pArray(0)) * CDbl(pArray(1)) + ((CDbl(pArray(0)) * CDbl(pArray(1))) * (CDbl(pArray(2)) / 100)) + (((CDbl(pArray(0)) * CDbl(pArray(1))) * (CDbl(pArray(2)) / 100)) * ((CDbl(pArray(3)) + CDbl(pArray(4)) + CDbl(pArray(5))) / 100))
+                    ' and the sum of pArray(3..5) is a percent applied to the base plus markup,
+                    ' as in the charge amount. For example, with 10 and 20 the base is 200; 15%
+                    ' gives 30; 10+5+5=20% of 230 gives 46; the total is 276.
+                    dblTotal = CDbl(pArray(0)) * CDbl(pArray(1)) + ((CDbl(pArray(0)) * CDbl(pArray(1))) * (CDbl(pArray(2)) / 100)) + ((CDbl(pArray(0)) * CDbl(pArray(1)) + ((CDbl(pArray(0)) * CDbl(pArray(1))) * (CDbl(pArray(2)) / 100))) * ((CDbl(pArray(3)) + CDbl(pArray(4)) + CDbl(pArray(5))) / 100))
                 End If
             Else
                 If Convert.ToBoolean(pArray(7)) = True And Convert.ToBoolean(pArray(6)) = False Then
                     ' This is the same three-part formula as above. Here it only applies when the
                     ' session option is set, index 7 is true and index 6 is false.
-                    dblTotal = CDbl(pArray(0)) * CDbl(pArray(1)) + ((CDbl(pArray(0)) * CDbl(pArray(1))) * (CDbl(pArray(2)) / 100)) + (((CDbl(pArray(0)) * CDbl(pArray(1))) * (CDbl(pArray(2)) / 100)) * ((CDbl(pArray(3)) + CDbl(pArray(4)) + CDbl(pArray(5))) / 100))
+                    dblTotal = CDbl(pArray(0)) * CDbl(pArray(1)) + ((CDbl(pArray(0)) * CDbl(pArray(1))) * (CDbl(pArray(2)) / 100)) + ((CDbl(pArray(0)) * CDbl(pArray(1)) + ((CDbl(pArray(0)) * CDbl(pArray(1))) * (CDbl(pArray(2)) / 100))) * ((CDbl(pArray(3)) + CDbl(pArray(4)) + CDbl(pArray(5))) / 100))
                 End If
             End If
         End If
