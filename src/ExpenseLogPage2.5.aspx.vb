@@ -188,7 +188,7 @@ Partial Public Class ExpenseLogPage2
             ' function does not catch.
             Dim dr As DataRow = gf_GetDataTable(Session("cnGlobal"), sSQLBud, 1, 10, 10, True).Rows(0)
             sBudgetID = dr("BudgetID") & ""
-            iEmpInBudgetOnly = CShort(dr("Use_EmpfromBudgetOnly") & "")
+            iEmpInBudgetOnly = CShort(IIf(IsDBNull(dr("Use_EmpfromBudgetOnly")), 0, dr("Use_EmpfromBudgetOnly") & ""))
             dr = Nothing
 
             ' -1 is the stored form of True. The budget check runs only when the project has a
