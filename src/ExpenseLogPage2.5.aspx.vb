@@ -158,7 +158,7 @@ Partial Public Class ExpenseLogPage2
 
     ''' <summary>
     ''' Returns True unless view 0 or 2 is selected, the project restricts to budget, and no match
-    ''' is found.
+    ''' is found. A project that does not exist is refused with its own message.
     ''' </summary>
     Private Function ff_CheckBudgetedEmpsOnly(ByVal pProjectID As String, ByVal pEmployeeID As String) As Boolean
         '******************************************************************* 
@@ -184,9 +184,13 @@ Partial Public Class ExpenseLogPage2
 
 
             Dim sSQLBud As String = "SELECT BudgetID,Use_EmpfromBudgetOnly FROM Project WHERE ProjectID='" & Replace(pProjectID & "", "'", "''") & "'"
-            ' Rows(0) assumes the project exists. An empty result raises an exception that this
-            ' function does not catch.
-            Dim dr As DataRow = gf_GetDataTable(Session("cnGlobal"), sSQLBud, 1, 10, 10, True).Rows(0)
+            ' The caller's budget alert has the same key, so only this message is shown.
+            Dim dtBud As DataTable = gf_GetDataTable(Session("cnGlobal"), sSQLBud, 1, 10, 10, True)
+            If dtBud.Rows.Count = 0 Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ExpenseLogPage2), "BudgetMessage", "<script language=Javascript>alert('The " & Session("gs_Project_CusLabels_0") & " does not exist in the system. Please enter the approporiate value.') </script>")
+                Return False
+            End If
+            Dim dr As DataRow = dtBud.Rows(0)
             sBudgetID = dr("BudgetID") & ""
             iEmpInBudgetOnly = CShort(IIf(IsDBNull(dr("Use_EmpfromBudgetOnly")), 0, dr("Use_EmpfromBudgetOnly") & ""))
             dr = Nothing
