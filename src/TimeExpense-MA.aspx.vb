@@ -127,7 +127,7 @@ Partial Public Class TimeExpense_SimpleEL
             Dim lo_UP_ReadCmd As OleDbCommand
             Dim lo_UP_Reader As OleDbDataReader
             ' chk if Employees are allowed to record TE against just the employees in the related budget.
-            Dim ag_i As Short = lo_ExpLog.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly") & ""
+            Dim ag_i As Short = IIf(IsDBNull(lo_ExpLog.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly")), 0, lo_ExpLog.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly") & "")
             ' The budget staffing rule applies only when the project has the flag set and a budget
             ' id.
             If ag_i = True And ls_BudgetID <> "" Then
