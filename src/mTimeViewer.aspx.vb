@@ -93,7 +93,7 @@ Partial Class Mobile_mTimeViewer
 
     Protected Sub gridTE_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridTE.PageIndexChanged
         gridTE.CurrentPageIndex = e.NewPageIndex
-        fp_GetTimeEntries(e.NewPageIndex, gridTE.PageSize, "")
+        fp_GetTimeEntries(e.NewPageIndex, gridTE.PageSize, Convert.ToString(ViewState("TESortClause")))
         ' Clear the selection because row indexes now refer to different entries.
         gridTE.SelectedIndex = -1
     End Sub
@@ -136,6 +136,7 @@ Partial Class Mobile_mTimeViewer
         End If
 
         strSort = "ORDER BY " & strSort & ";"
+        ViewState("TESortClause") = strSort
 
         '*******************************************************************************************************
         '*** Retrieve Transaction Table records...
