@@ -170,6 +170,7 @@ Public Class wbfrmPrintEL
             End If
         Else
             strSortExpr = strRawSortExpr & " ASC"
+            Session("fs_LastSortOrder") = "ASC"
         End If
         Session("fs_LastSortField") = strRawSortExpr
 
