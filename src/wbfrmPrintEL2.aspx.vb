@@ -222,6 +222,7 @@ Partial Public Class wbfrmPrintEL2
             End If
         Else
             orderExpr = sortExpr & " ASC"
+            Session("fs_LastSortOrder") = "ASC"
         End If
 
         Session("fs_LastSortField") = sortExpr
