@@ -495,7 +495,7 @@ Partial Public Class mAddEditTE
         te.ProjectTable = mdlGProc.gf_GetDataTable(Session("cnGlobal"), "Select * FROM Project WHERE ProjectID='" & Replace(Split(ddProjID.SelectedValue, " |. ")(0), "'", "''") & "'", 0, 10, 10, False)
 
         Dim Budget As String = te.ProjectTable.Rows(0)("BudgetID") & ""
-        Dim lv_TR As Int16 = CInt(te.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly") & "")
+        Dim lv_TR As Int16 = CInt(IIf(IsDBNull(te.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly")), 0, te.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly") & ""))
         Dim strSQL As String
         If lv_TR = -1 And Budget <> "" Then
             strSQL = "SELECT EmployeeID FROM BudgetActivity WHERE "
