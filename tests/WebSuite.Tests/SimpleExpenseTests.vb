@@ -53,4 +53,27 @@ Public Class SimpleExpenseTests
             Assert.Equal(3D, CDec(Db.Execute("SELECT ELChgAmt FROM ExpenseLog WHERE EmployeeID = @p0", User)))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ChangingAndClearingADayKeepsTheProjectTotalsInStep()
+        Db.Execute("DELETE FROM Project WHERE ProjectID = 'SEP2'")
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, calc_TotNonReimbExpCost, calc_TotReimbExpCost, calc_TotalExpCostAmt, calc_TotalExpBillAmt, ProjectCost, calc_TotalAmtBillable) VALUES ('SEP2', 'Totals project', 'Active', 'Hourly', 0, 0, 0, 0, 0, 0)")
+        Db.Execute("INSERT INTO Expense (ExpID, ExpDescription, ExpCost, ExpBillable, ExpMarkup) VALUES ('SEMEALS', 'Meals', 10, -1, 10) ON CONFLICT DO NOTHING")
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/TimeExpense/SimpleEL.aspx")
+            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits")
+            ' One meal at 10 with 10% markup charges 11; two charge 22, and the bill total follows.
+            For Each ls_Units As String In {"1", "2"}
+                web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits", "gridELSimple$ctl02$txtProjectID", "SEP2",
+                         "gridELSimple$ctl02$txtExpID", "SEMEALS", "gridELSimple$ctl02$txtELDescription", "Lunch", "gridELSimple$ctl02$H1", ls_Units)
+                Assert.Equal(11D * CDec(ls_Units), CDec(Db.Execute("SELECT calc_TotalExpBillAmt FROM Project WHERE ProjectID = 'SEP2'")))
+            Next
+            ' A cleared day deletes its entry and takes it off the totals.
+            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits", "gridELSimple$ctl02$txtProjectID", "SEP2",
+                     "gridELSimple$ctl02$txtExpID", "SEMEALS", "gridELSimple$ctl02$txtELDescription", "Lunch", "gridELSimple$ctl02$H1", "")
+            Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = @p0", User))
+            Assert.Equal(0D, CDec(Db.Execute("SELECT calc_TotalExpBillAmt + ProjectCost FROM Project WHERE ProjectID = 'SEP2'")))
+        End Using
+    End Sub
 End Class
