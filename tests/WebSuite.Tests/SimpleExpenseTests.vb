@@ -23,6 +23,9 @@ Public Class SimpleExpenseTests
                      "gridELSimple$ctl02$txtProjectID", "SEP1", "gridELSimple$ctl02$txtExpID", "SENONE", "gridELSimple$ctl02$txtELDescription", "Trip", "gridELSimple$ctl02$H1", "10")
             Assert.Contains("window.status='The expense item does not exist in the system.", web.LastPage)
             web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits",
+                     "gridELSimple$ctl02$txtProjectID", "SENONE", "gridELSimple$ctl02$txtExpID", "SEMILES", "gridELSimple$ctl02$txtELDescription", "Trip", "gridELSimple$ctl02$H1", "10")
+            Assert.Contains("window.status='The Project does not exist in the system.", web.LastPage)
+            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User, "Show", "optUnits",
                      "gridELSimple$ctl02$txtProjectID", "SEP1", "gridELSimple$ctl02$txtExpID", "SEMILES",
                      "gridELSimple$ctl02$txtELDescription", "Trip", "gridELSimple$ctl02$H1", "10")
             Assert.Contains("alert('Data saved successfully.')", web.LastPage)
