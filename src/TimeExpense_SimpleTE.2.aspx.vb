@@ -197,7 +197,7 @@ Partial Public Class TimeExpense_SimpleTE
                                     drNew("ActivityID") = dt.Rows(x)("MaxofActivityID") & ""
                                     drNew("TEDescription") = dt.Rows(x)("MaxofTEDescription") & ""
 
-                                    Dim dr2 As DataRow() = dtNew.Select("ProjectID = '" & drNew("ProjectID") & "' AND ActivityID = '" & drNew("ActivityID") & "' AND TEDescription = '" & gf_CleanString(drNew("TEDescription")) & "'")
+                                    Dim dr2 As DataRow() = dtNew.Select("ProjectID = '" & Replace(CStr(drNew("ProjectID")), "'", "''") & "' AND ActivityID = '" & Replace(CStr(drNew("ActivityID")), "'", "''") & "' AND TEDescription = '" & gf_CleanString(drNew("TEDescription")) & "'")
                                     If dr2.Length = 0 Then
                                         dtNew.Rows.Add(drNew)
                                         iMaxRows = iMaxRows - dt.Rows.Count - 1
