@@ -266,14 +266,14 @@ SKIP_INSERT:
                 fp_GetOtherValues(dr, strProjectID)
 
                 ' If the tax values are > Maxum allowed value change the calculated value to Max.
-                If CDec(txtMSTCeil.Text) > 0 Then
+                If txtMSTCeil.Text <> "" AndAlso CDec(txtMSTCeil.Text) > 0 Then
                     If Convert.ToDecimal(dr("MainServiceTaxAmt")) > CDec(txtMSTCeil.Text) Then
                         dr("AmtNextDue") = ((Convert.ToDecimal(dr("AmtNextDue")) - Convert.ToDecimal(dr("MainServiceTaxAmt"))) + CDec(txtMSTCeil.Text)).ToString()
                         dr("MainServiceTaxAmt") = txtMSTCeil.Text
                     End If
                 End If
 
-                If CDec(txtMETCeil.Text) > 0 Then
+                If txtMETCeil.Text <> "" AndAlso CDec(txtMETCeil.Text) > 0 Then
                     If Convert.ToDecimal(dr("MainExpenseTaxAmt")) > CDec(txtMETCeil.Text) Then
                         dr("AmtNextDue") = ((Convert.ToDecimal(dr("AmtNextDue")) - Convert.ToDecimal(dr("MainExpenseTaxAmt"))) + CDec(txtMETCeil.Text)).ToString()
                         dr("MainExpenseTaxAmt") = txtMETCeil.Text
