@@ -61,7 +61,7 @@ Partial Public Class BReview
 
             If drCurrProjBeingBilled.Length > 0 Then
                 ' The project must exist in dtProj. An empty match throws here.
-                drProject = dtProj.Select("ProjectID='" & drCurrProjBeingBilled(0)("ProjectID").ToString & "'")(0)
+                drProject = dtProj.Select("ProjectID='" & drCurrProjBeingBilled(0)("ProjectID").ToString.Replace("'", "''") & "'")(0)
                 drCurrProjBeingBilled(0).BeginEdit()
 
                 If Not IsJointInv Then
