@@ -13,7 +13,7 @@ Public Class BillingTests
         Db.Execute("INSERT INTO Client (ClientID, ClientCompany) VALUES ('BC1', 'Billed client') ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, ClientID) VALUES ('BP1', 'Billed one', 'Active', 'Hourly', 10000, 'BC1'), ('BP2', 'Billed two', 'Active', 'Hourly', 0, 'BC1') ON CONFLICT DO NOTHING")
         For Each ls_Table As String In {"TimeEntry", "ExpenseLog", "TransactionTable", "BillingScheduleDetail"}
-            Db.Execute("DELETE FROM " & ls_Table & " WHERE ProjectID IN ('BP1', 'BP2')")
+            Db.Execute("DELETE FROM " & ls_Table & " WHERE ProjectID IN ('BP1', 'BP2', 'BP''3')")
         Next
         Db.Execute("DELETE FROM Payment WHERE ClientID = 'BC1'")
         Db.Execute("DELETE FROM BQSTable WHERE UserID = @p0", User)
@@ -134,6 +134,23 @@ Public Class BillingTests
                        rows(1).Groups(1).Value & "$chkJoint", "on", rows(1).Groups(1).Value & "$txtJInvNo", "BJ1")
             Assert.Contains("alert('Joint Invoice was Successfully Processed.')", web.LastPage)
             Assert.Equal(2L, Db.Execute("SELECT COUNT(*) FROM TransactionTable WHERE TransactionInvNum = 'BJ1' AND TransactionJointInv = -1"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ListAndProcessAProjectWhoseIDHasAnApostrophe()
+        Db.Execute("INSERT INTO Client (ClientID, ClientCompany) VALUES ('BC2', 'Second client') ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, ClientID) VALUES ('BP''3', 'Billed three', 'Active', 'Hourly', 0, 'BC2') ON CONFLICT DO NOTHING")
+        Db.Execute("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, TEBillRate, TEBill, TEPosted, WUD) VALUES (gen_random_uuid(), @p0, 'BP''3', 'BDRAW', @p1, 4, 100, -1, -1, 1)", User, Date.Today)
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/Billing/BReview.aspx")
+            web.Submit("__EVENTTARGET", "lnkRefresh", "__EVENTARGUMENT", "", "txtFrom", "BC2", "txtTo", "BC2")
+            SelectBill(web, "BP'3")
+            Assert.Equal("400", Box(web.LastPage, "txtNetBill"))
+            web.Submit("__EVENTTARGET", "lnkProcess", "__EVENTARGUMENT", "", "txtInvNo", "BAPOS1")
+            Assert.Contains("alert('Selected Bill was Successfully Processed.')", web.LastPage)
+            Assert.Equal(1L, Db.Execute("SELECT COUNT(*) FROM TransactionTable WHERE ProjectID = 'BP''3' AND TransactionInvNum = 'BAPOS1'"))
         End Using
     End Sub
 
