@@ -155,6 +155,29 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub AMemoStaysWithItsTimeEntryWhenTheDetailsAreSorted()
+        Using web As New WebSession()
+            OpenReview(web)
+            SelectBill(web, "BP1")
+            web.Submit("__EVENTTARGET", "lnkTD", "__EVENTARGUMENT", "")
+            Dim sortByAmount As String = Regex.Match(web.LastPage, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Amount<").Groups(1).Value
+            web.Submit("__EVENTTARGET", sortByAmount, "__EVENTARGUMENT", "")
+            SelectThreeHours(web)
+            web.Submit("__EVENTTARGET", sortByAmount, "__EVENTARGUMENT", "", "txtTEMemo", "Three hours")
+            SelectThreeHours(web)
+            web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "")
+            Assert.Equal("Three hours", CStr(Db.Execute("SELECT TEMemo FROM TimeEntry WHERE ProjectID = 'BP1' AND TEHours = 3")))
+            Assert.Equal("", CStr(Db.Execute("SELECT COALESCE(TEMemo, '') FROM TimeEntry WHERE ProjectID = 'BP1' AND TEHours = 2")))
+        End Using
+    End Sub
+
+    ''' <summary>Clicks the Select link of the 3-hour time entry in the time details.</summary>
+    Private Shared Sub SelectThreeHours(ByVal web As WebSession)
+        Dim ls_Row As String = Regex.Match(web.LastPage, "value=""3\.0000"" name=""(gridTD\$ctl\d+)\$txtBHrs""").Groups(1).Value
+        web.Submit("__EVENTTARGET", ls_Row & "$ctl00", "__EVENTARGUMENT", "")
+    End Sub
+
+    <Fact>
     Public Sub MarkTimeBilledAndExcludeAnExpenseInTheDetails()
         Using web As New WebSession()
             OpenReview(web)
