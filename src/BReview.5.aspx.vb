@@ -27,6 +27,7 @@ Partial Public Class BReview
         Dim dstMy As New DataSet
         Dim i As Integer
         Dim blnAdd As Boolean = False
+        Dim dreader As OleDbDataReader = Nothing
 #End Region
 
         Try
@@ -176,7 +177,7 @@ Partial Public Class BReview
 
                 ' This reader must be closed before the command or the adapter is used again on
                 ' the same connection, or the next query throws.
-                Dim dreader As OleDbDataReader = cnT2My.ExecuteReader()
+                dreader = cnT2My.ExecuteReader()
 
                 drNew("AmtBilled") = 0
                 drNew("AmtPaid") = 0 : drNew("ServiceAmtBilledtoDate") = 0 : drNew("ExpAmtBilledtoDate") = 0
@@ -403,6 +404,7 @@ nxt:            'same row already exists.
             fp_ExceptionHandler(ex)
 
         Finally
+            If dreader IsNot Nothing AndAlso Not dreader.IsClosed Then dreader.Close()
             dstMy.Dispose()
             adpMy.Dispose()
             cnT2My.Dispose()
