@@ -406,7 +406,7 @@ nxt:            'same row already exists.
         Finally
             If dreader IsNot Nothing AndAlso Not dreader.IsClosed Then dreader.Close()
             dstMy.Dispose()
-            adpMy.Dispose()
+            If adpMy IsNot Nothing Then adpMy.Dispose()
             cnT2My.Dispose()
 
         End Try
