@@ -40,7 +40,7 @@ Partial Public Class ManualInvoice
             strSQL += "TransactionTable.ServiceAmt, TransactionTable.ServiceTaxAmt, TransactionTable.ExpAmt, TransactionTable.ExpTaxAmt, "
             strSQL += "ManInvDetail.ExpFlag, ManInvDetail.ManInvLineNum, TransactionTable.TransactionMemo "
             strSQL += "FROM TransactionTable INNER JOIN ManInvDetail ON TransactionTable.TransactionID = ManInvDetail.TransactionID "
-            strSQL += "WHERE (TransactionTable.TransactionManInv= -1) ;"
+            strSQL += "WHERE (TransactionTable.TransactionManInv= -1 or TransactionTable.TransactionManInv = 1) ;"
 
             With OleCmd
                 .Connection = Session("cnGlobal")
