@@ -90,7 +90,14 @@ Partial Class ManualInvoice
     Shared fs_CurrTotal As String                'Current Total Amount
     Shared fi_CurrBSProcessed As Integer           'Last BS processed
 
-    Shared fs_CurrCliConID As String             'Current Client's Contract No
+    Private Shared Property fs_CurrCliConID As String 'Current Client's Contract No
+        Get
+            Return DirectCast(HttpContext.Current.Session("MInvCurrCliConID"), String)
+        End Get
+        Set(ByVal value As String)
+            HttpContext.Current.Session("MInvCurrCliConID") = value
+        End Set
+    End Property
     Shared fb_IsInvByEstimate As Boolean
     Shared fb_IsInvByBudget As Boolean
     Shared fb_TEDetailsClicked As Boolean
