@@ -105,6 +105,18 @@ Public Class ManualInvoiceTests
     End Sub
 
     <Fact>
+    Public Sub AnEstimateExpenseBillsItsMarkup()
+        Db.Execute("INSERT INTO Budget (BudgetID, BudgetGroupDesc, IsEstimate, Status) VALUES ('MIE2', 'Estimate', -1, 'Active') ON CONFLICT DO NOTHING")
+        Db.Execute("DELETE FROM BudgetExpense WHERE BudgetID = 'MIE2'")
+        Db.Execute("INSERT INTO BudgetExpense (BudgetID, ExpID, BEDescription, BEUnits, BEAmt, BEMarkUp) VALUES ('MIE2', 'MIMILES', 'Travel', 2, 50, 10)")
+        Using web As New WebSession()
+            Start(web)
+            web.Submit("__EVENTTARGET", "ddEstimate", "__EVENTARGUMENT", "", "ddEstimate", "MIE2")
+            Assert.Equal("$110.00", Box(web.LastPage, "txtExpAmt"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ProcessPrintAndPreviewAnInvoice()
         Using web As New WebSession()
             Start(web)
