@@ -117,6 +117,23 @@ Public Class ManualInvoiceTests
     End Sub
 
     <Fact>
+    Public Sub RetainageStopsAtTheProjectMaximum()
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ClientID, RetainagePercent, MaxRetainageAmt) VALUES ('MIP2', 'Retained project', 'Active', 'Hourly', 'MIC1', 10, 100) ON CONFLICT DO NOTHING")
+        Db.Execute("DELETE FROM TransactionTable WHERE ProjectID = 'MIP2'")
+        Db.Execute("INSERT INTO TransactionTable (TransactionID, ProjectID, TransactionInvNum, InvoiceDate, RetainageAmount) VALUES (gen_random_uuid(), 'MIP2', 'MIR1', @p0, 90)", Date.Today)
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/Billing/ManualInvoice.aspx")
+            web.Submit("__EVENTTARGET", "txtProjectID", "__EVENTARGUMENT", "", "txtProjectID", "MIP2")
+            Dim footer As String = Regex.Match(web.LastPage, "name=""(grdManualInv\$ctl\d+)\$txtNewDescription""").Groups(1).Value
+            web.Submit(footer & "$txtNewDescription", "Design", footer & "$txtNewAmount", "300",
+                       footer & "$btnInsert.x", "1", footer & "$btnInsert.y", "1")
+            ' 10 percent of 300 is 30, but only 10 of the maximum 100 is left after 90 retained.
+            Assert.Equal("$10.00", Box(web.LastPage, "txtRetainage"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ProcessPrintAndPreviewAnInvoice()
         Using web As New WebSession()
             Start(web)
