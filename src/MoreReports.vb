@@ -106,7 +106,7 @@ Partial Public Class MoreReports
                         ' The restricted activity list keeps only rows with ControlType 2 for this
                         ' user.
                         ls_SQL = ls_SQL & " WHERE ((EmployeeControl.EmployeeID='" & Replace(Session("gs_UserID").ToString, "'", "''") & "') AND (EmployeeControl.ControlType=2)) "
-                        ' In this restricted query, a NULL isInActive also counts as active.
+                        ' A NULL isInActive counts as active, here and in the unrestricted list below.
                         ls_SQL = ls_SQL & " AND (isInActive = 0 OR isInActive IS NULL) "
                         ls_SQL = ls_SQL & " ORDER BY ActivityID "
 
@@ -114,7 +114,7 @@ Partial Public Class MoreReports
 
                         ls_SQL = "SELECT ActivityID, ActivityDescription"
                         ls_SQL = ls_SQL & ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValueNeeded & " as CustomValues, " & li_UseNumericComboValue & " as IsNumericValue "
-                        ls_SQL = ls_SQL & "FROM Activity WHERE isInActive=0 ORDER BY ActivityID;"
+                        ls_SQL = ls_SQL & "FROM Activity WHERE (isInActive=0 OR isInActive IS NULL) ORDER BY ActivityID;"
 
                     End If
 
