@@ -130,6 +130,12 @@ Public Class ReportTests
             Dim mail As String = File.ReadAllText(log).Substring(before)
             Assert.Contains("Subject: Expense Fees", mail)
             Assert.Contains("filename=""Expense Fee Schedule.pdf""", mail)
+            ' A copy recipient alone is enough.
+            before = File.ReadAllText(log).Length
+            web.Post("txtTo", "", "txtCC", "copy@example.test", "txtMessage", "Hello", "btnSend.x", "1", "btnSend.y", "1")
+            Assert.Contains("CheckAfterSend(window)", web.LastPage)
+            Threading.Thread.Sleep(500)
+            Assert.Contains("copy@example.test", File.ReadAllText(log).Substring(before))
         End Using
     End Sub
 
