@@ -149,6 +149,9 @@ Public Class ReportTests
             Assert.Equal("0", web.Text("lblReportIndex"))
             web.Post("cmdClosepage.x", "1", "cmdClosepage.y", "1")
             Assert.Contains("window.close();", web.LastPage)
+            ' With no report left to close, Close still closes the window.
+            web.Post("cmdClosepage.x", "1", "cmdClosepage.y", "1")
+            Assert.Contains("window.close();", web.LastPage)
             ' The closed report's slot is released by its index.
             web.Get("/WebiReports/Report_View.aspx?IsClosing=1&ID=0")
             Assert.Contains("window.close();", web.LastPage)
