@@ -49,6 +49,9 @@ Public Class ReportTests
             web.LogIn("TUSER", "Pass1")
             ' Expanding the Lists folder lists its report files; selecting one names it.
             Dim tree() As String = SelectReport(web, "Lists", "Terms.rpt")
+            ' Selecting the folder itself leaves the report chosen.
+            web.Submit(tree.Concat({"__EVENTTARGET", "ReportTree", "__EVENTARGUMENT", "sel|" & tree(1).Split("|"c)(2)}).ToArray())
+            Assert.Equal("\Lists\Terms.rpt", web.Text("lblReportName"))
             ' A named period fills the date range of the first date filter.
             web.Submit(tree.Concat({"__EVENTTARGET", "cmbDate1", "cmbDate1", "Last Month"}).ToArray())
             Dim firstOfMonth As New Date(Date.Today.Year, Date.Today.Month, 1)
