@@ -97,6 +97,7 @@ Partial Public Class MoreReports
             ls_PopUpName = Replace(ls_PopUpName, ",", "")
             ls_PopUpName = Replace(ls_PopUpName, "-", "")
             ls_PopUpName = Replace(ls_PopUpName, "&", "")
+            ls_PopUpName = Replace(ls_PopUpName, "'", "")
             Dim ls_sfn As String = "Report_View.aspx"
 
             Dim dsf As DataSet
