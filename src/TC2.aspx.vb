@@ -99,7 +99,6 @@ Partial Public Class TimeEntryPage
             Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = True
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
         Else
-            Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = False
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = False
         End If
 
@@ -195,7 +194,7 @@ Partial Public Class TimeEntryPage
             tcTE.CostRate = txtTECostRate.Text
         End If
 
-        tcTE.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL")
+        tcTE.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = IGNORE_OTRatesFor_COMP_VAC_SICK_HOL
         If txtaHours.Text <> "" Then
             tcTE.aHours = txtaHours.Text
         End If
