@@ -161,10 +161,11 @@ Partial Class TimeEntryPage
                         dReader.Close()
                         strSQL = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail "
                         strSQL &= "ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE "
-                        strSQL &= "((BudgetActivity.BudgetID = ?));"
+                        strSQL &= "((BudgetActivity.BudgetID = ?) AND (EmployeeGroupDetail.EmployeeID = ?));"
                         cmd.CommandText = strSQL
                         cmd.Parameters.Clear()
                         cmd.Parameters.AddWithValue("@BudgetID", Budget_ID)
+                        cmd.Parameters.AddWithValue("@EmployeeID", TimeEntry.EmployeeID & "")
                         dReader = cmd.ExecuteReader
                         If Not dReader.Read Then
                             If Not (dReader.IsClosed) Then
