@@ -508,8 +508,9 @@ Partial Public Class mAddEditTE
                 dr.Close()
                 strSQL = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail "
                 strSQL = strSQL & "ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE "
-                strSQL = strSQL & "((BudgetActivity.BudgetID = '" & Replace(Budget, "'", "''") & "'));"
+                strSQL = strSQL & "((BudgetActivity.BudgetID = '" & Replace(Budget, "'", "''") & "') AND (EmployeeGroupDetail.EmployeeID = ?));"
                 cmd.CommandText = strSQL
+                cmd.Parameters.AddWithValue("@EmployeeID", te.EmployeeID & "")
                 dr = cmd.ExecuteReader
                 If Not dr.Read Then
                     If Not dr.IsClosed Then
