@@ -44,9 +44,8 @@ Partial Public Class TimeExpense_SimpleTE
         ' A blank row is added after every save or refresh, so the grid always ends with an empty
         ' line for input.
         fp_AddNewRow()
-        ' Focus moves to the project box of the last, newly added row. This happens only when more
-        ' than one row is present.
-        If gridTESimple.Rows.Count > 1 Then
+        ' Focus moves to the project box of the last, newly added row.
+        If gridTESimple.Rows.Count > 0 Then
             Session("gs_STFocusID") = CType(gridTESimple.Rows(gridTESimple.Rows.Count - 1).FindControl("txtProjectID"), Global.System.Web.UI.WebControls.TextBox).ClientID
         End If
     End Sub
