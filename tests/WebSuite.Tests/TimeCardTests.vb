@@ -78,6 +78,26 @@ Public Class TimeCardTests
         End Using
     End Sub
     <Fact>
+    Public Sub AnEntrySavedAsSubmittedCanThenBeSubmittedToAPerson()
+        Dim person As String = User & "K"
+        Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", person)
+        AddWebUser(person, "Pass1")
+        Using web As New WebSession()
+            web.LogIn(person, "Pass1")
+            web.Get("/TimeExpense/TC2.aspx")
+            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", person)
+            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", person, "txtEmpProj2", "TCP1", "txtActivity", "TCDESIGN",
+                     "txtTEDescription", "Sent", "txtaHours", "1", "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026", "chkSubmit", "on")
+            Assert.Equal(1, Db.Execute("SELECT ApprovalStatus FROM TimeEntry WHERE EmployeeID = @p0", person))
+            web.Click("lnkSubmit")
+            Dim chosen As String = System.Text.RegularExpressions.Regex.Match(web.LastPage, "<option[^>]*value=""(" & person & " \|\.[^""]*)""").Groups(1).Value
+            web.Post("__EVENTTARGET", "lnkOK", "__EVENTARGUMENT", "", "SubmitAction", "rbSubmitTo", "cmbEmp", chosen)
+            Assert.Equal("/TimeExpense/TC2.aspx", web.RedirectedTo.AbsolutePath)
+            Assert.Equal(person, Db.Execute("SELECT ApprovedBy::text FROM TimeEntry WHERE EmployeeID = @p0", person))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ViewByProjectOrVendorAndMoveBetweenWeeks()
         Dim person As String = User & "V"
         AddWebUser(person, "Pass1")
