@@ -98,6 +98,26 @@ Public Class TimeCardTests
     End Sub
 
     <Fact>
+    Public Sub SubmittingAgainToTheSamePersonKeepsTheEntriesSubmitted()
+        Dim person As String = User & "R"
+        Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", person)
+        AddWebUser(person, "Pass1")
+        Db.Execute("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEPosted, ApprovalStatus) VALUES (gen_random_uuid(), @p0, 'TCP1', 'TCDESIGN', '2026-12-14', 1, 1, 0, 0)", person)
+        Using web As New WebSession()
+            web.LogIn(person, "Pass1")
+            For Each ls_Time As String In {"first", "second"}
+                web.Get("/TimeExpense/TC2.aspx")
+                web.Submit("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", person, "ddMonth", "12", "ddDay", "14", "ddYear", "2026")
+                web.Submit("__EVENTTARGET", "lnkRefresh", "__EVENTARGUMENT", "")
+                web.Click("lnkSubmit")
+                Dim chosen As String = System.Text.RegularExpressions.Regex.Match(web.LastPage, "<option[^>]*value=""(" & person & " \|\.[^""]*)""").Groups(1).Value
+                web.Post("__EVENTTARGET", "lnkOK", "__EVENTARGUMENT", "", "SubmitAction", "rbSubmitTo", "cmbEmp", chosen)
+                Assert.Equal(1, Db.Execute("SELECT ApprovalStatus FROM TimeEntry WHERE EmployeeID = @p0", person))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ViewByProjectOrVendorAndMoveBetweenWeeks()
         Dim person As String = User & "V"
         AddWebUser(person, "Pass1")
