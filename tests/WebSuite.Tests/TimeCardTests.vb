@@ -118,6 +118,25 @@ Public Class TimeCardTests
     End Sub
 
     <Fact>
+    Public Sub AnUpdateToAnActivityThatDoesNotExistIsRefused()
+        Dim person As String = User & "U"
+        Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", person)
+        AddWebUser(person, "Pass1")
+        Using web As New WebSession()
+            web.LogIn(person, "Pass1")
+            web.Get("/TimeExpense/TC2.aspx")
+            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", person)
+            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", person, "txtEmpProj2", "TCP1", "txtActivity", "TCDESIGN",
+                     "txtTEDescription", "Layout", "txtaHours", "2", "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026")
+            web.Post("__EVENTTARGET", "gridTE$ctl01$ctl01", "__EVENTARGUMENT", "")
+            web.Post("__EVENTTARGET", "lnkUpdate", "__EVENTARGUMENT", "", "txtEmpProj", person, "txtEmpProj2", "TCP1", "txtActivity", "TCNONE",
+                     "txtTEDescription", "Layout", "txtaHours", "2", "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026")
+            Assert.Contains("alert('The activity ID entered does not exist.')", web.LastPage)
+            Assert.Equal("TCDESIGN", Db.Execute("SELECT ActivityID::text FROM TimeEntry WHERE EmployeeID = @p0", person))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ViewByProjectOrVendorAndMoveBetweenWeeks()
         Dim person As String = User & "V"
         AddWebUser(person, "Pass1")
