@@ -53,4 +53,24 @@ Public Class SimpleTimeCardTests
             Assert.Equal(4D, CDec(Db.Execute("SELECT aHours FROM TimeEntry WHERE EmployeeID = @p0", User)))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AnEmployeeOutsideTheBudgetGroupCannotRecordTimeOnARestrictedProject()
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, BudgetID, Use_EmpfromBudgetOnly) VALUES ('STPB', 'Budget only', 'Active', 'STB1', -1) ON CONFLICT DO NOTHING")
+        Db.Execute("DELETE FROM BudgetActivity WHERE BudgetID = 'STB1'")
+        Db.Execute("INSERT INTO BudgetActivity (BudgetID, ActivityID, EGID) VALUES ('STB1', 'STDRAW', 'STG1')")
+        Db.Execute("DELETE FROM EmployeeGroupDetail WHERE EGID = 'STG1'")
+        Db.Execute("INSERT INTO EmployeeGroupDetail (EGDetailID, EGID, EmployeeID) VALUES (gen_random_uuid(), 'STG1', 'SOMEONEELSE')")
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/TimeExpense/SimpleTE.aspx")
+            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User,
+                     "gridTESimple$ctl02$txtProjectID", "STPB", "gridTESimple$ctl02$txtActivityID", "STDRAW", "gridTESimple$ctl02$H1", "2")
+            Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM TimeEntry WHERE EmployeeID = @p0 AND ProjectID = 'STPB'", User))
+            Db.Execute("INSERT INTO EmployeeGroupDetail (EGDetailID, EGID, EmployeeID) VALUES (gen_random_uuid(), 'STG1', @p0)", User)
+            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", User,
+                     "gridTESimple$ctl02$txtProjectID", "STPB", "gridTESimple$ctl02$txtActivityID", "STDRAW", "gridTESimple$ctl02$H1", "2")
+            Assert.Equal(1L, Db.Execute("SELECT COUNT(*) FROM TimeEntry WHERE EmployeeID = @p0 AND ProjectID = 'STPB'", User))
+        End Using
+    End Sub
 End Class
