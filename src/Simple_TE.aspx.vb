@@ -187,8 +187,11 @@ Partial Class TimeExpense_SimpleTE
                 TimeEntryCBO.ActivityTable = gf_GetDataTable(Session("cnGlobal"), "Select * FROM Activity WHERE ActivityID='" & Replace(pActivity, "'", "''") & "'", 0, 10, 10, False)
             Else
                 TimeEntryCBO.ActivityTable = gf_GetDataTable(Session("cnGlobal"), "Select * FROM Activity WHERE ActivityID='" & Replace(pActivity, "'", "''") & "'", 0, 10, 10, False)
+                If TimeEntryCBO.ActivityTable.Rows.Count = 0 Then
+                    rtnMessage = "The activity ID entered does not exist."
+                    Return False
+                End If
                 If Not TimeEntryCBO.ActivityTable Is Nothing Then
-                    ' The activity must exist, because Rows(0) throws when no row matches.
                     If Not IsDBNull(TimeEntryCBO.ActivityTable.Rows(0)("Tax1_Rate")) Then
                         TimeEntryCBO.Tax1 = TimeEntryCBO.ActivityTable.Rows(0)("Tax1_Rate")
                     Else
