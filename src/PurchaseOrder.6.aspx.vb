@@ -7,7 +7,14 @@ Imports Microsoft.VisualBasic.DateAndTime
 Partial Public Class PurchaseOrder_PurchaseOrder
     Inherits System.Web.UI.Page
 
-    Private Shared toggle As Boolean
+    Private Property toggle As Boolean
+        Get
+            Return Session("toggle_PODetail") IsNot Nothing AndAlso CBool(Session("toggle_PODetail"))
+        End Get
+        Set(ByVal value As Boolean)
+            Session("toggle_PODetail") = value
+        End Set
+    End Property
 
 #Region " subRoutines/Functions"
 
