@@ -14,11 +14,14 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
     Dim OldPNum
     Dim msg As String = ""
     Dim sortfield As String = ""
-    ''' <summary>
-    ''' Shared, so one sort direction is common to every request and session in the application, not
-    ''' to this page instance.
-    ''' </summary>
-    Private Shared toggle As Boolean
+    Private Property toggle As Boolean
+        Get
+            Return Session("toggle_PODetailRecieveItems") IsNot Nothing AndAlso CBool(Session("toggle_PODetailRecieveItems"))
+        End Get
+        Set(ByVal value As Boolean)
+            Session("toggle_PODetailRecieveItems") = value
+        End Set
+    End Property
     Dim dsVendorBill As New DataSet
     Dim daExpenseLog As OleDb.OleDbDataAdapter
     Dim daTimeEntry As OleDb.OleDbDataAdapter
