@@ -1284,11 +1284,13 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
                 oCmd = New OleDb.OleDbCommand(strPOInfoSQL, Session("cnGlobal"))
                 oAdp = oCmd.ExecuteReader
 
+                Using oAdp
                 Do While oAdp.Read
                     billRate = oAdp("FSBillRate")
                     CostRate = oAdp("FSCostRate")
                     Return True
                 Loop
+                End Using
             End If
 
             ' With no fee-schedule match, the activity's rates are still copied into the ByRef
@@ -1297,10 +1299,12 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
             strPOInfoSQL = "Select AC_CostRate, AC_BillRate from Activity where ActivityID='" & ff_SqlText(ActivityId) & "'"
             oCmd = New OleDb.OleDbCommand(strPOInfoSQL, Session("cnGlobal"))
             oAdp = oCmd.ExecuteReader
+            Using oAdp
             Do While oAdp.Read
                 billRate = oAdp("AC_BillRate")
                 CostRate = oAdp("AC_CostRate")
             Loop
+            End Using
             Return False
         Catch ex As Exception
 
@@ -1336,6 +1340,7 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
                 strPOInfoSQL &= "EmployeeGroupDetail.EmployeeID = '" & ff_SqlText(Trim(sEmployeeID)) & "')));"
                 oCmd = New OleDb.OleDbCommand(strPOInfoSQL, Session("cnGlobal"))
                 oAdp = oCmd.ExecuteReader
+                Using oAdp
                 Do While oAdp.Read
                     billRate = oAdp("Amount")
                     CostRate = oAdp("ExpCost")
@@ -1346,12 +1351,14 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
                     Reimbur = oAdp("Reimbursable")
                     Return True
                 Loop
+                End Using
             End If
             ' The fallback fills cost, markup and taxes from Expense but returns False. The caller
             ' then rereads these values itself and ignores the ones filled here.
             strPOInfoSQL = "Select ExpCost, ExpMarkup, Tax1_Rate, Tax2_Rate, Tax3_Rate from Expense where ExpID='" & ff_SqlText(ExpenseId) & "'"
             oCmd = New OleDb.OleDbCommand(strPOInfoSQL, Session("cnGlobal"))
             oAdp = oCmd.ExecuteReader
+            Using oAdp
             Do While oAdp.Read
                 CostRate = oAdp("ExpCost")
                 MU = oAdp("ExpMarkup")
@@ -1359,6 +1366,7 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
                 tax2 = oAdp("Tax2_Rate")
                 tax3 = oAdp("Tax3_Rate")
             Loop
+            End Using
             Return False
 
         Catch ex As Exception
