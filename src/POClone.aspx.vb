@@ -417,7 +417,7 @@ Partial Class PurchaseOrder_POClone
     ''' </summary>
     Private Function ff_getPONum() As String
         OldPNum = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "LASTPONUM", " ", False, "")
-        If OldPNum Is String.Empty Then
+        If Trim(CStr(OldPNum)) = "" Then
             OldPNum = 1000
             gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "LASTPONUM", OldPNum, False, "")
             OldPNum = OldPNum + 1
