@@ -69,6 +69,17 @@ Public Class VendorTests
     End Sub
 
     <Fact>
+    Public Sub AnUpdateWithABlankOverheadMultiplierStoresOne()
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/Vendor/Vendor.aspx")
+            web.Submit("cmdFind", "Find", "txtFind", "VT04")
+            web.Submit("__EVENTTARGET", "lnkUpdate", "__EVENTARGUMENT", "", "txtOverHeadMult", "")
+            Assert.Equal(1D, CDec(Db.Execute("SELECT OverheadFactor FROM Employee WHERE EmployeeID = 'VT04'")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HistoryAttachPrintConvertAndClose()
         Db.Execute("DELETE FROM ExpenseLog WHERE EmployeeID = 'VT01'")
         Db.Execute("DELETE FROM VendorBill WHERE VendorID = 'VT01'")
