@@ -93,6 +93,20 @@ Public Class PurchaseOrderTests
     End Sub
 
     <Fact>
+    Public Sub HidingReceivedOrdersFromALaterPageShowsTheFirstPage()
+        AddOrder("PO-OP1")
+        Db.Execute("INSERT INTO PurchaseOrder (POID, PONumber, PODate, VendorID, IsInActive) SELECT gen_random_uuid(), 'PO-R' || i, @p0, 'ZPOV', 0 FROM generate_series(1, 20) i", Date.Today)
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/PurchaseOrder/ShowReceiveItems.aspx")
+            web.Submit("__EVENTTARGET", "chkShowAll", "__EVENTARGUMENT", "", "chkShowAll", "on")
+            web.Submit("__EVENTTARGET", Target(web.LastPage, "gridShowReceiveItems\$ctl\d+\$ctl\d+(?=&#39;,&#39;&#39;\)"">&gt;<)"), "__EVENTARGUMENT", "")
+            web.Post("__EVENTTARGET", "chkShowAll", "__EVENTARGUMENT", "", "ddRows", "10")
+            Assert.Contains(">PO-OP1<", web.LastPage)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CloneAPurchaseOrderWithItsLines()
         AddOrder("PO-CL1")
         Db.Execute("DELETE FROM PurchaseOrder WHERE PONumber = 'PO-CL2'")
