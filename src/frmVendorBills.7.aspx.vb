@@ -473,7 +473,9 @@ Partial Public Class frmVendorBills
                 ' receipts.
                 Me.chkXtra.Enabled = True
                 Dim SQLforXtra As String
-                SQLforXtra = "SELECT ExpPartofContract from PROJECT WHERE PROJECTID='" & Replace(Me.txtProj.Text, "'", "''") & "'"
+                Dim sProjID As String = Me.txtProj.Text
+                If sProjID.IndexOf(" |. ") > 0 Then sProjID = sProjID.Substring(0, sProjID.IndexOf(" |. "))
+                SQLforXtra = "SELECT ExpPartofContract from PROJECT WHERE PROJECTID='" & Replace(sProjID, "'", "''") & "'"
                 If gf_ExecuteQueryScalar(SQLforXtra, CType(Session("CnGlobal"), OleDbConnection)) = "-1" Then
                     Me.chkXtra.Checked = False
                 ElseIf fp_getBillableStatus("ExpBillable", "Expense", "ExpID", Me.txtActivity.Text) = "-1" Then
