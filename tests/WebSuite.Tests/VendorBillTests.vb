@@ -81,6 +81,23 @@ Public Class VendorBillTests
     End Sub
 
     <Fact>
+    Public Sub EditedLinesTakeTheBillsNewDate()
+        Dim day As Date = Today.AddDays(-1)
+        Using web As New WebSession()
+            OpenBill(web, "VBV1")
+            For Each item As String In {"VBX", "VBA"}
+                web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtProj", "VBP", "txtActivity", item, "txtUnits", "1", "txtrate", "5")
+            Next
+            For line As Integer = 0 To 1
+                web.Submit("__EVENTTARGET", Names(web.LastPage, "gridVendorBills\$ctl\d+\$chkSelected")(line).Replace("chkSelected", "ctl00"), "__EVENTARGUMENT", "")
+                web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "ddMonth", CStr(day.Month), "ddday", CStr(day.Day), "ddYear", CStr(day.Year))
+            Next
+            Assert.Equal(day, CDate(Db.Execute("SELECT ELDate FROM ExpenseLog WHERE EmployeeID = 'VBV1'")))
+            Assert.Equal(day, CDate(Db.Execute("SELECT TEDate FROM TimeEntry WHERE EmployeeID = 'VBV1'")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PullUnbilledTimeAndExpenseIntoTheBill()
         Db.Execute("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELPosted, ELBilled) VALUES (gen_random_uuid(), 'VBV2', 'VBP', 'VBX', @p0, 2, 5, -1, 'N')", Date.Today)
         Db.Execute("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, TECostRate, TEPosted, TEBillStatus) VALUES (gen_random_uuid(), 'VBV2', 'VBP', 'VBA', @p0, 3, 40, -1, 'L')", Date.Today)
