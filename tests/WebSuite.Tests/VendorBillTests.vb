@@ -151,6 +151,7 @@ Public Class VendorBillTests
             Db.Execute("UPDATE ExpenseLog SET TransactionID = gen_random_uuid() WHERE EmployeeID = 'VBV4'")
             web.Submit("__EVENTTARGET", "lnkDelete", "__EVENTARGUMENT", "")
             Assert.Contains("have already been billed.", web.LastPage)
+            Assert.Equal("VBV4", Box(web.LastPage, "txtVendorID"))
             Assert.Equal(1L, Db.Execute("SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'VBV4'"))
         End Using
     End Sub
