@@ -202,9 +202,7 @@ Public Class wbFrmMain
         cn = Session("cnGlobal")
         If cn Is Nothing = False Then
             If cn.State = ConnectionState.Open Then
-                If Err.Number <> 0 Then
-                    cn.Close()
-                End If
+                cn.Close()
             End If
         End If
 
