@@ -223,10 +223,10 @@ Public Class GetDataTables
                 _ssql = _ssql & ") "
             ElseIf strung_BudgetID.Length <> 0 And bool_EmpVenBudgetLimited Then
                 If pCallingPage = BQENUMS.DORVEDOR_CallingPage.TimeCardPage Then
-                    Dim Filter As String = " AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & strung_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & strung_BudgetID & "')) "
+                    Dim Filter As String = " AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & strung_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & strung_BudgetID & "'))) "
                     _ssql = _ssql & Filter
                 Else
-                    Dim Filter As String = " AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID = '" & strung_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID = '" & strung_BudgetID & "')) "
+                    Dim Filter As String = " AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID = '" & strung_BudgetID & "')) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID = '" & strung_BudgetID & "'))) "
                     _ssql = _ssql & Filter
                 End If
             End If
@@ -439,7 +439,7 @@ Public Class GetDataTables
             End If
 
             If CDbl(strung_ControlCount) = 0 And strung_BudgetID.Length <> 0 And bool_ExpsBudgetLimited Then
-                Dim filter As String = "AND (ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & strung_BudgetID & "')) OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID = '" & strung_BudgetID & "')) "
+                Dim filter As String = "AND ((ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & strung_BudgetID & "')) OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID = '" & strung_BudgetID & "'))) "
                 _ssql = _ssql & filter
             ElseIf CDbl(strung_ControlCount) = 0 And _FiltersONOFF Then
                 _FilterList = gf_GetSettings(_Connection, "EXPENSE_FILTERS", "", True, _CurrentUserLoggedIn)
@@ -577,7 +577,7 @@ Public Class GetDataTables
             End If
 
             If CDbl(strung_ControlCount) = 0 And strung_BudgetID.Length <> 0 And bool_ExpsBudgetLimited Then
-                Dim filter As String = "AND (ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & strung_BudgetID & "')) OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID = '" & strung_BudgetID & "')) "
+                Dim filter As String = "AND ((ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & strung_BudgetID & "')) OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID = '" & strung_BudgetID & "'))) "
                 _ssql = _ssql & filter
             ElseIf CDbl(strung_ControlCount) = 0 And _FiltersONOFF Then
                 _FilterList = gf_GetSettings(_Connection, "EXPENSE_FILTERS", "", True, _CurrentUserLoggedIn)
@@ -702,7 +702,7 @@ Public Class GetDataTables
             End If
 
             If strung_ControlCount = "0" And strung_BudgetID IsNot String.Empty And blnBudgetLimited Then
-                strFilter = " AND (ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & strung_BudgetID & "')) OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & strung_BudgetID & "'))"
+                strFilter = " AND ((ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & strung_BudgetID & "')) OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & strung_BudgetID & "')))"
                 _ssql += strFilter
             ElseIf strung_ControlCount = "0" And _FiltersONOFF Then
                 _FilterList = gf_GetSettings(_Connection, "ACTIVITY_FILTERS", "", True, _CurrentUserLoggedIn)
@@ -883,7 +883,7 @@ Public Class GetDataTables
         End If
 
         If strung_ControlCount = "0" And strung_BudgetID IsNot String.Empty And blnBudgetLimited Then
-            Dim strFilter As String = " AND (ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & strung_BudgetID & "')) OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & strung_BudgetID & "'))"
+            Dim strFilter As String = " AND ((ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & strung_BudgetID & "')) OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & strung_BudgetID & "')))"
             _ssql += strFilter
         ElseIf strung_ControlCount = "0" And _FiltersONOFF Then
             _FilterList = gf_GetSettings(_Connection, "ACTIVITY_FILTERS", "", True, _CurrentUserLoggedIn)
