@@ -75,6 +75,20 @@ Public Class ListsAndSettingsTests
     End Sub
 
     <Fact>
+    Public Sub CloneAProjectWithPhasesUnderAPhase()
+        Db.Execute("DELETE FROM Project WHERE ProjectID LIKE 'LSM:%' OR ProjectID LIKE 'LSN:%'")
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ParentProjectID, ProjectIsPhase) VALUES ('LSM:', 'Main', 'Main', NULL, 0), " & _
+                   "('LSM:1', 'Design', 'Active', 'LSM:', -1), ('LSM:11', 'Sketches', 'Active', 'LSM:1', -1), ('LSM:12', 'Drawings', 'Active', 'LSM:1', -1)")
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/Project/ProjectClone.aspx")
+            web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtProjClone", "LSM:", "txtCloneCode", "LSN", "chkClonePhase", "on")
+        End Using
+        Dim design As Object = Db.Execute("SELECT ProjectID FROM Project WHERE ProjectID LIKE 'LSN:_%' AND ProjectName = 'Design' AND ParentProjectID = 'LSN:'")
+        Assert.Equal(2L, Db.Execute("SELECT COUNT(*) FROM Project WHERE ProjectID LIKE 'LSN:_%' AND ParentProjectID = @p0 AND ProjectName IN ('Sketches', 'Drawings')", design))
+    End Sub
+
+    <Fact>
     Public Sub SaveLoadAndDeleteSecurityTemplates()
         Db.Execute("DELETE FROM SecurityTable WHERE EmployeeID = 'ZLSSEC'")
         Db.Execute("DELETE FROM EmpSecurityTemplate WHERE SettingName IN ('Custom', 'Default', 'LS Billing')")
