@@ -110,3 +110,28 @@ Public Class ReviewerTests
         End Using
     End Sub
 End Class
+
+''' <summary>The reviewer of a user whom the firm's security denies both the time card and the expense log.</summary>
+<Collection("Firm security")>
+Public Class ReviewerSecurityTests
+
+    <Fact>
+    Public Sub NoRowsWithoutTheTimeAndExpenseReadRights()
+        AddWebUser("RNOREAD", "Pass1")
+        ' The first two main flags are the time card and the expense log.
+        Db.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'RNOREAD', 'RNOREAD|0|0|') ON CONFLICT DO NOTHING")
+        Db.Execute("DELETE FROM ExpenseLog WHERE EmployeeID = 'RNOREAD'")
+        Db.Execute("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELChgAmt, ELDescription, ApprovalStatus) VALUES (gen_random_uuid(), 'RNOREAD', 'RP1', 'RTAXI', @p0, 1, 5, 'Trip', 1)", Date.Today)
+        Using web As New WebSession()
+            web.LogInWithSecurityOn("RNOREAD", "Pass1")
+            web.Get("/TimeExpense/Reviewer.aspx")
+            Dim fields() As String = {"cmbViewBy", "Employees Only", "txtFrom", "RNOREAD", "txtTo", "RNOREAD", "ddRows", "10",
+                                      "ddFromMonth", CStr(Date.Today.Month), "ddFromDay", CStr(Date.Today.Day), "ddFromYear", CStr(Date.Today.Year),
+                                      "ddToMonth", CStr(Date.Today.Month), "ddToDay", CStr(Date.Today.Day), "ddToYear", CStr(Date.Today.Year)}
+            web.Post(fields.Concat({"__EVENTTARGET", "cmbViewBy", "__EVENTARGUMENT", ""}).ToArray())
+            web.Post(fields.Concat({"__EVENTTARGET", "lnkRefresh", "__EVENTARGUMENT", ""}).ToArray())
+            Assert.Contains("id=""cmbViewBy""", web.LastPage)
+            Assert.DoesNotContain(">Expense</span>", web.LastPage)
+        End Using
+    End Sub
+End Class
