@@ -1111,10 +1111,10 @@ Partial Public Class frmList
                         strSQL += " ORDER BY ID;"
                     Else
                         'ACTIVITY ID
-                        strSQL = "SELECT ActivityID AS ID, ActivityDescription as NAME,ActivityID +' |. ' + ActivityDescription AS IDNAME FROM Activity WHERE isInActive=0 "
+                        strSQL = "SELECT ActivityID AS ID, ActivityDescription as NAME,ActivityID +' |. ' + ActivityDescription AS IDNAME FROM Activity WHERE (isInActive=0 OR isInActive IS NULL) "
                         strSQL &= "UNION "
                         'EXPENSE ID
-                        strSQL &= "SELECT ExpID  AS ID , ExpDescription as NAME,ExpID + ' |. ' + ExpDescription AS IDNAME FROM Expense WHERE isInActive=0 ORDER BY ID;"
+                        strSQL &= "SELECT ExpID  AS ID , ExpDescription as NAME,ExpID + ' |. ' + ExpDescription AS IDNAME FROM Expense WHERE (isInActive=0 OR isInActive IS NULL) ORDER BY ID;"
                     End If
 
                 Case "Activity ID", "Time Entry Activity ID"
@@ -1127,7 +1127,7 @@ Partial Public Class frmList
                         strSQL += " AND (isInActive = 0 OR isInActive IS NULL) "
                         strSQL += " ORDER BY ActivityID "
                     Else
-                        strSQL = "SELECT ActivityID AS ID ,ActivityDescription AS NAME,ActivityID + ' |. ' + ActivityDescription AS IDNAME FROM Activity WHERE isInActive=0 ORDER BY ActivityID;"
+                        strSQL = "SELECT ActivityID AS ID ,ActivityDescription AS NAME,ActivityID + ' |. ' + ActivityDescription AS IDNAME FROM Activity WHERE (isInActive=0 OR isInActive IS NULL) ORDER BY ActivityID;"
                     End If
 
                 Case "Activity Group"
