@@ -584,22 +584,7 @@ Partial Public Class Wbfrm_Find
                             Select Case FoundDataType
                                 Case System.Type.GetType("System.TimeSpan"), System.Type.GetType("System.String"), System.Type.GetType("System.DateTime")
                                 Case Else
-                                    If FoundField <> "" Then FoundField = FoundField & " OR "
-                                    TempName = "CONVERT(char(20),[" & Trim(dtCmbFields.Columns(intFor).Caption) & "])"
-                                    Select Case matchtype
-                                        Case "Any Part of Field"
-                                            TempName = TempName & " LIKE '%" & ValToFind & "%'"
-                                        Case "Whole Field"
-                                            If IsNumeric(ValToFind) Then
-                                                TempName = "[" & Trim(dtCmbFields.Columns(intFor).Caption) & "] = " & ValToFind
-                                            Else
-                                                TempName = TempName & " = '" & ValToFind & "'"
-                                            End If
-                                        Case "Start of Field"
-                                            TempName = TempName & " LIKE '" & ValToFind & "%'"
-                                    End Select
-                                    FoundField = FoundField & TempName
-                                    Continue For
+                                    ' A numeric field goes on to the SQL numeric criterion below.
                             End Select
                         Case Else
                             Select Case FoundDataType
@@ -612,7 +597,7 @@ Partial Public Class Wbfrm_Find
                 End If
                 Select Case CStr(Session("gs_DataProvider")).ToUpper
                     Case "SQL"
-                        If UCase(tablewanted) = "TIMEENTRY" Or UCase(tablewanted) = "EXPENSELOG" Or UCase(tablewanted) = "ACTIVITY" Or UCase(tablewanted) = "EXPENSE" Then
+                        If UCase(tablewanted) = "TIMEENTRY" Or UCase(tablewanted) = "EXPENSELOG" Or UCase(tablewanted) = "ACTIVITY" Or UCase(tablewanted) = "EXPENSE" Or UCase(tablewanted) = "PROJECT" Or UCase(tablewanted) = "CLIENT" Then
                             FoundDataType = dtCmbFields.Columns(intFor).DataType
                             Select Case FoundDataType
                                 Case System.Type.GetType("System.Decimal")
