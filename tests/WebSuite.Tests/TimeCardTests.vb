@@ -12,16 +12,26 @@ Public Class TimeCardTests
     End Sub
 
     ' The time card in add mode for the user, as after choosing the user in the box.
-    Private Shared Function OpenTimeCard(ByVal web As WebSession) As String
-        web.LogIn(User, "Pass1")
+    Private Shared Function OpenTimeCard(ByVal web As WebSession, Optional ByVal person As String = User) As String
+        web.LogIn(person, "Pass1")
         web.Get("/TimeExpense/TC2.aspx")
-        Return web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", User)
+        Return web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", person)
     End Function
 
-    Private Shared Function Entry(ByVal web As WebSession, ByVal target As String, ByVal hours As String, ByVal description As String) As String
-        Return web.Post("__EVENTTARGET", target, "__EVENTARGUMENT", "", "txtEmpProj", User, "txtEmpProj2", "TCP1", "txtActivity", "TCDESIGN",
-                        "txtTEDescription", description, "txtaHours", hours, "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026")
+    Private Shared Function Entry(ByVal web As WebSession, ByVal target As String, ByVal hours As String, ByVal description As String,
+                                  Optional ByVal person As String = User, Optional ByVal activity As String = "TCDESIGN", Optional ByVal submit As Boolean = False) As String
+        Dim fields As New List(Of String) From {"__EVENTTARGET", target, "__EVENTARGUMENT", "", "txtEmpProj", person, "txtEmpProj2", "TCP1", "txtActivity", activity,
+                        "txtTEDescription", description, "txtaHours", hours, "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026"}
+        If submit Then fields.AddRange({"chkSubmit", "on"})
+        Return web.Post(fields.ToArray())
     End Function
+
+    ' From the time card's listed entries, submits them to the person themself.
+    Private Shared Sub SubmitToSelf(ByVal web As WebSession, ByVal person As String)
+        web.Click("lnkSubmit")
+        Dim chosen As String = System.Text.RegularExpressions.Regex.Match(web.LastPage, "<option[^>]*value=""(" & person & " \|\.[^""]*)""").Groups(1).Value
+        web.Post("__EVENTTARGET", "lnkOK", "__EVENTARGUMENT", "", "SubmitAction", "rbSubmitTo", "cmbEmp", chosen)
+    End Sub
 
     <Fact>
     Public Sub AddUpdateAndDeleteATimeEntry()
@@ -83,15 +93,10 @@ Public Class TimeCardTests
         Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", person)
         AddWebUser(person, "Pass1")
         Using web As New WebSession()
-            web.LogIn(person, "Pass1")
-            web.Get("/TimeExpense/TC2.aspx")
-            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", person)
-            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", person, "txtEmpProj2", "TCP1", "txtActivity", "TCDESIGN",
-                     "txtTEDescription", "Sent", "txtaHours", "1", "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026", "chkSubmit", "on")
+            OpenTimeCard(web, person)
+            Entry(web, "lnkSave", "1", "Sent", person, submit:=True)
             Assert.Equal(1, Db.Execute("SELECT ApprovalStatus FROM TimeEntry WHERE EmployeeID = @p0", person))
-            web.Click("lnkSubmit")
-            Dim chosen As String = System.Text.RegularExpressions.Regex.Match(web.LastPage, "<option[^>]*value=""(" & person & " \|\.[^""]*)""").Groups(1).Value
-            web.Post("__EVENTTARGET", "lnkOK", "__EVENTARGUMENT", "", "SubmitAction", "rbSubmitTo", "cmbEmp", chosen)
+            SubmitToSelf(web, person)
             Assert.Equal("/TimeExpense/TC2.aspx", web.RedirectedTo.AbsolutePath)
             Assert.Equal(person, Db.Execute("SELECT ApprovedBy::text FROM TimeEntry WHERE EmployeeID = @p0", person))
         End Using
@@ -109,9 +114,7 @@ Public Class TimeCardTests
                 web.Get("/TimeExpense/TC2.aspx")
                 web.Submit("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", person, "ddMonth", "12", "ddDay", "14", "ddYear", "2026")
                 web.Submit("__EVENTTARGET", "lnkRefresh", "__EVENTARGUMENT", "")
-                web.Click("lnkSubmit")
-                Dim chosen As String = System.Text.RegularExpressions.Regex.Match(web.LastPage, "<option[^>]*value=""(" & person & " \|\.[^""]*)""").Groups(1).Value
-                web.Post("__EVENTTARGET", "lnkOK", "__EVENTARGUMENT", "", "SubmitAction", "rbSubmitTo", "cmbEmp", chosen)
+                SubmitToSelf(web, person)
                 Assert.Equal(1, Db.Execute("SELECT ApprovalStatus FROM TimeEntry WHERE EmployeeID = @p0", person))
             Next
         End Using
@@ -123,14 +126,10 @@ Public Class TimeCardTests
         Db.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", person)
         AddWebUser(person, "Pass1")
         Using web As New WebSession()
-            web.LogIn(person, "Pass1")
-            web.Get("/TimeExpense/TC2.aspx")
-            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", person)
-            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", person, "txtEmpProj2", "TCP1", "txtActivity", "TCDESIGN",
-                     "txtTEDescription", "Layout", "txtaHours", "2", "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026")
+            OpenTimeCard(web, person)
+            Entry(web, "lnkSave", "2", "Layout", person)
             web.Post("__EVENTTARGET", "gridTE$ctl01$ctl01", "__EVENTARGUMENT", "")
-            web.Post("__EVENTTARGET", "lnkUpdate", "__EVENTARGUMENT", "", "txtEmpProj", person, "txtEmpProj2", "TCP1", "txtActivity", "TCNONE",
-                     "txtTEDescription", "Layout", "txtaHours", "2", "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026")
+            Entry(web, "lnkUpdate", "2", "Layout", person, "TCNONE")
             Assert.Contains("alert('The activity ID entered does not exist.')", web.LastPage)
             Assert.Equal("TCDESIGN", Db.Execute("SELECT ActivityID::text FROM TimeEntry WHERE EmployeeID = @p0", person))
         End Using
@@ -175,11 +174,8 @@ Public Class TimeCardTests
         AddWebUser(person, "Pass1")
         Db.Execute("INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('TCVEND', 'Vendor', 'Active', -1) ON CONFLICT DO NOTHING")
         Using web As New WebSession()
-            web.LogIn(person, "Pass1")
-            web.Get("/TimeExpense/TC2.aspx")
-            web.Post("__EVENTTARGET", "txtEmpProj", "__EVENTARGUMENT", "", "txtEmpProj", person)
-            web.Post("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtEmpProj", person, "txtEmpProj2", "TCP1", "txtActivity", "TCDESIGN",
-                     "txtTEDescription", "Checked", "txtaHours", "1", "ddMonth2", "12", "ddDay2", "14", "ddYear2", "2026")
+            OpenTimeCard(web, person)
+            Entry(web, "lnkSave", "1", "Checked", person)
             web.Submit("__EVENTTARGET", "lnkSubmit", "__EVENTARGUMENT", "")
             Assert.Contains("TCVEND |. ", web.LastPage)
             web.Submit("__EVENTTARGET", "chk_ShowVendors", "__EVENTARGUMENT", "", "chk_ShowVendors", "on")
