@@ -49,6 +49,7 @@ Partial Public Class MoreReports
         gridSI.CurrentPageIndex = e.NewPageIndex
         ' Columns are built again from the table before binding, the same way fp_ShowFilterGrid
         ' builds them.
+        fp_ClearGridColumns()
         fp_MakeGridColumns(CType(Session("ds_Filters"), DataSet).Tables(lstr_Table))
         BindGrid(gridSI, CType(Session("ds_Filters"), DataSet).Tables(lstr_Table))
         ' SelectedIndex is a position on the page, so it is cleared to stop a highlight carrying
@@ -93,12 +94,13 @@ Partial Public Class MoreReports
             pblnNewGrid = Not Sender.ID.ToString.EndsWith(Session("CurrentCombo").ToString)
         End If
         ' Clicking the same button again while the grid is open closes it and saves the ticks. A
-        ' different button keeps the grid open and swaps its contents.
+        ' different button saves the ticks, keeps the grid open and swaps its contents.
         If pnlgrid.Visible And pblnNewGrid = False Then
             pnlgrid.Visible = False
             fp_FinalizeSelection(Sender.ID)
             Exit Sub
         Else
+            If pnlgrid.Visible Then fp_FinalizeSelection("btnSelectItems" & Session("CurrentCombo").ToString)
             pnlgrid.Visible = True
         End If
 
@@ -116,6 +118,7 @@ Partial Public Class MoreReports
         End If
 
         gridSI.DataSource = Nothing
+        fp_ClearGridColumns()
         Dim pstr_SQLs(4) As String
         Select Case pstr_Id
             Case "1"
@@ -206,7 +209,7 @@ Partial Public Class MoreReports
             pstr_SQLs = fp_SetSQL(pstr_AxisOp, pstr_Id)
             ' Elements of the returned array: 0 is the SQL, 1 the field code, 2 the without-all
             ' flag and 3 the numeric flag. CBool needs "True", "False" or numeric text in elements
-            ' 2 and 3, otherwise it throws and the Catch below ends the load silently.
+            ' 2 and 3, otherwise it throws and the Catch below ends the load with a message.
             pstr_SQL = pstr_SQLs(0)
             pstr_FieldCode = pstr_SQLs(1)
             pblnIsWithoutAll = CBool(pstr_SQLs(2))
@@ -273,11 +276,13 @@ Partial Public Class MoreReports
             End If
 
         Catch ex As Exception
+            pnlgrid.Visible = False
+            ClientScript.RegisterStartupScript(Me.GetType(), "ItemLoadError", "alert('The item list could not be loaded.');", True)
         End Try
     End Sub
     ''' <summary>
     ''' Copies checkbox states from the grid into the Sel column of the slot's cached table, row by
-    ''' row at the same index. Sender is a button ID, not a control.
+    ''' row at the matching index for the current page. Sender is a button ID, not a control.
     ''' </summary>
     Sub fp_FinalizeSelection(ByVal Sender As String)
         Dim pintCntr As Integer
@@ -294,7 +299,7 @@ Partial Public Class MoreReports
                         ' A missing table or row index is ignored, so the remaining rows are still
                         ' written.
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem1").Rows(pintCntr).Item("Sel") = pblnCheck
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem1").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + pintCntr).Item("Sel") = pblnCheck
                         Catch ex As Exception
 
                         End Try
@@ -323,7 +328,7 @@ Partial Public Class MoreReports
                     For pintCntr = 0 To gridSI.Items.Count - 1
                         pblnCheck = CType(gridSI.Items(pintCntr).Cells(0).Controls(1), CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem2").Rows(pintCntr).Item("Sel") = pblnCheck
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem2").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + pintCntr).Item("Sel") = pblnCheck
                         Catch ex As Exception
 
                         End Try
@@ -350,7 +355,7 @@ Partial Public Class MoreReports
                     For pintCntr = 0 To gridSI.Items.Count - 1
                         pblnCheck = CType(gridSI.Items(pintCntr).Cells(0).Controls(1), CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem3").Rows(pintCntr).Item("Sel") = pblnCheck
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem3").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + pintCntr).Item("Sel") = pblnCheck
                         Catch ex As Exception
 
                         End Try
@@ -377,7 +382,7 @@ Partial Public Class MoreReports
                     For pintCntr = 0 To gridSI.Items.Count - 1
                         pblnCheck = CType(gridSI.Items(pintCntr).Cells(0).Controls(1), CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem4").Rows(pintCntr).Item("Sel") = pblnCheck
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem4").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + pintCntr).Item("Sel") = pblnCheck
                         Catch ex As Exception
 
                         End Try
@@ -423,6 +428,14 @@ Partial Public Class MoreReports
 
                 gridSI.Columns.Add(objGrid_Column)
             End If
+        Next
+    End Sub
+
+    Private Sub fp_ClearGridColumns()
+        Dim intCol As Integer
+
+        For intCol = gridSI.Columns.Count - 1 To 0 Step -1
+            If TypeOf gridSI.Columns(intCol) Is BoundColumn Then gridSI.Columns.RemoveAt(intCol)
         Next
     End Sub
 
