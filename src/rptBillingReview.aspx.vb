@@ -232,8 +232,9 @@ Partial Public Class BReview
                 If ld_TotRetAvail > 0 Then
                     ' Any retainer already in Retainer is added back first, so the new amount
                     ' replaces the old one instead of being taken off a second time. ld_BillAmt
-                    ' was read before this add-back.
+                    ' is read again after this add-back.
                     lr_Row("AmtNextDue") = Convert.ToString(CDbl(lr_Row("AmtNextDue")) + CDbl(lr_Row("Retainer")))
+                    ld_BillAmt = CDbl(lr_Row("AmtNextDue"))
                     ' Retainer becomes the smaller of the amount due and the total available. For
                     ' example, 800 due with 500 available applies 500; 300 due applies 300.
                     If ld_BillAmt > ld_TotRetAvail Then
@@ -270,6 +271,7 @@ Partial Public Class BReview
                 Next
             Next
         Catch lex_Exp As Exception
+            fp_ExceptionHandler(lex_Exp)
         End Try
     End Sub
 
