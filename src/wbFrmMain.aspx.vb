@@ -84,7 +84,7 @@ Public Class wbFrmMain
 
             'CHECK PATCH UPDATE MESSAGE
             Dim strUserId As String
-            If ConfigurationManager.GetSection("ShowPatchUpdateMessageTo") Is Nothing = False Then
+            If ConfigurationManager.AppSettings("ShowPatchUpdateMessageTo") Is Nothing = False Then
                 strUserId = ConfigurationManager.AppSettings("ShowPatchUpdateMessageTo")
                 ' Entries are matched exactly and case-sensitively. For example, "user1,user2"
                 ' matches user2, but "user1, user2" does not, because of the leading space.
