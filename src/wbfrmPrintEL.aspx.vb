@@ -75,7 +75,7 @@ Public Class wbfrmPrintEL
                     End Try
                 End If
 
-                Dim l_WhereString As String = Session("EL_Where") & Session("fs_OrderByEL")
+                Dim l_WhereString As String = Session("EL_Where")
 
                 If strViewBy = strESCustonLabel Or strViewBy = VNDRCustonLabel Then
                     strSQLstring = "SELECT ELDate, ProjectID as ID, ExpID, ELDescription, ELUnits, ELCost, "
@@ -103,7 +103,7 @@ Public Class wbfrmPrintEL
                     Session("gs_EmpFilter") = ""
                 End If
                 ls_EmpFilter = Session("gs_EmpFilter")
-                strSQLstring += Session("gs_EmpFilter") & ";"
+                strSQLstring += Session("gs_EmpFilter") & Session("fs_OrderByEL") & ";"
 
                 Dim dtCurrent As New DataTable
                 dtCurrent = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLstring, 0, 10, Session("MaximumRecords"), True)
@@ -122,7 +122,7 @@ Public Class wbfrmPrintEL
                 End If
 
                 If CType(Session("gs_DataProvider"), String).ToUpper = "SQL" Then
-                    strSQLstring = "SELECT SUM(ROUND(CAST(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)) AS DECIMAL(14,2))," & Session("No_Decimals") & ")) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & ls_EmpFilter & ";"
+                    strSQLstring = "SELECT SUM(ROUND(CAST(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)) AS DECIMAL(14,4))," & Session("No_Decimals") & ")) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & ls_EmpFilter & ";"
                 Else
                     strSQLstring = "SELECT SUM(FORMAT(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)),'" & ls_GlobalNumericFormat & "')) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & ls_EmpFilter & ";"
                 End If
@@ -220,7 +220,7 @@ Public Class wbfrmPrintEL
         End If
 
         If CType(Session("gs_DataProvider"), String).ToUpper = "SQL" Then
-            strSQLstring = "SELECT SUM(ROUND(CAST(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)) AS DECIMAL(14,2))," & Session("No_Decimals") & ")) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & ";"
+            strSQLstring = "SELECT SUM(ROUND(CAST(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)) AS DECIMAL(14,4))," & Session("No_Decimals") & ")) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & ";"
         Else
             strSQLstring = "SELECT SUM(FORMAT(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)),'" & ls_GlobalNumericFormat & "')) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & ";"
         End If
