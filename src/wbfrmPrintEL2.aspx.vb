@@ -87,8 +87,15 @@ Partial Public Class wbfrmPrintEL2
                 Catch
                 End Try
 
+                If Session("giELReadAllEmpData") = False Then
+                    Session("gs_EmpFilter") = "AND (EmployeeID = '" & Session("gs_UserID") & "') "
+                Else
+                    Session("gs_EmpFilter") = ""
+                End If
+                sEmpFilter = CType(Session("gs_EmpFilter"), String)
+
                 Dim sTotalSQLCommon As String
-                sTotalSQLCommon = Session("EL_Where") & Session("fs_OrderByEL")
+                sTotalSQLCommon = Session("EL_Where") & " " & sEmpFilter & " " & Session("fs_OrderByEL")
 
                 'Get Grid Contents
                 If sSqlStmtELViewBy = sEmployeeLabel Or sSqlStmtELViewBy = sVendorLabel Then
@@ -119,13 +126,7 @@ Partial Public Class wbfrmPrintEL2
                     End If
                 End If
 
-                If Session("giELReadAllEmpData") = False Then
-                    Session("gs_EmpFilter") = "AND (EmployeeID = '" & Session("gs_UserID") & "') "
-                Else
-                    Session("gs_EmpFilter") = ""
-                End If
-                sEmpFilter = CType(Session("gs_EmpFilter"), String)
-                sSql += Session("gs_EmpFilter") & ";"
+                sSql += ";"
                 Dim rData As New DataTable
                 rData = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSql, 0, 10, Session("MaximumRecords"), True)
 
