@@ -50,7 +50,7 @@ Partial Public Class mAddEditTE
             End If
 
             If Me.ddActID.Text <> "" Then
-                If ddActID.SelectedItem.Text.Split(" ")(4) = "B" Then
+                If Split(ddActID.SelectedItem.Text, " |. ")(2) = "B" Then
                     chkBillable.Checked = True
                 Else
                     chkBillable.Checked = False
@@ -144,7 +144,7 @@ Partial Public Class mAddEditTE
         szUserID = UCase(Session("gs_UserID"))
 
         Session("TCWV_EmployeeListSortField") = mdlGProc.gf_GetSettings(Session("cnGlobal"), "TCWV_EMP_SORTFLD", "EmployeeID", True, szUserID)
-        szModID = mdlGProc.gf_GetSettings(Session("cnGlobal"), "TCWV_GRD_SORTFLD", "ASC", True, Session("TCWV_GridSortOrder"))
+        szModID = mdlGProc.gf_GetSettings(Session("cnGlobal"), "TCWV_GRD_SORTFLD", "ASC", True, szUserID)
         Session("TCWV_GridSortOrder") = szModID
         Session("TCWV_ProjectListSortField") = mdlGProc.gf_GetSettings(Session("cnGlobal"), "TCWV_PROJ_SORTFLD", "ProjectID", True, szUserID)
         Session("TCWV_ActivityListSortField") = mdlGProc.gf_GetSettings(Session("cnGlobal"), "TCWV_ACTIVITY_SORTFLD", "ActivityID", True, szUserID)
@@ -288,10 +288,11 @@ Partial Public Class mAddEditTE
         Session("gs_DefaultGENSICK") = mdlGProc.gf_GetSettings(Session("cnGlobal"), "MODULE_ACTIVITY_SICK", "GEN:SICK", False, "")
         Session("gs_DefaultGENHOL") = mdlGProc.gf_GetSettings(Session("cnGlobal"), "MODULE_ACTIVITY_HOL", "GEN:HOL", False, "")
         Session("gs_DefaultGENCOMP") = mdlGProc.gf_GetSettings(Session("cnGlobal"), "MODULE_ACTIVITY_COMP", "GEN:COMP", False, "")
+        Dim lb_IgnoreOTRates As Boolean
         If (justActivityID = Session("gs_DefaultGENVAC") Or justActivityID = Session("gs_DefaultGENSICK") Or justActivityID = Session("gs_DefaultGENHOL") Or justActivityID = Session("gs_DefaultGENCOMP")) And chkOT.Checked = True And Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = True Then
-            Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = True
+            lb_IgnoreOTRates = True
         Else
-            Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = False
+            lb_IgnoreOTRates = False
         End If
         Dim TE As DORVEDOR_TimeEntry.TimeEntry
         If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
@@ -304,7 +305,7 @@ Partial Public Class mAddEditTE
         TE.GetTimeEntryDetails("")
         Dim ExistingHours As Double = TE.aHours
 
-        If TE.ActivityID = Me.ddActID.SelectedValue Then
+        If TE.ActivityID = justActivityID Then
             TE.ActivityTable = mdlGProc.gf_GetDataTable(Session("cnGlobal"), "Select * FROM Activity WHERE ActivityID='" & Replace(Split(ddActID.SelectedValue, " |. ")(0), "'", "''") & "'", 0, 10, 10, False)
         Else
             TE.ActivityTable = mdlGProc.gf_GetDataTable(Session("cnGlobal"), "Select * FROM Activity WHERE ActivityID='" & Replace(Split(ddActID.SelectedValue, " |. ")(0), "'", "''") & "'", 0, 10, 10, False)
@@ -350,7 +351,7 @@ Partial Public Class mAddEditTE
             TE.CostRate = mdlGProc.gf_ConvertUSNumToGlobalDecimal(txtTECostRate.Text)
         End If
 
-        TE.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL")
+        TE.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = lb_IgnoreOTRates
 
         If txtTEHours.Text <> "" Then
             TE.aHours = mdlGProc.gf_ConvertUSNumToGlobalDecimal(txtTEHours.Text)
@@ -593,7 +594,7 @@ Partial Public Class mAddEditTE
             Case "1"
                 days = 31
             Case "2"
-                days = 28
+                days = Date.DaysInMonth(CInt(Me.ddYear.SelectedValue), 2)
             Case "3"
                 days = 31
             Case "4"
