@@ -146,7 +146,7 @@ Partial Public Class wbfrmPrintEL2
                 End If
 
                 If CType(Session("gs_DataProvider"), String).ToUpper() = "SQL" Then
-                    sTotalSql = "SELECT SUM(ROUND(CAST(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)) AS DECIMAL(14,2))," & Session("No_Decimals") & ")) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & sEmpFilter & ";"
+                    sTotalSql = "SELECT SUM(ROUND(CAST(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)) AS DECIMAL(14,4))," & Session("No_Decimals") & ")) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & sEmpFilter & ";"
                 Else
                     sTotalSql = "SELECT SUM(FORMAT(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)),'" & sNumFormat & "')) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & sEmpFilter & ";"
                 End If
@@ -290,7 +290,7 @@ Partial Public Class wbfrmPrintEL2
         End If
 
         If CType(Session("gs_DataProvider"), String).ToUpper() = "SQL" Then
-            sSql = "SELECT SUM(ROUND(CAST(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)) AS DECIMAL(14,2))," & Session("No_Decimals") & ")) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & " " & Session("gs_EmpFilter") & ";"
+            sSql = "SELECT SUM(ROUND(CAST(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)) AS DECIMAL(14,4))," & Session("No_Decimals") & ")) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & " " & Session("gs_EmpFilter") & ";"
         Else
             sSql = "SELECT SUM(FORMAT(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)),'" & sNumFormat & "')) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & " " & Session("gs_EmpFilter") & ";"
         End If
