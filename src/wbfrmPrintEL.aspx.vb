@@ -103,7 +103,7 @@ Public Class wbfrmPrintEL
                     Session("gs_EmpFilter") = ""
                 End If
                 ls_EmpFilter = Session("gs_EmpFilter")
-                strSQLstring += Session("gs_EmpFilter") & Session("fs_OrderByEL") & ";"
+                strSQLstring += Session("gs_EmpFilter") & Session("EL_OrderByEL") & ";"
 
                 Dim dtCurrent As New DataTable
                 dtCurrent = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLstring, 0, 10, Session("MaximumRecords"), True)

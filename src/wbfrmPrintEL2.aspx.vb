@@ -95,7 +95,7 @@ Partial Public Class wbfrmPrintEL2
                 sEmpFilter = CType(Session("gs_EmpFilter"), String)
 
                 Dim sTotalSQLCommon As String
-                sTotalSQLCommon = Session("EL_Where") & " " & sEmpFilter & " " & Session("fs_OrderByEL")
+                sTotalSQLCommon = Session("EL_Where") & " " & sEmpFilter & " " & Session("EL_OrderByEL")
 
                 'Get Grid Contents
                 If sSqlStmtELViewBy = sEmployeeLabel Or sSqlStmtELViewBy = sVendorLabel Then
