@@ -119,6 +119,21 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub AutoApplyReplacesTheRetainerAScheduleAlreadyHolds()
+        ' A schedule of 400 already holds 100 of retainer; 1000 of retainer is paid for its project.
+        Db.Execute("INSERT INTO Payment (PayID, ClientID, PayDate, PayAmt, PayRetainer) VALUES (gen_random_uuid(), 'BC1', @p0, 1000, -1)", Date.Today)
+        Db.Execute("INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, PayID, TransactionInvNum, InvoiceDate) SELECT gen_random_uuid(), 'BP2', 'BC1', PayID, '0', @p0 FROM Payment WHERE ClientID = 'BC1'", Date.Today)
+        Db.Execute("INSERT INTO BillingScheduleDetail (BSDCounter, ProjectID, BSDBillNum, BSDDate, BSDAmount, BSDRetainerAppliedAmt) VALUES (gen_random_uuid(), 'BP2', 1, @p0, 400, 100)", Date.Today)
+        Using web As New WebSession()
+            OpenReview(web)
+            web.Submit("__EVENTTARGET", "chkAutoApplyRetainer", "__EVENTARGUMENT", "", "chkAutoApplyRetainer", "on")
+            SelectBill(web, "BP2")
+            Assert.Equal("400", Box(web.LastPage, "txtRetainer"))
+            Assert.Equal("0", Box(web.LastPage, "txtNetBill"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ProcessAJointInvoice()
         Using web As New WebSession()
             web.LogIn(User, "Pass1")

@@ -81,3 +81,24 @@ Public Class ExpenseLogTests
         End Using
     End Sub
 End Class
+
+<Collection("Firm security")>
+Public Class ExpenseLogSecurityTests
+
+    <Fact>
+    Public Sub PrintoutsOfAUserWhoReadsOnlyTheirOwnExpenses()
+        AddWebUser("ELOWN", "Pass1")
+        ' The expense log flags for reading every user's expenses (the fifth) and managing
+        ' employees (the twentieth) are off.
+        Db.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (10, 'ELOWN', 'ELOWN|1|1|1|1|0|1|1|1|1|1|1|1|1|1|1|1|1|1|1|0|') ON CONFLICT DO NOTHING")
+        Db.Execute("DELETE FROM ExpenseLog WHERE EmployeeID = 'ELOWN'")
+        Db.Execute("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELChgAmt, ELDescription) VALUES (gen_random_uuid(), 'ELOWN', 'ELP1', 'ELMILES', @p0, 2, 0.5, 1, 'Own trip')", Date.Today)
+        Using web As New WebSession()
+            web.LogInWithSecurityOn("ELOWN", "Pass1")
+            web.Get("/TimeExpense/EL1.aspx")
+            web.Post("__EVENTTARGET", "lnkRefresh", "__EVENTARGUMENT", "", "txtEmpProj", "ELOWN", "ViewByGroup", "rViewBy")
+            Assert.Contains("<td>Own trip</td>", web.Get("/TimeExpense/wbfrmPrintEL.aspx?Source=EL1"))
+            Assert.Contains("<td>Own trip</td>", web.Get("/TimeExpense/wbfrmPrintEL2.aspx?Source=EL1"))
+        End Using
+    End Sub
+End Class

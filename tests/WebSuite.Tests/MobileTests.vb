@@ -92,11 +92,17 @@ Public Class MobileTests
             web.Click(Regex.Match(web.LastPage, "gridTE\$ctl02\$lnkEdit").Value)
             Assert.Equal("/Mobile/mAddEditTE.aspx?TEID=" & id, web.LastUrl.PathAndQuery)
             Assert.Contains("Update Time Entry", web.LastPage)
+            ' The entry keeps its own tax rate while its activity stays.
+            Db.Execute("UPDATE TimeEntry SET TETax1 = 5 WHERE TEID = @p0::uuid", id)
             web.Post("ddProjID", Project, "ddActID", Activity, "txtTEHours", "4", "txtTEDescription", "Plans", "cmdSave", "Save")
             Assert.Contains("alert('Data Updated Successfully.')", web.LastPage)
-            Assert.Equal("Plans", Db.Execute("SELECT TEDescription FROM TimeEntry WHERE TEID = @p0::uuid AND aHours = 4", id))
+            Assert.Equal("Plans", Db.Execute("SELECT TEDescription FROM TimeEntry WHERE TEID = @p0::uuid AND aHours = 4 AND TETax1 = 5", id))
             web.Post("cmdCancel", "Cancel")
             Assert.Equal("/Mobile/mTimeViewer.aspx", web.LastUrl.AbsolutePath)
+            ' February of a leap year offers its 29th day.
+            web.Get("/Mobile/mAddEditTE.aspx")
+            web.Post("__EVENTTARGET", "ddMonth", "__EVENTARGUMENT", "", "ddMonth", "Feb", "ddYear", "2024")
+            Assert.Contains(">29</option>", web.LastPage)
         End Using
     End Sub
 

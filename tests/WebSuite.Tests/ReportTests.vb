@@ -102,6 +102,24 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub SelectorKeepsTheTicksWhenAnotherFiltersItemsAreOpened()
+        Using web As New WebSession()
+            web.LogIn("TUSER", "Pass1")
+            Dim tree() As String = SelectReport(web, "TimeExpense", "Time and Expense Review.rpt")
+            web.Submit(tree.Concat({"__EVENTTARGET", "cmbField5", "cmbField5", "{TimeEntry.EmployeeID}"}).ToArray())
+            web.Submit(tree.Concat({"__EVENTTARGET", "cmbField6", "cmbField6", "{TimeExpense.ProjectID} "}).ToArray())
+            web.Submit(tree.Concat({"__EVENTTARGET", "OptDiscrete3", "Opt3", "OptDiscrete3"}).ToArray())
+            web.Submit(tree.Concat({"__EVENTTARGET", "OptDiscrete4", "Opt4", "OptDiscrete4"}).ToArray())
+            web.Submit(tree.Concat({"btnSelectItems3.x", "1", "btnSelectItems3.y", "1"}).ToArray())
+            Dim ls_Box As String = Text.RegularExpressions.Regex.Match(web.LastPage, "name=""(gridSI\$\w+\$chkSel)""[^>]*/></td><td>TUSER<").Groups(1).Value
+            ' A tick in the third filter's items stays when the fourth filter's button swaps them.
+            web.Submit(tree.Concat({"btnSelectItems4.x", "1", "btnSelectItems4.y", "1", ls_Box, "on"}).ToArray())
+            Assert.Equal("1 Items Selected", Box(web.LastPage, "txtDiscrete3"))
+            Assert.DoesNotContain("<td>TUSER</td>", web.LastPage)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ViewerSortsByTheChosenField()
         Using web As New WebSession()
             web.LogIn("TUSER", "Pass1")
