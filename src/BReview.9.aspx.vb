@@ -427,7 +427,6 @@ Partial Public Class BReview
             If strTemp1 <> "" Then
                 ' The hours are stored with their fraction. Only entries with bill status 'P'
                 ' count, and an empty result leaves the total at 0.
-                lngAmount = CLng(strTemp1)
                 dblHoursWorked = CDbl(strTemp1)
             End If
 

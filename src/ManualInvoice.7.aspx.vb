@@ -310,8 +310,6 @@ Partial Public Class ManualInvoice
             mskDisc.Text = ""
             mskPaidToday.Text = ""
             mskRetainer.Text = ""
-            txtRetAva.Text = Session("MIProjRetAva") & ""
-            txtClientRetainer.Text = Session("MIClientRet") & ""
             txtServiceAmt.Text = ""
             txtExpAmt.Text = ""
             lblBalDue.Text = ""
