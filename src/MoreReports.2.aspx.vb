@@ -674,7 +674,7 @@ ErrorHandler:
             strErrorString = strErrorString & New String(CType("Not a BillQuick compatible Report file", Char())) & _
             ".Please ask your system administrator to contact technical support immediately."
         End If
-        ClientScript.RegisterStartupScript(Me.GetType(), "ReportError", "alert('" & strErrorString.Replace("\", "\\").Replace("'", "\'").Replace(vbLf, "\n") & "');", True)
+        ClientScript.RegisterStartupScript(Me.GetType(), "ReportError", "alert('" & HttpUtility.JavaScriptStringEncode(strErrorString) & "');", True)
 
     End Sub
 

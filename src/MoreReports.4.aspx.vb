@@ -132,7 +132,7 @@ Partial Public Class MoreReports
             ls_Desc = gp_PrintReportNET("PV", ls_LaunchStr, Filter, 0, SortFields, SortDirection, "", lb_append, "", False, dsf)
             If ls_Desc <> "" Then
                 If ls_Desc <> "False" Then
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(MoreReports), "Alert Message", "<script language=Javascript> alert('" & Replace(Replace(Replace(Replace(ls_Desc, "\", "\\"), "'", "\'"), vbCr, "\r"), vbLf, "\n") & "' ); </script>")
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(MoreReports), "Alert Message", "<script language=Javascript> alert('" & HttpUtility.JavaScriptStringEncode(ls_Desc) & "' ); </script>")
                 End If
             Else
 

@@ -236,7 +236,7 @@ Partial Public Class Report_View
                     End If
                     ' The title and file name are placed inside single-quoted JavaScript
                     ' arguments.
-                    ListEmail.Attributes.Add("onchange", "JavaScript:OpenEmail('ListEmail','" & (strTitle & "").Replace("\", "\\").Replace("'", "\'") & "','" & (strFileName & "").Replace("\", "\\").Replace("'", "\'") & "');")
+                    ListEmail.Attributes.Add("onchange", "JavaScript:OpenEmail('ListEmail','" & HttpUtility.JavaScriptStringEncode(strTitle) & "','" & HttpUtility.JavaScriptStringEncode(strFileName) & "');")
                     ListEmail.Attributes.Add("onblur", "JavaScript:HideObject('ListEmail');")
                     cmdEmail.Attributes.Add("onclick", "JavaScript:ShowObject('ListEmail');return false")
                     cmbSort.Attributes.Add("onchange", "JavaScript:resetbuttons();return false")

@@ -153,7 +153,7 @@ Public Class SubmitForm
         If submitToName.IndexOf(" |. ") >= 0 Then
             submitToName = submitToName.Substring(0, submitToName.IndexOf(" |. "))
         End If
-        submitToName = submitToName.Replace("\", "\\").Replace("'", "\'").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace("<", "\x3C")
+        submitToName = HttpUtility.JavaScriptStringEncode(submitToName)
         rbSubmitTo.Attributes.Add("onclick", "javascript:document.getElementById('imgbtnOK').onclick=function(){return confirm('Are you sure you want to Submit the Entries ?')};document.getElementById('lnkOK').onclick=function(){return confirm('Are you sure you want to Submit the Entries To " & submitToName & "')};EnableRB()")
         rbUnSubmit.Attributes.Add("onclick", "javascript:document.getElementById('imgbtnOK').onclick=function(){return confirm('Are you sure you want to UnSubmit the Entries ?')};document.getElementById('lnkOK').onclick=function(){return confirm('Are you sure you want to UnSubmit the Entries ?')};EnableRB()")
     End Sub
