@@ -313,9 +313,11 @@ Partial Public Class Report_View
                         ToValue_Array(J) = CStr(ToDateValue)
 
                     Else
-                        If (Tab_Fld_Array(i).Length - Tab_Fld_Array(i).IndexOf("<") - If(Tab_Fld_Array(i).Contains("<="), 3, 2)) > 0 Then
+                        ' The value starts after "<= " or "< ".
+                        Dim li_OpLen As Integer = If(Tab_Fld_Array(i).Contains("<="), 3, 2)
+                        If (Tab_Fld_Array(i).Length - Tab_Fld_Array(i).IndexOf("<") - li_OpLen) > 0 Then
                             FromValue_Array(J) = " --- "
-                            ToValue_Array(J) = Tab_Fld_Array(i).Substring(Tab_Fld_Array(i).IndexOf("<") + If(Tab_Fld_Array(i).Contains("<="), 3, 2), Tab_Fld_Array(i).Length - Tab_Fld_Array(i).IndexOf("<") - If(Tab_Fld_Array(i).Contains("<="), 3, 2))
+                            ToValue_Array(J) = Tab_Fld_Array(i).Substring(Tab_Fld_Array(i).IndexOf("<") + li_OpLen, Tab_Fld_Array(i).Length - Tab_Fld_Array(i).IndexOf("<") - li_OpLen)
                         End If
                     End If
 
