@@ -80,7 +80,7 @@ Partial Public Class BReview
                 ToRangeCombo.DataValueField = Nothing
                 ToRangeCombo.DataTextField = Nothing
 
-                Dim Items() As String = {"Fixed", "Hourly", "Hourly Not to Exceed", "Marketing", "Overhead", "Percentage", "Recurring", "Recurring With Cap", "Recurring + Expense", "Cost + Percentage", "Cost + Fixed Fee"}    'Case 4947
+                Dim Items() As String = {"Fixed", "Hourly", "Hourly Not to Exceed", "Marketing", "Overhead", "Percentage", "Recurring", "Recurring With Cap", "Recurring + Expense", "Cost + Percentage", "Cost + Fixed Fee"}
 
                 cmbFrom.DataSource = Items
                 cmbFrom.DataBind()

@@ -217,9 +217,7 @@ Partial Class Billing_BillingSchedule
         txtProj.Attributes.Add("onkeyup", "javascript:GetItems(this,event,'BillingSchProjectTableAJAX',true)")
         txtProj.Attributes.Add("autocomplete", "off")
         txtProj.Attributes.Add("onblur", "javascript:hideListbox('lstMatch','txtProj')")
-        '------#017----------------------------------------------------------------
         txtProj.Attributes.Add("onfocus", "javascript:if(document.getElementById('HiddenField1').value==1) __doPostBack('txtProject','');")
-        '------#017----------------------------------------------------------------
         cmdSave.Attributes.Add("onmouseover", "javascript:btn_onmouseover(this,'../images/Buttons/saveglow.gif')")
         cmdSave.Attributes.Add("onmouseout", "javascript:btn_onmouseout(this,'../images/Buttons/save.gif')")
 
@@ -389,10 +387,8 @@ Partial Class Billing_BillingSchedule
         ddYear.SelectedValue = "YYYY"
     End Sub
     Protected Sub lnkSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkSave.Click
-        '------#017----------------------------------
         ff_CalculateValues("BSDAMOUNT")
         ff_CalculateValues("BSDRETAINER")
-        '------#017----------------------------------
         If txtNetBilEdble.Text = "" Or txtNetBilEdble.Text = "0" Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(Billing_BillingSchedule), _
               "Alert Message", "<script language=Javascript> alert('Please enter amount first'); </script>")
@@ -542,10 +538,8 @@ Partial Class Billing_BillingSchedule
         End Try
     End Sub
     Protected Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdSave.Click
-        '------#017----------------------------------
         ff_CalculateValues("BSDAMOUNT")
         ff_CalculateValues("BSDRETAINER")
-        '------#017----------------------------------
         If txtNetBilEdble.Text = "" Or txtNetBilEdble.Text = "0" Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(Billing_BillingSchedule), _
             "Alert Message", "<script language=Javascript> alert('Please enter amount first'); </script>")
@@ -636,7 +630,6 @@ Partial Class Billing_BillingSchedule
     Private Sub ff_UpdateRecords()
         ff_CalculateValues("BSDAMOUNT")
         ff_CalculateValues("BSDRETAINER")
-        '============================================================#014
         Try
             Dim upCmd As String
             If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
@@ -685,14 +678,12 @@ Partial Class Billing_BillingSchedule
             ff_Bindgrid()
         End Try
         WriteToEventLogFile(Session("gs_UserID").ToString(), "Billing Schedule", "Modify", txtProj.Text)
-        '============================================================#014
         fp_NewEL()
     End Sub
     Protected Sub cmdUpdate_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdUpdate.Click
         ff_UpdateRecords()
     End Sub
     Protected Sub cmdRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRefresh.Click, lnkRefresh.Click
-        '================= #015
         ff_Bindgrid()
         fp_NewEL()
     End Sub

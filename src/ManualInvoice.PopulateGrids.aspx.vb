@@ -50,7 +50,6 @@ Partial Public Class ManualInvoice
 
         Try
 
-            'CR #1165
             ls_TempQuery = "SELECT MainServiceTax FROM Project WHERE ProjectID=?"
             Dim cmd As OleDb.OleDbCommand = New OleDb.OleDbCommand(ls_TempQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
             cmd.Parameters.AddWithValue("?", txtProjectID.Text.Trim())
@@ -195,7 +194,7 @@ Partial Public Class ManualInvoice
 
                     lrow_Add("ExpFlag") = False
                     ' Add item ID and item Type to this DataRow for Manual Invoice Items
-                    lrow_Add("ManInvItemID") = datareader("pActivityID") & "" ' Bug ID GL #2015
+                    lrow_Add("ManInvItemID") = datareader("pActivityID") & ""
                     lrow_Add("ManInvItemType") = "1" ' Type Pls refer Common.ManualInvoiceItem.vb
                     ' Add item ID and item type done
                     myTable.Rows.Add(lrow_Add)
@@ -217,7 +216,6 @@ Partial Public Class ManualInvoice
                 Else ' Billable Expense Log item
                     Dim ldbl_ChargeAmt As Double
                     ldbl_ChargeAmt = datareader("pTehours") * datareader("pTeBillRate")
-                    ' Fix for the Bug GL #2018
                     ldbl_ChargeAmt = ldbl_ChargeAmt * datareader("pWUD") ' Fix for time entry batch
                     Dim ldbl_TaxPercent, ldbl_TaxAmt, ldbl_MSAMTA As Double
 
@@ -237,7 +235,7 @@ Partial Public Class ManualInvoice
                         End If
                         'SOW Amt Preprint
                     End If
-                    ldbl_TaxAmt = ldbl_TaxPercent * 0.01 * ldbl_ChargeAmt 'Fix for bug GL # 1656
+                    ldbl_TaxAmt = ldbl_TaxPercent * 0.01 * ldbl_ChargeAmt
 
                     ldbl_MSAMTA = ll_MainTaxID3
                     If lbln_MSTNoItemTax = True Then
@@ -269,7 +267,7 @@ Partial Public Class ManualInvoice
 
                     lrow_Add("ExpFlag") = False
                     ' Add item ID and item Type to this DataRow for Manual Invoice Items
-                    lrow_Add("ManInvItemID") = datareader("pActivityID") & "" ' Bug ID GL #2015
+                    lrow_Add("ManInvItemID") = datareader("pActivityID") & ""
                     lrow_Add("ManInvItemType") = "1" ' Type Pls refer Common.ManualInvoiceItem.vb
                     ' Add item ID and item type done
                     myTable.Rows.Add(lrow_Add)
@@ -337,7 +335,6 @@ Partial Public Class ManualInvoice
         End If
 
         Try
-            'CR #1130
             ls_TempQuery = "SELECT MainExpenseTax FROM Project WHERE ProjectID=?"
             Dim cmd As OleDb.OleDbCommand = New OleDb.OleDbCommand(ls_TempQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
             cmd.Parameters.AddWithValue("?", txtProjectID.Text.Trim())
@@ -353,7 +350,7 @@ Partial Public Class ManualInvoice
 
             ls_dayFrom = MakeUSDATE(ls_dayFrom, False)
             ls_dayTo = MakeUSDATE(ls_dayTo, False)
-            ' To get the Billability of the item Bug ID GL #2012
+            ' To get the Billability of the item
 
 
             If chkGroupbyItem.Checked = False Then
@@ -371,7 +368,7 @@ Partial Public Class ManualInvoice
                 End Select
 
                 ' If the ChkNonBillableItem on the screen is not checked, then add the condition, not to get any non billable items
-                If chkNonBilllableItems.Checked = False Or lb_FromBS = True Then ' Bug ID GL #2012
+                If chkNonBilllableItems.Checked = False Or lb_FromBS = True Then
                     ls_QueryStr += " AND (Elbillable=-1 or ElBillable = 1) "
                 End If
 
@@ -392,7 +389,7 @@ Partial Public Class ManualInvoice
                         ls_QueryStr += "#" & ls_dayFrom & "# AND #" & ls_dayTo & "#) "
                 End Select
 
-                If chkNonBilllableItems.Checked = False Or lb_FromBS = True Then ' Bug ID GL #2012
+                If chkNonBilllableItems.Checked = False Or lb_FromBS = True Then
                     ls_QueryStr += " AND (Elbillable=-1 or ElBillable = 1) "
                 End If
 
@@ -401,7 +398,6 @@ Partial Public Class ManualInvoice
 
             End If
 
-            ' Bug ID GL #2012
 
             Dim lbln_METNoItemTax As Boolean = False
             If CDbl(gf_ExecuteQueryScalar("SELECT METNoItemTax FROM Project WHERE ProjectID = '" + txtProjectID.Text.Trim.Replace("'", "''") + "'", Session("cnGlobal"))) = True Then
@@ -466,7 +462,7 @@ Partial Public Class ManualInvoice
 
                     lrow_Add("ExpFlag") = True
                     ' Add item ID and item Type to this DataRow for Manual Invoice Items
-                    lrow_Add("ManInvItemID") = datareader("pExpID") & "" ' Bug ID GL #2015
+                    lrow_Add("ManInvItemID") = datareader("pExpID") & ""
                     lrow_Add("ManInvItemType") = "0" ' Type Pls refer Common.ManualInvoiceItem.vb
                     ' Add item ID and item type done
                     myTable.Rows.Add(lrow_Add)
@@ -488,7 +484,6 @@ Partial Public Class ManualInvoice
                 Else
                     Dim ldbl_ChargeAmt As Double
                     ldbl_ChargeAmt = datareader("pElcost") * datareader("pELUnits")
-                    ' Fix for the Bug GL #2018
                     ldbl_ChargeAmt = ldbl_ChargeAmt * datareader("pWUD")
 
                     If IsDBNull(datareader("pELMarkup")) = False Then
@@ -514,7 +509,7 @@ Partial Public Class ManualInvoice
                         End If
                         'SOW Amt Preprint
                     End If
-                    ldbl_TaxAmt = ldbl_TaxPercent * 0.01 * ldbl_ChargeAmt 'Fix for bug GL # 1656
+                    ldbl_TaxAmt = ldbl_TaxPercent * 0.01 * ldbl_ChargeAmt
                     ldbl_MSAMTA = ll_MainTaxID1
                     If lbln_METNoItemTax = True Then
                         ldbl_MSAMTA = ldbl_ChargeAmt * ldbl_MSAMTA / 100
@@ -544,7 +539,7 @@ Partial Public Class ManualInvoice
 
                     lrow_Add("ExpFlag") = True
                     ' Add item ID and item Type to this DataRow for Manual Invoice Items
-                    lrow_Add("ManInvItemID") = datareader("pExpID") & "" ' Bug ID GL #2015
+                    lrow_Add("ManInvItemID") = datareader("pExpID") & ""
                     lrow_Add("ManInvItemType") = "0" ' Type Pls refer Common.ManualInvoiceItem.vb
                     ' Add item ID and item type done
                     myTable.Rows.Add(lrow_Add)

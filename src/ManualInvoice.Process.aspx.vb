@@ -96,7 +96,7 @@ Partial Public Class ManualInvoice
 
 
             fp_PopulateManualInvoiceGrid(0, False)
-            grdManualInv.SelectedIndex = -1 'sqa bug id 599.
+            grdManualInv.SelectedIndex = -1
             ' The page object is rebuilt on every request, so the grid table is put back in
             ' session for the next postback.
             Session("MInvmyTable") = myTable
@@ -207,7 +207,6 @@ Partial Public Class ManualInvoice
         End If
 
         '------------------put te and el back to neutral if canceling confirmation-----------
-        'issue 2453 revision-12/14/06
         If ConfirmStatus = False Then
             fi_CurrTEProcessed = -1
             fi_CurrExpProcessed = -1
@@ -501,7 +500,7 @@ Partial Public Class ManualInvoice
 
 
     End Sub
-    'Bug 3178: When clicking on cell pertaining to expense/T&E (from Grid L/N to Grid M)
+    'When clicking on cell pertaining to expense/T&E (from Grid L/N to Grid M)
     Private Sub fp_TD_Click()
         fb_TEDetailsClicked = True
         On Error GoTo L0

@@ -212,7 +212,7 @@ Partial Public Class TimeExpense_SimpleEL : Inherits System.Web.UI.Page
         End If
 
         obj_GetDataTable.SkipEmployeeControl = Session("giEL_SkipEmployeeControl")
-        obj_GetDataTable.GetAllEmployeeData = Session("giELReadAllEmpData") ''1260 Changes Bug ID
+        obj_GetDataTable.GetAllEmployeeData = Session("giELReadAllEmpData")
         obj_GetDataTable.EmployeeManagerSecurity = Session("gi_ELAllow_RUD_EmpMNGR")
         Session("ELSTEmployeeTableAJAX") = obj_GetDataTable.GetDataTable(WebSuite.BQENUMS.DORVEDOR_TableName.Employees, WebSuite.BQENUMS.DORVEDOR_Status.Active, WebSuite.BQENUMS.DORVEDOR_CallingPage.TimeCardPage)
         Session("ELSTVendorTableAJAX") = obj_GetDataTable.GetDataTable(WebSuite.BQENUMS.DORVEDOR_TableName.Vendors, WebSuite.BQENUMS.DORVEDOR_Status.Active, WebSuite.BQENUMS.DORVEDOR_CallingPage.TimeCardPage)

@@ -290,7 +290,7 @@ Partial Public Class TimeExpense_SimpleEL
 
         'Re-enabling Save code in Post Backs since WelcomeAdmin form (a new browser) has been removed.
         'We can now save Groupings filled in on Main Menu by posting back, not by redirecting to TC OR/AND INC.
-        'Bug2770: When in Simple EL, change the Employees Groupings from Main Menu THEN CLICK SIMPLE EL.  Repeat to incur bug.
+        'When in Simple EL, change the Employees Groupings from Main Menu THEN CLICK SIMPLE EL.  Repeat to incur bug.
         If Request.Browser.Browser.ToString.ToUpper <> "IE" Then
             ' Outside IE, a Save argument always saves and then refreshes. There is no double-post
             ' guard on this path.

@@ -243,7 +243,7 @@ Partial Public Class frmList
 
                     If curr_SortOrder = "" Then curr_SortOrder = "ProjectID"
                     Dim SortOrder2 As String = curr_SortOrder
-                    'If no username assigned to project, project list will not populate in list view (bug  432)
+                    'If no username assigned to project, project list will not populate in list view
                     If SkipEmployeeControl = True AndAlso Session("UseProjectCtrl") = True And Not pEmployeeID = "" Then
                         If curr_SortOrder = "ProjectID" Then curr_SortOrder = "ID"
                         If curr_SortOrder = "ProjectName" Then curr_SortOrder = "Name"
@@ -662,7 +662,7 @@ Partial Public Class frmList
 
 
                     If Not Request.QueryString("FromPC") Is Nothing Then
-                        'Bug 2472, add A|Group to list of activityID
+                        'add A|Group to list of activityID
                         If pDataProvider = "JET" Then
                             strSQL += " UNION SELECT AGID  & ' |. '  & 'Service'  & ' |. ' &  'IsGroup' as IDName , " & _
                                         " AGID  & ' |. '  & 'Service'  & ' |. ' &  'IsGroup' AS ID, AGID as Name "
@@ -800,7 +800,7 @@ Partial Public Class frmList
                             Me.curr_Filterlist = gf_GetSettings(CN, "CLIENT_FILTERS", "", True, pUserID)
                             If curr_Filterlist <> "" Then
                                 strSQL &= " WHERE (Client.ClientID IN(" & curr_Filterlist & ")) "
-                                'Add filter for Active client only - bug 652
+                                'Add filter for Active client only
                                 If Request.QueryString("ShowActiveClientsOnly") = "yes" Then
                                     strSQL &= " AND status <> 'Inactive' "
                                 End If

@@ -75,7 +75,7 @@ Partial Public Class frmVendorBills
                     ls_VBdate = "'" & MakeUSDATE(ls_VBdate) & "'"
                 End If
 
-                '*** Bug 2720: Get ExpenseLog's ELMarkup to calculate ELChgAmt
+                '*** Get ExpenseLog's ELMarkup to calculate ELChgAmt
                 ll_Markup = gf_ExecuteQueryScalar("SELECT ELMarkup FROM ExpenseLog WHERE  VendorBillID=" & Session.Item("ls_GridVBGuid") & ";", Session.Item("cnGlobal"))
                 ll_Markup = 1 + (ll_Markup / 100)
                 Dim ll_ELCost, ll_Unit, ll_ELChgAmt As Double

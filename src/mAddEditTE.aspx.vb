@@ -478,7 +478,6 @@ Partial Public Class mAddEditTE
         Session("gs_DefaultGENCOMP") = mdlGProc.gf_GetSettings(Session("cnGlobal"), "MODULE_ACTIVITY_COMP", "GEN:COMP", False, "")
         '---------------------------------------------------------------------------------------------------------------------------------------------------------------------------------
 
-        ''EMPH#973
 
         Dim te As DORVEDOR_TimeEntry.TimeEntry
         If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
@@ -486,9 +485,7 @@ Partial Public Class mAddEditTE
         Else
             te = New DORVEDOR_TimeEntry.TimeEntry(Session("cnGlobal"), BQENUMS.DORVEDOR_DataBaseType.SQL)
         End If
-        'EMPH #973
         te.AllowOverTime = Session("gi_TEAllow_OT")
-        'EMPH #973
 
         ''EMPH #3 SORTED BY EMPLOYEE
         te.ActivityTable = mdlGProc.gf_GetDataTable(Session("cnGlobal"), "Select * FROM Activity WHERE ActivityID='" & Replace(Split(ddActID.SelectedValue, " |. ")(0), "'", "''") & "'", 0, 10, 10, False)

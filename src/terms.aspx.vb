@@ -318,7 +318,7 @@ Public Class Terms
 
                     drTemp.Item("GraceDays") = txtGraceDays.Text.Trim
 
-                    ' Bug Fixed # TD 43.If Lastupdated is null then update
+                    ' If Lastupdated is null then update
                     ' it to present date.
                     drTemp.Item("LastUpdated") = System.TimeZone.CurrentTimeZone.ToUniversalTime(Now)
                     dtTemp.Rows.Add(drTemp)

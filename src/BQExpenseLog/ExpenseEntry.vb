@@ -595,7 +595,7 @@ Public Class ExpenseEntry
                     _ELTax3 = CDbl(IIf(IsDBNull(ExpenseRows(0)("Tax3_Rate")) = True, "0", ExpenseRows(0)("Tax3_Rate")))
                     If _ELTax1 > 0 Or _ELTax2 > 0 Or _ELTax3 > 0 Then _ELTaxFlag = -1
                 End If
-                ''Bug 2129 Reimbursible COlumn Value Sign Differences
+                ''Reimbursible COlumn Value Sign Differences
                 If IsDBNull(ExpenseRows(0)("Reimbursable")) Then
                     _Reimbursable = 0
                 Else
@@ -672,7 +672,6 @@ Public Class ExpenseEntry
         Dim lb_AllowOverLimit As Boolean
         Dim ls_ContractDollars As String
         Dim ls_LimitToBudget As String
-        '09/09/2016: For bug# 4666
         If _ProjectTable.Rows(0)("PreventTEEL") = -1 Then
             _ReturnMessage = "Prevent Expense Entry rule has been set for this project. Expense Entry will not be saved."
             Return False
@@ -825,7 +824,6 @@ Public Class ExpenseEntry
         ' This check runs here only when the project changes. LockAtContractAmount later blocks a
         ' PreventTEEL project on every update.
         If dr("ProjectID") <> _ProjectID Then
-            '09/09/2016: For bug# 4666
             If _ProjectTable.Rows(0)("PreventTEEL") = -1 Then
                 _ReturnMessage = "Prevent Expense Entry rule has been set for this project. Expense Entry will not be saved."
                 Return False
@@ -1205,20 +1203,17 @@ Public Class ExpenseEntry
                     _ExpType = Nothing
                 End If
 
-                'Fix for the bug:-1-1-2009
                 If Not IsDBNull(.Item("ShowMemoOnInvoice")) Then
                     _ShowMemoOnInvoice = CInt(.Item("ShowMemoOnInvoice"))
                 Else
                     _ShowMemoOnInvoice = -1
                 End If
-                'Fix for the bug:-1-15-2009
                 If Not IsDBNull(.Item("ShowMemoOnJournal")) Then
                     _ShowMemoOnJournal = CInt(.Item("ShowMemoOnJournal"))
                 Else
                     _ShowMemoOnJournal = 0
                 End If
 
-                'Fix for the bug:-7/29/2010--
                 If Not IsDBNull(.Item("ELTaxFlag")) Then
                     _ELTaxFlag = CInt(.Item("ELTaxFlag"))
                 Else
@@ -1262,14 +1257,14 @@ Public Class ExpenseEntry
             Dim pCost As Double = _ELCost
             Dim pMarkup As Double = _ELMarkup * 0.01
             Dim pELBillable As Boolean
-            Dim pTax1 As Double      '02/14/2012-Bug #1469
-            Dim pTax2 As Double      '02/14/2012-Bug #1469
-            Dim pTax3 As Double      '02/14/2012-Bug #1469
+            Dim pTax1 As Double
+            Dim pTax2 As Double
+            Dim pTax3 As Double
 
             pELBillable = CType(_ELBillable, Boolean)
-            pTax1 = If(_ELTax1 > 0, _ELTax1 * 0.01, 0)  '02/14/2012-Bug #1469
-            pTax2 = If(_ELTax2 > 0, _ELTax2 * 0.01, 0)  '02/14/2012-Bug #1469
-            pTax3 = If(_ELTax3 > 0, _ELTax3 * 0.01, 0)  '02/14/2012-Bug #1469
+            pTax1 = If(_ELTax1 > 0, _ELTax1 * 0.01, 0)
+            pTax2 = If(_ELTax2 > 0, _ELTax2 * 0.01, 0)
+            pTax3 = If(_ELTax3 > 0, _ELTax3 * 0.01, 0)
 
             ''Decimal place is converted as the Rounding in Sql and Ms Access is based on the LAste digit whether is greater 
             ''than 5 or not
@@ -1277,13 +1272,11 @@ Public Class ExpenseEntry
             Dim CalcChg_Amt As Decimal
             Dim li_Tax_Amt As Decimal
 
-            'issue 37415
             'question is what does the contract consider for a tax
             'is the pre-tax a base for the tax i.e. tax equals tax rate x pre-tax amt? If yes
             'then the above is good
             'if no, the tax is computed from the entry i.e. the value of the sales, fees etc. and then 
             'the tax should equal tax rate x sales, fee etc.
-            '02/14/2012-Bug #1469
             'Updated the below method Bcoz Tax should be calculated using tax rates
             'Earlier Expense Entry uses only Taxrate for calculation which is wrong 
             'Verify below method with ClsFeeHdrDetails.CalculateChgAmount function
@@ -1350,7 +1343,7 @@ Public Class ExpenseEntry
             dr.Item("ELCost") = _ELCost
             dr.Item("ELChgAmt") = _ELChgAmt
             dr.Item("ELUnits") = _ELUnits
-            'Bug 2095 The Markup value populated after saving the Entry -- 9/13/10
+            'The Markup value populated after saving the Entry -- 9/13/10
             dr.Item("ELMarkup") = _ELMarkup
             dr.Item("ELMemoFlag") = _ELMemoFlag
             ' 99 means never set. The row value then stays DBNull, which GetExpenseEntryDetails
@@ -1442,9 +1435,9 @@ Public Class ExpenseEntry
         Dim li_EntryBillable As Boolean
         Dim ls_EntryBilled As String
         Dim lb_BilledEntry As Boolean
-        Dim curChgAmt As Double ' rev#2.7
+        Dim curChgAmt As Double
         Dim curOrigChgAmt As Double = 0
-        Dim curELID As String ' rev#2.7
+        Dim curELID As String
         Dim li_ELChgAmt As Decimal
 
         Dim dBillableFlag As Boolean
@@ -1589,11 +1582,10 @@ Public Class ExpenseEntry
         End Try
     End Sub
 
-    ''Created the below fn to check the Budget depending on StopAtLimit and StopatLimit flag SkipELEVal for bug 9.1.27.4.8--
+    ''Created the below fn to check the Budget depending on StopAtLimit and StopatLimit flag SkipELEVal--
     ''09/15/08
     Private Function LockAtContractAmount() As Boolean
 
-        '10/14/2011 bug #1721 
         'This fn is prevent entries when over hours budget only ,when the flag on project "contract at hours/expense". 
         'We are not dealing with amounts in this fn.
 
@@ -1623,7 +1615,6 @@ Public Class ExpenseEntry
                 amtTotReimbExpCost = 0
             End If
 
-            '09/09/2016: For bug# 4666
             If _ProjectTable.Rows(0)("PreventTEEL") = -1 Then
                 _ReturnMessage = "You cannot record entries, because Prevent TE/EL rule is set ON for the selected project."
                 Return True
@@ -1642,7 +1633,7 @@ Public Class ExpenseEntry
                 ' Taking off the stored amount keeps an edited entry from being counted twice.
                 ' Example: budget 1000, spent 950, this entry 80 and its stored amount 20 give
                 ' 1010, which is over.
-                amtltdCur = amtltdCur - fp_OriginalAmount(CType(_ProjectTable.Rows(0)("ProjectID"), String), CType(_ProjectTable.Rows(0)("ExpPartofContract"), Boolean), Me._ELID) ' rev#2.7
+                amtltdCur = amtltdCur - fp_OriginalAmount(CType(_ProjectTable.Rows(0)("ProjectID"), String), CType(_ProjectTable.Rows(0)("ExpPartofContract"), Boolean), Me._ELID)
                 If amtBudget < amtltdCur Then
                     If _ProjectTable.Rows(0)("StopatLimit") <> 0 Then
                         _ReturnMessage = "Settings for this project prevent entries when over-budget."
@@ -1705,7 +1696,7 @@ Public Class ExpenseEntry
             ''Just read the result
             Dim ls_Result As String = CType(GeneralProcedures.gf_ExecuteQueryScalar(ls_AddandMkpAndTax, Me._Connection), String)
 
-            If ls_Result <> "" Then    'Bug #1923
+            If ls_Result <> "" Then
                 ManageLoss = CType(ls_Result, Double)
             Else
                 ManageLoss = 0
@@ -1727,7 +1718,7 @@ Public Class ExpenseEntry
                 ' The billable amount is cost × units plus markup, with tax on that sum. Example:
                 ' cost 10, units 2, markup 10 and tax rates totalling 5 give 20 + 2 + 22 × 0.05 =
                 ' 23.10.
-                ls_AddandMkpAndTax &= " SELECT SUM((ELCost*ELUnits) + (ELCost*ELUnits*(ELMarkup/100)) + (((ELCost*ELUnits)+ (ELCost*ELUnits*(ELMarkup/100)))*((ELTax1+ELTax2+ELTax3)/100))  )  as Amount"  '01/19/2012-Bug #923
+                ls_AddandMkpAndTax &= " SELECT SUM((ELCost*ELUnits) + (ELCost*ELUnits*(ELMarkup/100)) + (((ELCost*ELUnits)+ (ELCost*ELUnits*(ELMarkup/100)))*((ELTax1+ELTax2+ELTax3)/100))  )  as Amount"
                 ls_AddandMkpAndTax &= " From ExpenseLog"
                 ls_AddandMkpAndTax &= " Where ELBillable=-1 AND ELXtra=0 AND ProjectID='" & ls_ProjectID & "'"
                 If _databaseType = DataBaseType.MSAccess Then
@@ -1738,15 +1729,15 @@ Public Class ExpenseEntry
 
                 ''Just read the result
                 Dim ls_Result As String = CType(GeneralProcedures.gf_ExecuteQueryScalar(ls_AddandMkpAndTax, Me._Connection), String)
-                If ls_Result <> "" Then    'Bug #1923
+                If ls_Result <> "" Then
                     ManageLoss = CType(ls_Result, Double)
                 Else
                     ManageLoss = 0
                 End If
             Else
 
-                ls_AddandMkpAndTax = " SELECT SUM((ELCost*ELUnits) + (ELCost*ELUnits*(ELMarkup/100)) + (((ELCost*ELUnits)+ (ELCost*ELUnits*(ELMarkup/100)))*((ELTax1+ELTax2+ELTax3)/100))  )  as Amount"  '01/19/2012-Bug #1923
-                ls_AddandMkpAndTax &= " From ExpenseLog Where ELBillable=-1 AND ELXtra=0 AND ProjectID='" & ls_ProjectID & "'"  'Bug #1923-5/15/2012
+                ls_AddandMkpAndTax = " SELECT SUM((ELCost*ELUnits) + (ELCost*ELUnits*(ELMarkup/100)) + (((ELCost*ELUnits)+ (ELCost*ELUnits*(ELMarkup/100)))*((ELTax1+ELTax2+ELTax3)/100))  )  as Amount"
+                ls_AddandMkpAndTax &= " From ExpenseLog Where ELBillable=-1 AND ELXtra=0 AND ProjectID='" & ls_ProjectID & "'"
                 If _databaseType = DataBaseType.MSAccess Then
                     ls_AddandMkpAndTax &= " AND ELID={guid {" & ls_CurELID & "}};"
                 Else
@@ -1756,7 +1747,7 @@ Public Class ExpenseEntry
                 ''Just read the result
                 Dim ls_Result As String = CType(GeneralProcedures.gf_ExecuteQueryScalar(ls_AddandMkpAndTax, Me._Connection), String)
 
-                If ls_Result <> "" Then    'Bug #1923
+                If ls_Result <> "" Then
                     ManageLoss = CType(ls_Result, Double)
                 Else
                     ManageLoss = 0
@@ -1768,7 +1759,7 @@ Public Class ExpenseEntry
     End Function
 
     ''Create this fn To calculate the BUdget spent by the current entry.---
-    ''bug 2317(Include markup and Tax in project budget summary amount totals---10/13/10
+    ''Include markup and Tax in project budget summary amount totals---10/13/10
     Private Function ff_ContractAmountSpentByCurrentEntry(ByVal lb_ExpPartOfContractAmt As Boolean) As Double
         Dim lb_HideInvoice As Boolean
         Dim ManageLoss As Double = 0

@@ -194,7 +194,6 @@ Namespace ProjectControl2
                     txtActivity.Text = ""
                     txtControlHours.Text = ""
                     ' Date: 10/13/2010
-                    ' Issue No: 30223
                     ' Reason: Read Only textbox is not working
                     ' Changes made
                     txtActivity.ReadOnly = True
@@ -209,7 +208,6 @@ Namespace ProjectControl2
                     txtExpense.Text = ""
                     txtControlUnits.Text = ""
                     ' Date: 10/13/2010
-                    ' Issue No: 30223
                     ' Reason: Read Only textbox is not working
                     ' Changes made
                     txtActivity.ReadOnly = False
@@ -239,7 +237,6 @@ Namespace ProjectControl2
 
 
             If Session("Viewby") = Session("gs_Employee_CusLabels_0") Then
-                'Issue#34977
                 objp.CurrentEmployeeID = Session("ProjIdSelecte").ToString.Trim
                 Session("ProjCtrl2Proj") = objp.GetDataTable(DORVEDOR_TableName.ControlProject, DORVEDOR_Status.Active, DORVEDOR_CallingPage.ProjectControl)
             Else
@@ -289,8 +286,8 @@ Namespace ProjectControl2
 
             txtControlHours.Attributes.Add("onkeyup", "javascript:return IsNumeric2(this)")
             txtControlUnits.Attributes.Add("onkeyup", "javascript:return IsNumeric2(this)")
-            txtControlHours.Attributes.Add("onblur", "javascript:RatesEdited('txtControlHours');") 'Issue#34254
-            txtControlUnits.Attributes.Add("onblur", "javascript:RatesEdited('txtControlUnits');") 'Issue#34254
+            txtControlHours.Attributes.Add("onblur", "javascript:RatesEdited('txtControlHours');")
+            txtControlUnits.Attributes.Add("onblur", "javascript:RatesEdited('txtControlUnits');")
             If Session("gs_DataProvider").ToUpper = "JET" Then
                 Obj_ProjCtrl2 = New EmployeeProjectData(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), DORVEDOR_DataBaseType.MSAccess)
             Else
@@ -304,7 +301,6 @@ Namespace ProjectControl2
             Dim dt As DataTable = Obj_ProjCtrl2.GetEmployeeProjectData
 
             ' Date: 10/13/2010
-            ' Issue No: 30223
             ' Reason: Paging error
             ' Changes made
             If dt.Rows.Count <> 0 Then
@@ -315,7 +311,7 @@ Namespace ProjectControl2
             If Session("SortStr") = Nothing Then
                 Session("SortStr") = "ID"
             End If
-            Obj_ProjCtrl2.SortString = Session("SortStr").ToString 'Issue 46758
+            Obj_ProjCtrl2.SortString = Session("SortStr").ToString
             Dim sortstr As String = Obj_ProjCtrl2.SortString
             Try
                 Dim dv As New DataView(dt)
@@ -377,7 +373,6 @@ Namespace ProjectControl2
             imglstEmp.Attributes.Add("onmouseover", "javascript:btn_onmouseover(this,'../images/Buttons/ListGlow.gif')")
             imglstEmp.Attributes.Add("onmouseout", "javascript:btn_onmouseout(this,'../images/Buttons/List.gif')")
             If Session("PCShowVendor").ToString = "True" Then
-                'Issue No.: 2442
                 imglstEmp.Attributes.Add("OnClick", "javascript: var win1=window.open('../TimeExpense/frmList.aspx?txtBx=2&ReqObj=1&reqtextbxName=txtEmployee&CRul=True&flts=True&cPID='+returnValue('txtProject') + '&PC='+returnPCVal(),'List_Form','status=1,top=20,left=70,toolbar=0,width=720,height=580,scrollbars=1,resizable=0');win1.focus();return false;")
             ElseIf Session("PCShowVendor").ToString = "False" Then
                 imglstEmp.Attributes.Add("OnClick", "javascript: var win1=window.open('../TimeExpense/frmList.aspx?txtBx=1&ReqObj=0&reqtextbxName=txtEmployee&CRul=True&flts=True&cPID='+returnValue('txtProject') + '&PC='+returnPCVal(),'List_Form','status=1,top=20,left=70,toolbar=0,width=720,height=580,scrollbars=1,resizable=0');win1.focus();return false;")
@@ -389,7 +384,7 @@ Namespace ProjectControl2
             imgLstExp.Attributes.Add("onmouseover", "javascript:btn_onmouseover(this,'../images/Buttons/ListGlow.gif')")
             imgLstExp.Attributes.Add("onmouseout", "javascript:btn_onmouseout(this,'../images/Buttons/List.gif')")
             imgLstExp.Attributes.Add("OnClick", "javascript: var win1=window.open('../TimeExpense/frmList.aspx?txtBx=4&ReqObj=&reqtextbxName=txtExpense&CRul=False&flts=True&FromPC=True&SkipEmployeeControl=False&cEID='+returnValue('txtEmployee') + '&PC='+returnPCVal(),'List_Form','status=1,top=20,left=70,toolbar=0,width=720,height=580,scrollbars=1,resizable=0');win1.focus();return false;")
-            If Session("Viewby") = Session("gs_Project_CusLabels_0") Then   'Issue No 29495 
+            If Session("Viewby") = Session("gs_Project_CusLabels_0") Then
                 imgLstExp.Attributes.Add("OnClick", "javascript: var win1=window.open('../TimeExpense/frmList.aspx?txtBx=4&ReqObj=&reqtextbxName=txtExpense&CRul=False&flts=True&FromPC=True&cPID='+returnValue('txtProject') + '&PC='+returnPCVal(),'List_Form','status=1,top=20,left=70,toolbar=0,width=720,height=580,scrollbars=1,resizable=0');win1.focus();return false;")
                 imgLstAct.Attributes.Add("OnClick", "javascript: var win1=window.open('../TimeExpense/frmList.aspx?txtBx=3&ReqObj=&reqtextbxName=txtActivity&CRul=False&flts=True&FromPC=True&cPID='+ returnValue('txtProject') + '&PC='+returnPCVal(),'List_Form','status=1,top=20,left=70,toolbar=0,width=720,height=580,scrollbars=1,resizable=0');win1.focus();return false;")
             ElseIf Session("Viewby") = Session("gs_Employee_CusLabels_0") Then
@@ -450,7 +445,6 @@ Namespace ProjectControl2
             cmdUpdate.Enabled = False
             lnkUpdate.Enabled = False
             ' Date: 10/13/2010
-            ' Issue No: 30223
             ' Reason: Read Only textbox is not working
             ' Changes made
             txtActivity.ReadOnly = False
@@ -473,7 +467,6 @@ Namespace ProjectControl2
             cmdUpdate.Enabled = False
             lnkUpdate.Enabled = False
             ' Date: 10/13/2010
-            ' Issue No: 30223
             ' Reason: Read Only textbox is not working
             ' Changes made
             txtActivity.ReadOnly = False
