@@ -1286,7 +1286,7 @@ ProjectSkiped:
                 End If
                 'this is the new amount that you will skip for, because the billing schedule is not setup.
 
-                If (Convert.ToDecimal(drDataRow("AmtNextDue")) < Decimal.Parse(CStr(gf_ConvertUSNumToGlobalDecimal(txtminBillAmt.Text.Trim)), NumberStyles.Currency)) _
+                If (Convert.ToDecimal(drDataRow("AmtNextDue")) < Decimal.Parse(gf_ConvertUSNumToGlobalDecimal(txtminBillAmt.Text.Trim), NumberStyles.Currency)) _
                 And (drDataRow("HasRules").Trim <> "-1") And _
                 intProjSelectionFlag <> -1 Then
 

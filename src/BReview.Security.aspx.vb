@@ -60,7 +60,7 @@ Partial Public Class BReview
                 Try
                     ' A non-digit character fails the Byte conversion and is swallowed, leaving
                     ' the slot at 1.
-                    bytAccessControl(intCnt) = CStr(strSecurityFlags.Substring(intCnt2, 1))
+                    bytAccessControl(intCnt) = strSecurityFlags.Substring(intCnt2, 1)
                 Catch
                 End Try
                 intCnt = intCnt + 1

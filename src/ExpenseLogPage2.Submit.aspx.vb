@@ -343,7 +343,7 @@ Partial Public Class ExpenseLogPage2
                     .Items(ictr).ForeColor = Color.Red
                 Else
 
-                    lngApprovalStatus = CStr(.Items(ictr).Cells(13).Text)
+                    lngApprovalStatus = .Items(ictr).Cells(13).Text
 
                     If lngApprovalStatus = "N" Or lngApprovalStatus = "L" Or lngApprovalStatus = "&nbsp;" Then
                         .Items(ictr).ForeColor = Color.Black

@@ -780,7 +780,7 @@ Partial Public Class ExpenseLogPage2
                             If txtELTax3.Text.Trim = "" Or txtELTax3.Text = "0" Then
                                 lcTax3 = 0
                             ElseIf lcCurrentTaxRate <> "" And lcCurrentTaxRate <> "0" Then
-                                lcTax3 = CStr(txtELTax3.Text)
+                                lcTax3 = txtELTax3.Text
                             End If
                         Else
                             If objFsReader("Tax3_Rate") & "" <> "" Then

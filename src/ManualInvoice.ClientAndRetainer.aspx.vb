@@ -118,7 +118,7 @@ Partial Public Class ManualInvoice
                     ' The retainer applied is the lesser of the combined available retainers and
                     ' the billing before retainer and retainage. For example, 300 + 200 = 500
                     ' available against 400 billed gives 400, and against 800 billed gives 500.
-                    mskRetainer.Text = FormatCurrency(CDbl(li_Tot + CDbl(mskMisc.Text) - CDbl(mskDisc.Text)), CInt(Session("No_Decimals")))
+                    mskRetainer.Text = FormatCurrency(li_Tot + CDbl(mskMisc.Text) - CDbl(mskDisc.Text), CInt(Session("No_Decimals")))
                 Else
                     mskRetainer.Text = FormatCurrency(CDbl(txtClientRetainer.Text) + CDbl(txtRetAva.Text), CInt(Session("No_Decimals")))
                 End If

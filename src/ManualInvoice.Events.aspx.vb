@@ -236,7 +236,7 @@ Partial Public Class ManualInvoice
 
     Public Sub do_Edit(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles grdManualInv.EditCommand
         grdManualInv.ShowFooter = False
-        grdManualInv.EditItemIndex = CType(e.Item.ItemIndex, Integer)
+        grdManualInv.EditItemIndex = e.Item.ItemIndex
         grdManualInv.Columns.Item(1).Visible = False
         fp_PopulateManualInvoiceGrid(grdManualInv.CurrentPageIndex, False)
 

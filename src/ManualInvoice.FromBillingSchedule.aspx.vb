@@ -142,7 +142,7 @@ Partial Public Class ManualInvoice
                 fb_ExpFlag(0) = True
             End If
 
-            mymyTableNewRow("Amount") = CDbl(ld_BSAmount)
+            mymyTableNewRow("Amount") = ld_BSAmount
             mymyTableNewRow("PercentComplete") = System.DBNull.Value
             mymyTableNewRow("Taxpercent") = ld_BSTax
             mymyTableNewRow("TaxAmt") = ld_BSAmtPercentComplRunTot
@@ -162,7 +162,7 @@ Partial Public Class ManualInvoice
             InvoiceItemTaxRates(i_ArrayNum) = (ld_BSTax)
             InvoiceItemTaxAmounts(i_ArrayNum) = (ld_BSAmtPercentComplRunTot)
             InvoiceItemTotals(i_ArrayNum) = (ld_BSAmount + ld_BSAmtPercentComplRunTot)
-            fd_MIPercentCompleteToTal(i_ArrayNum) = CDbl(ld_BSAmount)
+            fd_MIPercentCompleteToTal(i_ArrayNum) = ld_BSAmount
 
             i_ArrayNum = i_ArrayNum + 1
             ' Both counters point at the next free slot (1) for the lines added next.

@@ -170,7 +170,7 @@ Partial Class ManualInvoice
             ' Both counters end one past the last used index.
             fi_LastRowNum = i + 1
             fi_RowNum = i + 1
-            i = CInt(i) + 1
+            i = i + 1
             myTable.Rows.Add(row)
         Loop
         ' The reader is closed before the same command and connection run the expense query.
@@ -361,7 +361,7 @@ Partial Class ManualInvoice
 
             fi_LastRowNum = i + 1
             fi_RowNum = i + 1
-            i = CInt(i) + 1
+            i = i + 1
             myTable.Rows.Add(rowExp)
         Loop
         dReader.Close()
@@ -425,7 +425,7 @@ Partial Class ManualInvoice
 
             fi_LastRowNum = i + 1
             fi_RowNum = i + 1
-            i = CInt(i) + 1
+            i = i + 1
             myTable.Rows.Add(rowPrevTM)
 
         End If

@@ -90,7 +90,7 @@ Partial Public Class ManualInvoice
             If dtrManualInv("PercentComplete") & "" <> "" Then row2("PercentComplete") = CDbl(dtrManualInv("PercentComplete") & "")
             row2("Taxpercent") = 0
             row2("TaxAmt") = 0
-            row2("TotalAmt") = CDbl(dblMITot)
+            row2("TotalAmt") = dblMITot
             row2("ArrayNum") = lngRowNum
             row2("ExpFlag") = 0
             row2("ManInvItemID") = dtrManualInv("ActivityID") & ""
@@ -201,7 +201,7 @@ Partial Public Class ManualInvoice
             row2("Description") = dtrManualInv2("BEDescription") & ""
             If dblMIAmt <> 0 Then row2("Amount") = CStr(dblMIAmt)
             If dtrManualInv2("PercentComplete") & "" <> "" Then row2("PercentComplete") = CDbl(dtrManualInv2("PercentComplete") & "")
-            row2("Taxpercent") = CDbl(dblMIRate)
+            row2("Taxpercent") = dblMIRate
             row2("TaxAmt") = dblMITaxAmt
             If dblMIAmt <> 0 Then row2("TotalAmt") = CStr(dblMITot)
             row2("ArrayNum") = lngRowNum

@@ -141,9 +141,9 @@ Partial Public Class ManualInvoice
     ''' raises an exception.
     ''' </summary>
     Private Sub fp_SetDateToToday(ByVal ddMM As DropDownList, ByVal ddDD As DropDownList, ByVal ddYY As DropDownList)
-        ddMM.SelectedValue = CInt(Today.Month).ToString
-        ddDD.SelectedValue = CInt(Today.Day).ToString
-        ddYY.SelectedValue = CInt(Today.Year).ToString
+        ddMM.SelectedValue = Today.Month.ToString
+        ddDD.SelectedValue = Today.Day.ToString
+        ddYY.SelectedValue = Today.Year.ToString
     End Sub
 
     Private Sub fp_FillInvCombo()
@@ -289,16 +289,16 @@ Partial Public Class ManualInvoice
             lblClient.Text = Session("Clientaddress") & ""
             txtClientRetainer.Text = Session("MIClientRet") & ""
             txtRetAva.Text = Session("MIProjRetAva") & ""
-            ddMonth.SelectedValue = CInt(Today.Month).ToString
-            ddday.SelectedValue = CInt(Today.Day).ToString
-            ddYear.SelectedValue = CInt(Today.Year).ToString
+            ddMonth.SelectedValue = Today.Month.ToString
+            ddday.SelectedValue = Today.Day.ToString
+            ddYear.SelectedValue = Today.Year.ToString
             Try
-                ddTEDayFrom.SelectedValue = CInt(ldt_From.Day).ToString
-                ddTEMonthFrom.SelectedValue = CInt(ldt_From.Month).ToString
-                ddTEYearFrom.SelectedValue = CInt(ldt_From.Year).ToString
-                ddTEDayTo.SelectedValue = CInt(ldt_TO.Day).ToString
-                ddTEMonthTo.SelectedValue = CInt(ldt_TO.Month).ToString
-                ddTEYearTo.SelectedValue = CInt(ldt_TO.Year).ToString
+                ddTEDayFrom.SelectedValue = ldt_From.Day.ToString
+                ddTEMonthFrom.SelectedValue = ldt_From.Month.ToString
+                ddTEYearFrom.SelectedValue = ldt_From.Year.ToString
+                ddTEDayTo.SelectedValue = ldt_TO.Day.ToString
+                ddTEMonthTo.SelectedValue = ldt_TO.Month.ToString
+                ddTEYearTo.SelectedValue = ldt_TO.Year.ToString
             Catch ex As Exception
 
             End Try
@@ -334,12 +334,12 @@ Partial Public Class ManualInvoice
             If UBound(astr) > 0 Then
                 Dim ldt_From As Date = CDate(astr(0))
                 Dim ldt_TO As Date = CDate(astr(1))
-                ddTEDayFrom.SelectedValue = CInt(ldt_From.Day).ToString
-                ddTEMonthFrom.SelectedValue = CInt(ldt_From.Month).ToString
-                ddTEYearFrom.SelectedValue = CInt(ldt_From.Year).ToString
-                ddTEDayTo.SelectedValue = CInt(ldt_TO.Day).ToString
-                ddTEMonthTo.SelectedValue = CInt(ldt_TO.Month).ToString
-                ddTEYearTo.SelectedValue = CInt(ldt_TO.Year).ToString
+                ddTEDayFrom.SelectedValue = ldt_From.Day.ToString
+                ddTEMonthFrom.SelectedValue = ldt_From.Month.ToString
+                ddTEYearFrom.SelectedValue = ldt_From.Year.ToString
+                ddTEDayTo.SelectedValue = ldt_TO.Day.ToString
+                ddTEMonthTo.SelectedValue = ldt_TO.Month.ToString
+                ddTEYearTo.SelectedValue = ldt_TO.Year.ToString
             End If
         Catch ex As Exception
             'Error
@@ -360,7 +360,7 @@ Partial Public Class ManualInvoice
         txtInv.Attributes.Add("InvNoWithBraces", ls_newInvNum)
         'remove {} from Invoice Number
         ls_newInvNum = Replace(Replace(ls_newInvNum, "{", ""), "}", "")
-        txtInv.Text = CStr(ls_newInvNum)
+        txtInv.Text = ls_newInvNum
 
         Session("CustomInvoiceNumber") = False
 

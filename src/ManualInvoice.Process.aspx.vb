@@ -482,19 +482,19 @@ Partial Public Class ManualInvoice
 
         Select Case pControlName
             Case "calTotalAmt_Misc"
-                If Trim(CStr(mskMisc.Text)) = "" Then mskMisc.Text = 0
+                If Trim(mskMisc.Text) = "" Then mskMisc.Text = 0
                 mskMisc.Text = FormatCurrency(mskMisc.Text,,,,)
             Case "calTotalAmt_Disc"
-                If Trim(CStr(mskDisc.Text)) = "" Then mskDisc.Text = 0
+                If Trim(mskDisc.Text) = "" Then mskDisc.Text = 0
                 mskDisc.Text = FormatCurrency(mskDisc.Text,,,,)
             Case "calTotalAmt_Retainer"
-                If Trim(CStr(mskRetainer.Text)) = "" Then mskRetainer.Text = 0
+                If Trim(mskRetainer.Text) = "" Then mskRetainer.Text = 0
                 mskRetainer.Text = FormatCurrency(mskRetainer.Text,,,,)
             Case "calTotalAmt_PaidToday"
-                If Trim(CStr(mskPaidToday.Text)) = "" Then mskPaidToday.Text = 0
+                If Trim(mskPaidToday.Text) = "" Then mskPaidToday.Text = 0
                 mskPaidToday.Text = FormatCurrency(mskPaidToday.Text,,,,)
             Case "calTotalAmt_Retainage"
-                If Trim(CStr(txtRetainage.Text)) = "" Then txtRetainage.Text = 0
+                If Trim(txtRetainage.Text) = "" Then txtRetainage.Text = 0
                 txtRetainage.Text = FormatCurrency(txtRetainage.Text)
         End Select
 

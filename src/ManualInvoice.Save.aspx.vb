@@ -47,14 +47,14 @@ Partial Public Class ManualInvoice
                 'calculate totals from grid
                 If grdManualInv.EditItemIndex <> -1 Then
                     strPerComp = "0"
-                    strAmount = CStr(CType(e.Item.FindControl("txtEditAmount"), TextBox).Text) & ""
+                    strAmount = CType(e.Item.FindControl("txtEditAmount"), TextBox).Text & ""
                     ' The edit fields are not parsed here. fp_Save has already converted them and
                     ' replaced non-numeric text before calling this routine, and an empty value
                     ' becomes 0 so CDbl does not fail.
                     If strAmount = gc_EmptyString Then
                         strAmount = "0"
                     End If
-                    strTaxPerc = CStr(CType(e.Item.FindControl("txtEditTaxPerc"), TextBox).Text) & ""
+                    strTaxPerc = CType(e.Item.FindControl("txtEditTaxPerc"), TextBox).Text & ""
                     If strTaxPerc = gc_EmptyString Then
                         strTaxPerc = "0"
                     End If
@@ -87,10 +87,10 @@ Partial Public Class ManualInvoice
                     ' the example above it holds 500.
                     fd_MIPercentCompleteToTal(idx) = CDbl(strPerComp)
                     'assign passed values to their array positions
-                    fs_MIDescription(idx) = CStr(CType(e.Item.FindControl("txtEditDescription"), TextBox).Text)
-                    fs_ItemID(idx) = CStr(CType(e.Item.FindControl("txtEditItemID"), TextBox).Text) & ""
-                    InvoiceItemAmounts(idx) = CStr(CType(e.Item.FindControl("txtEditAmount"), TextBox).Text)
-                    fs_PercentComplete(idx) = CStr(CType(e.Item.FindControl("txtEditPercentComplete"), TextBox).Text)
+                    fs_MIDescription(idx) = CType(e.Item.FindControl("txtEditDescription"), TextBox).Text
+                    fs_ItemID(idx) = CType(e.Item.FindControl("txtEditItemID"), TextBox).Text & ""
+                    InvoiceItemAmounts(idx) = CType(e.Item.FindControl("txtEditAmount"), TextBox).Text
+                    fs_PercentComplete(idx) = CType(e.Item.FindControl("txtEditPercentComplete"), TextBox).Text
                     InvoiceItemTaxRates(idx) = CDbl(strTaxPerc)
                     InvoiceItemTaxAmounts(idx) = CDbl(strTaxAmt) 'keep for calc's only
                     InvoiceItemTotals(idx) = strtotAmt
@@ -129,11 +129,11 @@ Partial Public Class ManualInvoice
 
                     strPerComp = "0"
                     ' The amount is read after the check above, so it is numeric or empty.
-                    strAmount = CStr(CType(e.Item.FindControl("txtNewAmount"), TextBox).Text) & ""
+                    strAmount = CType(e.Item.FindControl("txtNewAmount"), TextBox).Text & ""
                     If strAmount = gc_EmptyString Then
                         strAmount = "0"
                     End If
-                    strTaxPerc = CStr(CType(e.Item.FindControl("txtNewTaxPerc"), TextBox).Text) & ""
+                    strTaxPerc = CType(e.Item.FindControl("txtNewTaxPerc"), TextBox).Text & ""
                     If strTaxPerc = gc_EmptyString Then
                         strTaxPerc = "0"
                     End If
@@ -158,10 +158,10 @@ Partial Public Class ManualInvoice
                     InvoiceItemTotals(idx) = CDbl(strtotAmt)
                     fd_MIPercentCompleteToTal(idx) = CDbl(strPerComp)
                     'assign passed values to their array positions
-                    fs_MIDescription(idx) = CStr(CType(e.Item.FindControl("txtNewDescription"), TextBox).Text)
-                    fs_ItemID(idx) = CStr(CType(e.Item.FindControl("txtNewItemID"), TextBox).Text) & ""
-                    InvoiceItemAmounts(idx) = CStr(CType(e.Item.FindControl("txtNewAmount"), TextBox).Text)
-                    fs_PercentComplete(idx) = CStr(CType(e.Item.FindControl("txtNewPercentComplete"), TextBox).Text)
+                    fs_MIDescription(idx) = CType(e.Item.FindControl("txtNewDescription"), TextBox).Text
+                    fs_ItemID(idx) = CType(e.Item.FindControl("txtNewItemID"), TextBox).Text & ""
+                    InvoiceItemAmounts(idx) = CType(e.Item.FindControl("txtNewAmount"), TextBox).Text
+                    fs_PercentComplete(idx) = CType(e.Item.FindControl("txtNewPercentComplete"), TextBox).Text
                     InvoiceItemTaxRates(idx) = CDbl(strTaxPerc)
                     InvoiceItemTaxAmounts(idx) = CDbl(strTaxAmt) 'keep for calc's only
                     ' This overwrites the numeric total stored above with the string form of the

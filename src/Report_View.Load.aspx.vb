@@ -269,7 +269,7 @@ Partial Public Class Report_View
         ' Once exactly 10 slots hold reports, the five lowest-index (oldest) ones are closed. For
         ' example, with 12 slots where slots 2 and 4 are empty, slots 0, 1, 3, 5 and 6 are closed,
         ' and the new report goes into slot 12.
-        If CInt(numOpenReports) = 10 Then
+        If numOpenReports = 10 Then
             fp_RemoveSessionArray(ReportObjects, 5)
         End If
 
@@ -288,7 +288,7 @@ Partial Public Class Report_View
         For i = 0 To sArray.Count - 1
             ' pLimit is decremented only for slots that held a report, so empty slots do not count
             ' toward the number closed. Because it is ByRef, the caller's argument is changed too.
-            If CInt(pLimit) <> 0 Then
+            If pLimit <> 0 Then
                 Dim cachedReport As CrystalDecisions.CrystalReports.Engine.ReportDocument
                 cachedReport = CType(sArray(i), CrystalDecisions.CrystalReports.Engine.ReportDocument)
 

@@ -1729,18 +1729,18 @@ Partial Class Reviewer
             Str_Settings = CType(Session("TERevViewBy"), Integer)
 
             ' A From or To value containing " .| " would shift every later field on reload.
-            Str_Settings = CStr(Str_Settings) + " .| " + Session("TERevEmpFrom")
-            Str_Settings = CStr(Str_Settings) + " .| " + Session("TERevEmpTo")
-            Str_Settings = CStr(Str_Settings) + " .| " + Session("TERevDateFrom")
-            Str_Settings = CStr(Str_Settings) + " .| " + Session("TERevDateTo")
-            Str_Settings = CStr(Str_Settings) + " .| " + Session("TERevddRows")
+            Str_Settings = Str_Settings + " .| " + Session("TERevEmpFrom")
+            Str_Settings = Str_Settings + " .| " + Session("TERevEmpTo")
+            Str_Settings = Str_Settings + " .| " + Session("TERevDateFrom")
+            Str_Settings = Str_Settings + " .| " + Session("TERevDateTo")
+            Str_Settings = Str_Settings + " .| " + Session("TERevddRows")
 
-            Str_Settings = CStr(Str_Settings) + " .| " + CStr(CInt(chkApprovedOnly.Checked))
-            Str_Settings = CStr(Str_Settings) + " .| " + CStr(CInt(chkUnApprovedOnly.Checked))
-            Str_Settings = CStr(Str_Settings) + " .| " + CStr(CInt(chkSubmittedOnly.Checked))
-            Str_Settings = CStr(Str_Settings) + " .| " + CStr(CInt(chkUnSubmittedOnly.Checked))
-            Str_Settings = CStr(Str_Settings) + " .| " + CStr(CInt(chkBilledOnly.Checked))
-            Str_Settings = CStr(Str_Settings) + " .| " + CStr(CInt(chkUnBilledOnly.Checked))
+            Str_Settings = Str_Settings + " .| " + CStr(CInt(chkApprovedOnly.Checked))
+            Str_Settings = Str_Settings + " .| " + CStr(CInt(chkUnApprovedOnly.Checked))
+            Str_Settings = Str_Settings + " .| " + CStr(CInt(chkSubmittedOnly.Checked))
+            Str_Settings = Str_Settings + " .| " + CStr(CInt(chkUnSubmittedOnly.Checked))
+            Str_Settings = Str_Settings + " .| " + CStr(CInt(chkBilledOnly.Checked))
+            Str_Settings = Str_Settings + " .| " + CStr(CInt(chkUnBilledOnly.Checked))
 
 
             gf_WriteSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "TEREV_Setting", Str_Settings, True, lstr_User)

@@ -241,7 +241,7 @@ Partial Class TimeEntryPage
         ' which use them.
         obj_GetDataTable.CurrentUserLoggedIn = CStr(Session("gs_UserID"))
         obj_GetDataTable.EmpFilter = CStr(Session("gs_EmpFilter"))
-        obj_GetDataTable.FiltersONOFF = CBool(Me.chkFilters.Checked)
+        obj_GetDataTable.FiltersONOFF = Me.chkFilters.Checked
         ' Project lookups show the ID and the name joined by " |. ".
         obj_GetDataTable.ProjectFieldNames = "ProjectID + ' |. ' + ProjectName"
         If Session("MaximumRecords") IsNot Nothing Then

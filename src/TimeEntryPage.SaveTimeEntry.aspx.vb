@@ -219,8 +219,8 @@ Partial Class TimeEntryPage
 
 
         If ddStartTime.Visible = True Then
-            TimeEntry.StartTime = CStr(Now.ToShortDateString & " " & ddStartTime.SelectedItem.Text).ToString
-            TimeEntry.StopTime = CStr(Now.ToShortDateString & " " & ddStopTime.SelectedItem.Text).ToString
+            TimeEntry.StartTime = Now.ToShortDateString & " " & ddStartTime.SelectedItem.Text
+            TimeEntry.StopTime = Now.ToShortDateString & " " & ddStopTime.SelectedItem.Text
         Else
             TimeEntry.StartTime = Nothing
             TimeEntry.StopTime = Nothing

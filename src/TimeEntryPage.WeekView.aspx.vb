@@ -139,7 +139,7 @@ Partial Public Class TimeEntryPage
         Session("PreviousTEIDCol") = lgCol
         Session("PreviousRow") = lgRow
         ' The cell's color is saved before it is overwritten so the next click can restore it.
-        Session("PreviousCellColor") = CType(gridTE.Items(lgRow).Cells(lgCol - 1).BackColor, System.Drawing.Color)
+        Session("PreviousCellColor") = gridTE.Items(lgRow).Cells(lgCol - 1).BackColor
 
         gridTE.Items(lgRow).Cells(lgCol - 1).BackColor = System.Drawing.Color.FromArgb(254, 230, 140)
         gridTE.Items(lgRow).Cells(lgCol + 1).BackColor = System.Drawing.Color.FromArgb(254, 230, 140)
@@ -208,7 +208,7 @@ Partial Public Class TimeEntryPage
         l_dtTemp.Columns.Add("LineTotal")
 
         Dim lgCurrentDay As Int16
-        lgCurrentDay = CInt(Weekday(pTempDateFrom))
+        lgCurrentDay = Weekday(pTempDateFrom)
         ' Headers go on the third column of each day group, e.g. "(Mon-5)", with the day name in
         ' the current culture.
         gridTE.Columns(3).HeaderText = "(" & pTempDateFrom.ToString("ddd", System.Globalization.CultureInfo.CurrentCulture) & "-" & pTempDateFrom.Day & ")"

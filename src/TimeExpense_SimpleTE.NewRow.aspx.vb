@@ -212,7 +212,7 @@ Partial Public Class TimeExpense_SimpleTE
         Dim lc_Timecard As TimeEntry
 
         ' Only the JET provider uses the Access dialect; any other provider is treated as SQL.
-        If (CType(Session("gs_DataProvider").ToString.ToUpper(), String) = "JET") Then
+        If (Session("gs_DataProvider").ToString.ToUpper() = "JET") Then
             lc_Timecard = New TimeEntry(CType(Session("cnGlobal"), OleDbConnection), BQENUMS.DORVEDOR_DataBaseType.MSAccess)
         Else
             lc_Timecard = New TimeEntry(CType(Session("cnGlobal"), OleDbConnection), BQENUMS.DORVEDOR_DataBaseType.SQL)

@@ -66,7 +66,7 @@ Partial Class Mobile_mExpViewer
         Dim dtToday As DateTime
 
 
-        dtToday = CDate(System.DateTime.Today)
+        dtToday = System.DateTime.Today
 
         strDateFilter = gf_ConvertDateToString(dtToday.Day, dtToday.Month, dtToday.Year)
 

@@ -630,7 +630,7 @@ Public Module mdlGProc
         Dim adaptor As New OleDb.OleDbDataAdapter(SQL, pcnGlobal)
         Dim ds As New DataSet()
         Dim datatable As New DataTable()
-        Dim lStartRow As Int16 = CType(pCurrentPage * pPageSize, Int16)
+        Dim lStartRow As Int16 = pCurrentPage * pPageSize
 
         Try
 

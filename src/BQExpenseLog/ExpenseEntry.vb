@@ -644,7 +644,7 @@ Public Class ExpenseEntry
         Dim strResult As String
         Try
             strSQL = "SELECT NoTax FROM Project WHERE ProjectID='" & fp_SqlText(strProjectID.Trim) & "';"
-            strResult = CType(GeneralProcedures.gf_ExecuteQueryScalar(strSQL, Me._Connection), String)
+            strResult = GeneralProcedures.gf_ExecuteQueryScalar(strSQL, Me._Connection)
             '-1 = True which means it is tax exempted.
             If CDbl(strResult) = 0 Then
                 Return False
@@ -1289,7 +1289,7 @@ Public Class ExpenseEntry
                 CalcChg_Amt = li_MarkupAmt
             Else
                 li_Tax_Amt = CDec(li_MarkupAmt * (pTax1 + pTax2 + pTax3))
-                CalcChg_Amt = CDec(li_MarkupAmt + li_Tax_Amt)
+                CalcChg_Amt = li_MarkupAmt + li_Tax_Amt
 
                 ' Session("No_Decimals") sets the number of decimal places.
                 CalcChg_Amt = CDec(Math.Round(CalcChg_Amt, HttpContext.Current.Session("No_Decimals"), MidpointRounding.AwayFromZero))
@@ -1694,7 +1694,7 @@ Public Class ExpenseEntry
                 End If
             End If
             ''Just read the result
-            Dim ls_Result As String = CType(GeneralProcedures.gf_ExecuteQueryScalar(ls_AddandMkpAndTax, Me._Connection), String)
+            Dim ls_Result As String = GeneralProcedures.gf_ExecuteQueryScalar(ls_AddandMkpAndTax, Me._Connection)
 
             If ls_Result <> "" Then
                 ManageLoss = CType(ls_Result, Double)
@@ -1728,7 +1728,7 @@ Public Class ExpenseEntry
                 End If
 
                 ''Just read the result
-                Dim ls_Result As String = CType(GeneralProcedures.gf_ExecuteQueryScalar(ls_AddandMkpAndTax, Me._Connection), String)
+                Dim ls_Result As String = GeneralProcedures.gf_ExecuteQueryScalar(ls_AddandMkpAndTax, Me._Connection)
                 If ls_Result <> "" Then
                     ManageLoss = CType(ls_Result, Double)
                 Else
@@ -1745,7 +1745,7 @@ Public Class ExpenseEntry
 
                 End If
                 ''Just read the result
-                Dim ls_Result As String = CType(GeneralProcedures.gf_ExecuteQueryScalar(ls_AddandMkpAndTax, Me._Connection), String)
+                Dim ls_Result As String = GeneralProcedures.gf_ExecuteQueryScalar(ls_AddandMkpAndTax, Me._Connection)
 
                 If ls_Result <> "" Then
                     ManageLoss = CType(ls_Result, Double)
