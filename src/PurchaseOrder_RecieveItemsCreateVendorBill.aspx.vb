@@ -681,8 +681,7 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
             Session("PORIDateMonth") = cmbMonth.SelectedValue
             Session("PORIDateYear") = cmbYear.SelectedValue
         End If
-        Dim sRetDate As String = gf_ConvertDateToString(Session("PORIDateDay"), Session("PORIDateMonth"), Session("PORIDateYear"))
-        Return sRetDate
+        Return gf_ConvertDateToString(Session("PORIDateDay"), Session("PORIDateMonth"), Session("PORIDateYear"))
     End Function
 
     ''' <summary>
@@ -927,8 +926,7 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
         Try
             Dim strPOInfoSQL As String = ""
             strPOInfoSQL = "Select " & returnField & " from " & tbl & " where " & pID & "='" & ff_SqlText(value) & "'"
-            Dim billStatus As String = gf_ExecuteQueryScalar(strPOInfoSQL, Session("cnGlobal"))
-            Return billStatus
+            Return gf_ExecuteQueryScalar(strPOInfoSQL, Session("cnGlobal"))
 
         Catch ex As Exception
 

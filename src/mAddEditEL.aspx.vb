@@ -1058,8 +1058,7 @@ Public Class mAddEditEL
 
         'Only update when the date is after the closing date
         If CDate(strDate) > Session("gs_ClosingDate") Then
-            Dim blnTemp As Boolean = objELItem.UpdateExpenseEntry()
-            Return blnTemp
+            Return objELItem.UpdateExpenseEntry()
         Else
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(System.Web.UI.Page), "Alert Message", "<script language=Javascript> alert('Expense Entry with date prior to the closing date cannot be updated.'); </script>")
         End If

@@ -243,8 +243,7 @@ Public Class GetDataTables
             _ssql = _ssql & " ORDER BY Employee.EmployeeID ASC "
         End If
 
-        Dim dt As DataTable = gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
-        Return dt
+        Return gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
     End Function
 
     ''' <summary>
@@ -345,8 +344,7 @@ Public Class GetDataTables
             _ssql += " ORDER BY Project.ProjectID ASC "
         End If
 
-        Dim dt As DataTable = gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
-        Return dt
+        Return gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
     End Function
 
     Private Function GetExpenses(Optional ByVal pCallingPage As BQENUMS.DORVEDOR_CallingPage = BQENUMS.DORVEDOR_CallingPage.NotApplicable) As DataTable
@@ -715,8 +713,7 @@ Public Class GetDataTables
                 _ssql += " ORDER BY ID ASC "
             End If
 
-            Dim dt As DataTable = gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
-            Return dt
+            Return gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
 
         Catch ex As Exception
             gp_ExceptionHandler(ex)
@@ -800,8 +797,7 @@ Public Class GetDataTables
             _ssql += " ORDER BY Project.ProjectID ASC "
         End If
 
-        Dim dt As DataTable = gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
-        Return dt
+        Return gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
     End Function
 
     Private Function GetActivities(Optional ByVal pCallingPage As BQENUMS.DORVEDOR_CallingPage = BQENUMS.DORVEDOR_CallingPage.NotApplicable) As DataTable
@@ -900,8 +896,7 @@ Public Class GetDataTables
             End If
         End If
 
-        Dim dt As DataTable = gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
-        Return dt
+        Return gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
     End Function
 
     Private Function GetItems() As DataTable
@@ -996,8 +991,7 @@ Public Class GetDataTables
 
         _ssql += ";"
 
-        Dim dt As DataTable = gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
-        Return dt
+        Return gf_GetDataTable(_Connection, _ssql, 0, 10, _MaximumRecords, True)
     End Function
 
 #End Region
@@ -1008,35 +1002,25 @@ Public Class GetDataTables
         _Status = Status
         _CallingPage = pCallingPage
         If TableName = BQENUMS.DORVEDOR_TableName.Activities Then
-            Dim dt As DataTable = GetActivities(_CallingPage)
-            Return dt
+            Return GetActivities(_CallingPage)
         ElseIf TableName = BQENUMS.DORVEDOR_TableName.Employees Then
-            Dim dt As DataTable = GetEmpVenData("E", _CallingPage)
-            Return dt
+            Return GetEmpVenData("E", _CallingPage)
         ElseIf TableName = BQENUMS.DORVEDOR_TableName.EmpVen Then
-            Dim dt As DataTable = GetEmpVenData("EV", _CallingPage)
-            Return dt
+            Return GetEmpVenData("EV", _CallingPage)
         ElseIf TableName = BQENUMS.DORVEDOR_TableName.Expenses Then
-            Dim dt As DataTable = GetExpenses(_CallingPage)
-            Return dt
+            Return GetExpenses(_CallingPage)
         ElseIf TableName = BQENUMS.DORVEDOR_TableName.Projects Then
-            Dim dt As DataTable = GetProjects()
-            Return dt
+            Return GetProjects()
         ElseIf TableName = BQENUMS.DORVEDOR_TableName.Vendors Then
-            Dim dt As DataTable = GetEmpVenData("V", _CallingPage)
-            Return dt
+            Return GetEmpVenData("V", _CallingPage)
         ElseIf TableName = BQENUMS.DORVEDOR_TableName.Items Then
-            Dim dt As DataTable = GetItems()
-            Return dt
+            Return GetItems()
         ElseIf TableName = BQENUMS.DORVEDOR_TableName.ControlActivity Then
-            Dim dt As DataTable = GetControlActivities(_CallingPage)
-            Return dt
+            Return GetControlActivities(_CallingPage)
         ElseIf TableName = BQENUMS.DORVEDOR_TableName.ControlExpenses Then
-            Dim dt As DataTable = GetControlExpenses(_CallingPage)
-            Return dt
+            Return GetControlExpenses(_CallingPage)
         ElseIf TableName = BQENUMS.DORVEDOR_TableName.ControlProject Then
-            Dim dt As DataTable = GetControlProject(_CallingPage)
-            Return dt
+            Return GetControlProject(_CallingPage)
         End If
         Return Nothing
     End Function
