@@ -330,7 +330,7 @@ Partial Public Class ExpenseLogPage2
             Dim lngRowsCount As Integer = .Items.Count
 
             Dim strStatus As String
-            Dim lngApprovalStatus As String
+            Dim strApprovalStatus As String
 
             ' Cell 11 equal to "No" shows the row in red. Otherwise, cell 13 equal to "N", "L" or
             ' an empty cell (rendered as "&nbsp;") shows it in black, and any other status in
@@ -343,9 +343,9 @@ Partial Public Class ExpenseLogPage2
                     .Items(ictr).ForeColor = Color.Red
                 Else
 
-                    lngApprovalStatus = .Items(ictr).Cells(13).Text
+                    strApprovalStatus = .Items(ictr).Cells(13).Text
 
-                    If lngApprovalStatus = "N" Or lngApprovalStatus = "L" Or lngApprovalStatus = "&nbsp;" Then
+                    If strApprovalStatus = "N" Or strApprovalStatus = "L" Or strApprovalStatus = "&nbsp;" Then
                         .Items(ictr).ForeColor = Color.Black
                     Else
                         .Items(ictr).ForeColor = Color.Blue

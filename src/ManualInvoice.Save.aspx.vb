@@ -350,18 +350,18 @@ Partial Public Class ManualInvoice
 
         Try
             'attach refresh warning message only if data was retrieved and user proceeds to refresh the data
-            Dim intDataShown As Boolean
+            Dim blnDataShown As Boolean
             'non-zero values are accepted only because of a timing problem
             'cases were encountered where an exception occurred when accessing the dollar amount during delete operations
             If lblTotal.Text = gc_EmptyString OrElse Not (CDbl(lblTotal.Text) > 0) Then
-                intDataShown = False
+                blnDataShown = False
             Else
-                intDataShown = True
+                blnDataShown = True
             End If
 
             ' The confirmation is attached only when the invoice shows a positive total and no
             ' previous invoice is selected.
-            If intDataShown = True And fb_WarningDisplayed = False And ddPrevInvoice.Text.Trim = gc_EmptyString Then
+            If blnDataShown = True And fb_WarningDisplayed = False And ddPrevInvoice.Text.Trim = gc_EmptyString Then
                 ' note that the following message is referenced in time_and_expense.js - displayConfirmationMessage routine
                 sConfirmationMessage = _
                     "Creating a Manual Invoice from Time and Expense data will\n" & _

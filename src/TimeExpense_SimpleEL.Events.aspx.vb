@@ -322,7 +322,7 @@ Partial Public Class TimeExpense_SimpleEL : Inherits System.Web.UI.Page
     Private Sub fp_FloodDateInGrid()
         Dim tsFirstDate As String = WebSuite.mdlGProc.gf_ConvertDateToString(Me.ddDay.SelectedValue, Me.ddMonth.SelectedValue, Me.ddYear.SelectedValue)
         Dim tsStartDate As String = ""
-        Dim dtToday As String = GetDateFilter("", CDate(tsFirstDate), False, tsStartDate, "")
+        Dim strDateFilter As String = GetDateFilter("", CDate(tsFirstDate), False, tsStartDate, "")
         Try
             ' If no start date comes back, the headers keep their previous text. Any error is
             ' swallowed.

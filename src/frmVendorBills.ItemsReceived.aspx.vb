@@ -158,8 +158,8 @@ Partial Public Class frmVendorBills
 
             Next
             ' Holds the VendorBillID text returned for the bill number, despite the Int prefix.
-            Dim intVBID As String = gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & Replace(Me.txtBillNo.Text, "'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection))
-            Call fp_fillGrid(intVBID)
+            Dim strVBID As String = gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & Replace(Me.txtBillNo.Text, "'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection))
+            Call fp_fillGrid(strVBID)
         Catch ex As Exception
 
         End Try
