@@ -1245,10 +1245,10 @@ ProjectSkiped:
                                     If decExpenseTax > CDec(dblMETCeil) Then _
                                            decExpenseTax = CDec(dblMETCeil)
                                 End If
-                                drDataRow("MainExpenseTaxAmt") = FormatNumber(decExpenseTax, Session("No_Decimals")).ToString
-                                drDataRow("MainServiceTaxAmt") = FormatNumber(decMainServiceTax, Session("No_Decimals")).ToString
+                                drDataRow("MainExpenseTaxAmt") = FormatNumber(decExpenseTax, Session("No_Decimals"))
+                                drDataRow("MainServiceTaxAmt") = FormatNumber(decMainServiceTax, Session("No_Decimals"))
 
-                                drDataRow("AmtNextDue") = FormatNumber(decPercAmt + decExpenseTax + decMainServiceTax, Session("No_Decimals")).ToString
+                                drDataRow("AmtNextDue") = FormatNumber(decPercAmt + decExpenseTax + decMainServiceTax, Session("No_Decimals"))
 
                                 Dim decSSTPct As Double
 

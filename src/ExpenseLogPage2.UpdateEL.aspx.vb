@@ -85,7 +85,7 @@ Partial Public Class ExpenseLogPage2
 
         If lcELID.Trim = "" And pIsExisting Then
             lcErrorFound = True
-            lcError &= "Lost pointer to record. Select data again from grid." & Chr(13) & Chr(10)
+            lcError &= "Lost pointer to record. Select data again from grid." & vbCrLf
         End If
 
         Dim lcLockMessage As String = ""
@@ -379,7 +379,7 @@ Partial Public Class ExpenseLogPage2
         Catch ex As Exception
             If txtELTax1.Text.Trim <> "" AndAlso Not IsNumeric(gf_ConvertUSNumToGlobalDecimal(txtELTax1.Text)) Then
                 lcErrorFound = True
-                lcError &= "Invalid value for Tax field." & Chr(13) & Chr(10)
+                lcError &= "Invalid value for Tax field." & vbCrLf
             End If
         End Try
 
@@ -456,7 +456,7 @@ Partial Public Class ExpenseLogPage2
         Catch ex As Exception
             If txtELTax2.Text.Trim <> "" AndAlso Not IsNumeric(gf_ConvertUSNumToGlobalDecimal(txtELTax2.Text)) Then
                 lcErrorFound = True
-                lcError &= "Invalid value for Tax field." & Chr(13) & Chr(10)
+                lcError &= "Invalid value for Tax field." & vbCrLf
             End If
         End Try
 
@@ -529,7 +529,7 @@ Partial Public Class ExpenseLogPage2
         Catch ex As Exception
             If txtELTax3.Text.Trim <> "" AndAlso Not IsNumeric(gf_ConvertUSNumToGlobalDecimal(txtELTax3.Text)) Then
                 lcErrorFound = True
-                lcError &= "Invalid value for Tax field." & Chr(13) & Chr(10)
+                lcError &= "Invalid value for Tax field." & vbCrLf
             End If
         End Try
 
@@ -592,10 +592,10 @@ Partial Public Class ExpenseLogPage2
 
         Catch ex As OverflowException
             lcErrorFound = True
-            lcError &= "Value is too large for Mark Up field." & Chr(13) & Chr(10)
+            lcError &= "Value is too large for Mark Up field." & vbCrLf
         Catch ex As InvalidCastException
             lcErrorFound = True
-            lcError &= "Invalid value for Mark Up field." & Chr(13) & Chr(10)
+            lcError &= "Invalid value for Mark Up field." & vbCrLf
         End Try
 
         'Check if Expense Sheet available, else proceed normally
@@ -870,7 +870,7 @@ Partial Public Class ExpenseLogPage2
 
                         Catch ex As OverflowException
                             lcErrorFound = True
-                            lcError &= "Value is too large for Cost Rate field." & Chr(13) & Chr(10)
+                            lcError &= "Value is too large for Cost Rate field." & vbCrLf
                         End Try
 
                     ElseIf Session("PreviousExpID") <> lcExpID OrElse Session("PreviousEmpID") <> lcEmployeeID Then
@@ -928,7 +928,7 @@ Partial Public Class ExpenseLogPage2
 
                 Catch ex As OverflowException
                     lcErrorFound = True
-                    lcError &= "Value is too large for Cost Rate field." & Chr(13) & Chr(10)
+                    lcError &= "Value is too large for Cost Rate field." & vbCrLf
                 End Try
 
             End If
