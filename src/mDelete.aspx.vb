@@ -37,7 +37,10 @@ Partial Class mDelete
             oTimeEntry = New DORVEDOR_TimeEntry.TimeEntry(Session("cnGlobal"), BQENUMS.DORVEDOR_DataBaseType.SQL)
         End If
 
-        Call oTimeEntry.DeleteTimeEntry(sID)
+        ' Only the signed-in employee's own entries, as the viewer lists them.
+        If oTimeEntry.GetTimeEntryDetails(sID) AndAlso oTimeEntry.EmployeeID = Session("gs_UserID") Then
+            Call oTimeEntry.DeleteTimeEntry(sID)
+        End If
         Response.Redirect("mTimeViewer.aspx", True)
     End Sub
 
@@ -45,6 +48,11 @@ Partial Class mDelete
         Dim sID As String = Request.QueryString.Get("ID")
         Dim iError As Short = 0
 
+        Using cmdOwner As New OleDbCommand("SELECT COUNT(*) FROM ExpenseLog WHERE ELID = ? AND EmployeeID = ?", CType(Session("cnGlobal"), OleDbConnection))
+            cmdOwner.Parameters.AddWithValue("?", New Guid(sID))
+            cmdOwner.Parameters.AddWithValue("?", Session("gs_UserID"))
+            If CInt(cmdOwner.ExecuteScalar()) = 0 Then Exit Sub
+        End Using
         iError = gf_DeleteRecord(sID, "GUID", "ELID", "ExpenseLog", Session("gs_DataProvider"), CType(Session("cnGlobal"), OleDbConnection))
         If iError = 0 Then
             Response.Redirect("mExpViewer.aspx", True)

@@ -151,6 +151,17 @@ Public Class MobileTests
             web.Post("cmdYes", "Yes")
             Assert.Equal("/Mobile/mExpViewer.aspx", web.LastUrl.AbsolutePath)
             Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM ExpenseLog WHERE ELID = @p0", elid))
+            ' Another employee's entries stay, whatever ID the address names.
+            teid = Db.Execute("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, aHours) VALUES (gen_random_uuid(), 'MOTHER', 'MP1', 'MDRAW', @p0, 1) RETURNING TEID", Date.Today)
+            elid = Db.Execute("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELChgAmt) VALUES (gen_random_uuid(), 'MOTHER', 'MP1', 'MTAXI', @p0, 1) RETURNING ELID", Date.Today)
+            web.Get("/Mobile/mDelete.aspx?Type=TIME&ID=" & teid.ToString())
+            web.Post("cmdYes", "Yes")
+            web.Get("/Mobile/mDelete.aspx?Type=EXP&ID=" & elid.ToString())
+            web.Post("cmdYes", "Yes")
+            Assert.Equal(1L, Db.Execute("SELECT COUNT(*) FROM TimeEntry WHERE TEID = @p0", teid))
+            Assert.Equal(1L, Db.Execute("SELECT COUNT(*) FROM ExpenseLog WHERE ELID = @p0", elid))
+            Db.Execute("DELETE FROM TimeEntry WHERE TEID = @p0", teid)
+            Db.Execute("DELETE FROM ExpenseLog WHERE ELID = @p0", elid)
         End Using
     End Sub
 End Class
