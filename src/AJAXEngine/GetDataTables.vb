@@ -274,6 +274,8 @@ Public Class GetDataTables
             strProjectQuery = "SELECT " & _FieldNames & " AS ID FROM PROJECT WHERE "
             If _Status = BQENUMS.DORVEDOR_Status.Active Then
                 strProjectQuery += " (ProjectStatus = 'Active')  AND (PreventTEEL <> -1)"
+            ElseIf _Status = BQENUMS.DORVEDOR_Status.InActive Then
+                strProjectQuery += " (ProjectStatus = 'InActive') AND (PreventTEEL <> -1)"
             ElseIf _Status = BQENUMS.DORVEDOR_Status.All Then
                 strProjectQuery += " (PreventTEEL <> -1)"
             End If
@@ -291,6 +293,7 @@ Public Class GetDataTables
                 If _Status = BQENUMS.DORVEDOR_Status.Active Then
                     _ssql += "WHERE (ProjectStatus = 'Active') "
                 ElseIf _Status = BQENUMS.DORVEDOR_Status.All Then
+                    _ssql += "WHERE (1 = 1) "
 
                 ElseIf _Status = BQENUMS.DORVEDOR_Status.InActive Then
                     _ssql += "WHERE (ProjectStatus = 'InActive')  "
@@ -303,6 +306,7 @@ Public Class GetDataTables
                 If _Status = BQENUMS.DORVEDOR_Status.Active Then
                     _ssql += " WHERE (ProjectStatus = 'Active')  "
                 ElseIf _Status = BQENUMS.DORVEDOR_Status.All Then
+                    _ssql += " WHERE (1 = 1) "
 
                 ElseIf _Status = BQENUMS.DORVEDOR_Status.InActive Then
                     _ssql += " WHERE (ProjectStatus = 'InActive') "
@@ -420,7 +424,7 @@ Public Class GetDataTables
                         Else
                             If pCallingPage = BQENUMS.DORVEDOR_CallingPage.ProjectControl Then
                                 _ssql = "SELECT Expense.ExpID + ' |. ' + Expense.ExpDescription + ' |. ' + (CASE WHEN Expense.ExpBillable= '-1' THEN 'B' ELSE 'NB' END)  + ' |. ' + cast(ExpCost as varchar) + ' |. ' + cast(ExpMarkUp as varchar)  + ' |. ' + (CASE WHEN Expense.Reimbursable= '-1' THEN 'R' ELSE 'NR' END) as ID FROM Expense WHERE (Expense.IsInActive = 0 OR Expense.IsInActive IS NULL) AND ExpID IN (SELECT ControlID FROM ProjectControl WHERE ControlType= 3 AND ProjectID='" & _CurrentProjectID & "')"
-                                _ssql += "UNION SELECT DISTINCT (ExpenseGroupDetail.XGID) & ' |. ' & 'Expenses' & ' |. ' & 'IsGroup' AS ID"
+                                _ssql += "UNION SELECT DISTINCT (ExpenseGroupDetail.XGID) + ' |. ' + 'Expenses' + ' |. ' + 'IsGroup' AS ID"
                                 _ssql += " FROM ExpenseGroupDetail INNER JOIN ProjectControl ON ExpenseGroupDetail.ExpID = ProjectControl.ControlID"
                                 _ssql &= " WHERE (((ProjectControl.ProjectID)='" & _CurrentProjectID & "') AND ((ProjectControl.ControlType)=3)) "
                             Else
@@ -623,7 +627,7 @@ Public Class GetDataTables
                     End If
                 ElseIf pCallingPage = BQENUMS.DORVEDOR_CallingPage.ProjectControl Then
                     _ssql = "SELECT ActivityID,ActivityID + ' |. ' + ActivityDescription + ' |. ' + (CASE WHEN Activity.ActivityBillable = '-1' THEN 'B' ELSE 'NB' END) + ' |. ' +  cast(AC_MinHours as varchar) AS ID FROM Activity where IsInActive<>-1 AND ActivityID IN (SELECT ControlID AS ID FROM EmployeeControl WHERE ControlType= 2 AND EmployeeID='" & _CurrentProjectID & "')"
-                    _ssql += "UNION SELECT DISTINCT (ActivityGroupDetail.AGID)  + ' |. ' + 'Service'  + ' |. ' + 'IsGroup' AS ID FROM ActivityGroupDetail"
+                    _ssql += "UNION SELECT DISTINCT (ActivityGroupDetail.AGID),ActivityGroupDetail.AGID  + ' |. ' + 'Service'  + ' |. ' + 'IsGroup' AS ID FROM ActivityGroupDetail"
                     _ssql += " INNER JOIN  EmployeeControl ON ActivityGroupDetail.ActivityID = EmployeeControl.ControlID "
                     _ssql &= " WHERE (((EmployeeControl.EmployeeID)='" & _CurrentProjectID & "') AND ((EmployeeControl.ControlType)=2)) "
                 Else
@@ -744,6 +748,7 @@ Public Class GetDataTables
                 If _Status = BQENUMS.DORVEDOR_Status.Active Then
                     _ssql += "WHERE (ProjectStatus = 'Active') "
                 ElseIf _Status = BQENUMS.DORVEDOR_Status.All Then
+                    _ssql += "WHERE (1 = 1) "
 
                 ElseIf _Status = BQENUMS.DORVEDOR_Status.InActive Then
                     _ssql += "WHERE (ProjectStatus = 'InActive')  "
@@ -756,6 +761,7 @@ Public Class GetDataTables
                 If _Status = BQENUMS.DORVEDOR_Status.Active Then
                     _ssql += " WHERE (ProjectStatus = 'Active')  "
                 ElseIf _Status = BQENUMS.DORVEDOR_Status.All Then
+                    _ssql += " WHERE (1 = 1) "
 
                 ElseIf _Status = BQENUMS.DORVEDOR_Status.InActive Then
                     _ssql += " WHERE (ProjectStatus = 'InActive') "
@@ -820,7 +826,7 @@ Public Class GetDataTables
                 End If
             ElseIf pCallingPage = BQENUMS.DORVEDOR_CallingPage.ProjectControl Then
                 _ssql = "SELECT ActivityID,ActivityID + ' |. ' + ActivityDescription + ' |. ' + (CASE WHEN Activity.ActivityBillable = '-1' THEN 'B' ELSE 'NB' END) + ' |. ' +  cast(AC_MinHours as varchar) AS ID FROM Activity where IsInActive<>-1 AND ActivityID IN (SELECT ControlID AS ID FROM EmployeeControl WHERE ControlType= 2 AND EmployeeID='" & _CurrentProjectID & "')"
-                _ssql += "UNION SELECT DISTINCT (ActivityGroupDetail.AGID)  + ' |. ' + 'Service'  + ' |. ' + 'IsGroup' AS ID FROM ActivityGroupDetail"
+                _ssql += "UNION SELECT DISTINCT (ActivityGroupDetail.AGID),ActivityGroupDetail.AGID  + ' |. ' + 'Service'  + ' |. ' + 'IsGroup' AS ID FROM ActivityGroupDetail"
                 _ssql += " INNER JOIN  EmployeeControl ON ActivityGroupDetail.ActivityID = EmployeeControl.ControlID "
                 _ssql &= " WHERE (((EmployeeControl.EmployeeID)='" & _CurrentProjectID & "') AND ((EmployeeControl.ControlType)=2)) "
             Else
@@ -866,7 +872,7 @@ Public Class GetDataTables
                         End If
                     ElseIf pCallingPage = BQENUMS.DORVEDOR_CallingPage.ProjectControl Then
                         _ssql = "SELECT ActivityID,ActivityID + ' |. ' + ActivityDescription + ' |. ' + (CASE WHEN Activity.ActivityBillable = '-1' THEN 'B' ELSE 'NB' END) + ' |. ' +  cast(AC_MinHours as varchar) AS ID FROM Activity  where IsInActive<>-1 AND ActivityID IN (SELECT ControlID AS ID FROM ProjectControl WHERE ControlType= 2 AND ProjectID='" & _CurrentProjectID & "')"
-                        _ssql += "UNION SELECT DISTINCT (ActivityGroupDetail.AGID) + ' |. ' + 'Service' + ' |. ' + 'IsGroup' AS ID"
+                        _ssql += "UNION SELECT DISTINCT (ActivityGroupDetail.AGID),ActivityGroupDetail.AGID + ' |. ' + 'Service' + ' |. ' + 'IsGroup' AS ID"
                         _ssql += " FROM ActivityGroupDetail INNER JOIN ProjectControl ON ActivityGroupDetail.ActivityID = ProjectControl.ControlID"
                         _ssql &= " WHERE (((ProjectControl.ProjectID)='" & _CurrentProjectID & "') AND ((ProjectControl.ControlType)=2))"
                     Else

@@ -86,6 +86,21 @@ Public Class ProjectControlTests
     End Function
 
     <Fact>
+    Public Sub ListTheControlledActivitiesAndExpensesWithTheirGroups()
+        Db.Execute("INSERT INTO ProjectControl (ProjectID, ControlType, ControlID) VALUES ('PCP', 2, 'PCA1'), ('PCP', 3, 'PCX')")
+        Db.Execute("INSERT INTO EmployeeControl (EmployeeID, ControlType, ControlID) VALUES (@p0, 2, 'PCA2')", User)
+        Dim lo_Session = ServerContext.Begin()
+        Dim lo_Tables As New WebSuite.AJAXEngine.GetDataTables(lo_Session("cnGlobal"), DORVEDOR_DataBaseType.SQL) With {.ProjectControl = True, .CurrentProjectID = "PCP"}
+        Assert.Single(lo_Tables.GetDataTable(DORVEDOR_TableName.Activities, DORVEDOR_Status.Active, DORVEDOR_CallingPage.ProjectControl).Rows)
+        Assert.Single(lo_Tables.GetDataTable(DORVEDOR_TableName.Expenses, DORVEDOR_Status.Active, DORVEDOR_CallingPage.ProjectControl).Rows)
+        ' With employee control on, the controls of the employee viewed.
+        lo_Tables.SkipEmployeeControl = False
+        lo_Tables.CurrentProjectID = User
+        Assert.Single(lo_Tables.GetDataTable(DORVEDOR_TableName.Activities, DORVEDOR_Status.Active, DORVEDOR_CallingPage.ProjectControl).Rows)
+        Assert.Single(lo_Tables.GetDataTable(DORVEDOR_TableName.ControlActivity, DORVEDOR_Status.Active, DORVEDOR_CallingPage.ProjectControl).Rows)
+    End Sub
+
+    <Fact>
     Public Sub AssignActivitiesToAProjectAndProjectsToAnEmployee()
         Dim pg As New NpgsqlConnectionStringBuilder(Environment.GetEnvironmentVariable("WEBSUITE_DB"))
         Dim bl As New BL_ProjectControl(DORVEDOR_DataBaseType.SQL) With {.ConnectionString = "Data Source=" & pg.Host & "," & pg.Port & ";Initial Catalog=" & pg.Database & ";User ID=" & pg.Username, _
