@@ -57,8 +57,7 @@ Partial Class BReview
 
         Session("isJI") = False
 
-        ' Resets the array to 101 by 10 empty slots. The array is Shared, so this clears it for
-        ' every request in the application, not just this user.
+        ' Resets this user's array to 101 by 10 empty slots.
         ReDim JI_ModifiedBill(100, 9)
 
         fp_ChangeLtoN()
@@ -356,8 +355,17 @@ Partial Class BReview
 
 #Region "Variable Declaration"
     ''' <summary>
-    ''' Shared, so one array serves all users and requests of this page.
+    ''' The user's own array, kept in the session from one request to the next and started with
+    ''' 101 by 10 empty slots.
     ''' </summary>
-    Private Shared JI_ModifiedBill(100, 9) As Object
+    Private Shared Property JI_ModifiedBill As Object(,)
+        Get
+            If HttpContext.Current.Session("BR_JIModifiedBill") Is Nothing Then HttpContext.Current.Session("BR_JIModifiedBill") = New Object(100, 9) {}
+            Return DirectCast(HttpContext.Current.Session("BR_JIModifiedBill"), Object(,))
+        End Get
+        Set(ByVal value As Object(,))
+            HttpContext.Current.Session("BR_JIModifiedBill") = value
+        End Set
+    End Property
 #End Region
 End Class

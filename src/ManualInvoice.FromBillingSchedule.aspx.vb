@@ -20,8 +20,22 @@ Partial Public Class ManualInvoice
 
     Inherits System.Web.UI.Page
 
-    Private Shared fi_CurrTEProcessed As Int32
-    Private Shared fi_CurrExpProcessed As Int32
+    Private Shared Property fi_CurrTEProcessed As Int32
+        Get
+            Return CType(HttpContext.Current.Session("MInvCurrTEProcessed"), Int32)
+        End Get
+        Set(ByVal value As Int32)
+            HttpContext.Current.Session("MInvCurrTEProcessed") = value
+        End Set
+    End Property
+    Private Shared Property fi_CurrExpProcessed As Int32
+        Get
+            Return CType(HttpContext.Current.Session("MInvCurrExpProcessed"), Int32)
+        End Get
+        Set(ByVal value As Int32)
+            HttpContext.Current.Session("MInvCurrExpProcessed") = value
+        End Set
+    End Property
 
     Private Sub CreateInvoiceFromBS(ByVal BSID As String, ByVal ProjectID As String)
         Dim mymyTableNewRow As DataRow

@@ -18,8 +18,22 @@ Partial Class ManualInvoice
 
 #Region " Declarations "
 
-    Private Shared fi_RowNum As Integer
-    Private Shared fi_LastRowNum As Integer
+    Private Shared Property fi_RowNum As Integer
+        Get
+            Return CType(HttpContext.Current.Session("MInvRowNum"), Integer)
+        End Get
+        Set(ByVal value As Integer)
+            HttpContext.Current.Session("MInvRowNum") = value
+        End Set
+    End Property
+    Private Shared Property fi_LastRowNum As Integer
+        Get
+            Return CType(HttpContext.Current.Session("MInvLastRowNum"), Integer)
+        End Get
+        Set(ByVal value As Integer)
+            HttpContext.Current.Session("MInvLastRowNum") = value
+        End Set
+    End Property
 
 #End Region
 

@@ -14,41 +14,112 @@ Partial Public Class ManualInvoice
 
 
 
-    ''' <summary>
-    ''' Shared, so this list and the other Shared fields below are one copy for the whole
-    ''' application, seen by every session and request at once.
-    ''' </summary>
-    Private Shared fs_MIDescription As New ArrayList
-    'Shared array to hold the amount entered by the user 
-    Private Shared InvoiceItemAmounts As New ArrayList
-    'Shared array to display the total amount between Amount and TaxAmt
-    Private Shared fs_MITotalAmt As New ArrayList
-
-    Private Shared InvoiceItemTaxRates As New ArrayList
-
-    Private Shared fs_PercentComplete As New ArrayList
-
-    Private Shared InvoiceItemTaxAmounts As New ArrayList
-
-    Private Shared InvoiceItemTotals As New ArrayList
-
-    Private Shared fd_MIPercentCompleteToTal As New ArrayList
-
-    Private Shared fs_ItemID As New ArrayList
-
-    Private Shared fs_ItemType As New ArrayList
-
-    Private Shared fb_ExpFlag As New ArrayList
-
-    Private Shared fb_Memo As New ArrayList
+    ''' <summary>The user's list kept in the session under pKey, started empty on first use.</summary>
+    Private Shared Function fp_SessionList(ByVal pKey As String) As ArrayList
+        If HttpContext.Current.Session(pKey) Is Nothing Then HttpContext.Current.Session(pKey) = New ArrayList
+        Return DirectCast(HttpContext.Current.Session(pKey), ArrayList)
+    End Function
 
     ''' <summary>
-    ''' Shared like the lists above, so one user's value is visible to every other session until it
-    ''' is overwritten.
+    ''' This list and the other values below are the user's own, kept in the session from one
+    ''' request to the next.
     ''' </summary>
-    Private Shared fi_CurrentPRA As Double = 0.0 'Shared Previous Revenue Amount
-    Private Shared fi_CurrentCRA As Double = 0.0 'Shared Completed Revenue Amount
-    Private Shared fb_IsTEELEdited As Boolean = False 'Whether the time is changed by the user in Time Input or Expense input pages
+    Private Shared ReadOnly Property fs_MIDescription As ArrayList
+        Get
+            Return fp_SessionList("MInvMIDescription")
+        End Get
+    End Property
+    'Array to hold the amount entered by the user 
+    Private Shared ReadOnly Property InvoiceItemAmounts As ArrayList
+        Get
+            Return fp_SessionList("MInvInvoiceItemAmounts")
+        End Get
+    End Property
+    'Array to display the total amount between Amount and TaxAmt
+    Private Shared ReadOnly Property fs_MITotalAmt As ArrayList
+        Get
+            Return fp_SessionList("MInvMITotalAmt")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property InvoiceItemTaxRates As ArrayList
+        Get
+            Return fp_SessionList("MInvInvoiceItemTaxRates")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property fs_PercentComplete As ArrayList
+        Get
+            Return fp_SessionList("MInvPercentComplete")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property InvoiceItemTaxAmounts As ArrayList
+        Get
+            Return fp_SessionList("MInvInvoiceItemTaxAmounts")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property InvoiceItemTotals As ArrayList
+        Get
+            Return fp_SessionList("MInvInvoiceItemTotals")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property fd_MIPercentCompleteToTal As ArrayList
+        Get
+            Return fp_SessionList("MInvMIPercentCompleteToTal")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property fs_ItemID As ArrayList
+        Get
+            Return fp_SessionList("MInvItemID")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property fs_ItemType As ArrayList
+        Get
+            Return fp_SessionList("MInvItemType")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property fb_ExpFlag As ArrayList
+        Get
+            Return fp_SessionList("MInvExpFlag")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property fb_Memo As ArrayList
+        Get
+            Return fp_SessionList("MInvMemo")
+        End Get
+    End Property
+
+    Private Shared Property fi_CurrentPRA As Double 'Previous Revenue Amount
+        Get
+            Return CType(HttpContext.Current.Session("MInvCurrentPRA"), Double)
+        End Get
+        Set(ByVal value As Double)
+            HttpContext.Current.Session("MInvCurrentPRA") = value
+        End Set
+    End Property
+    Private Shared Property fi_CurrentCRA As Double 'Completed Revenue Amount
+        Get
+            Return CType(HttpContext.Current.Session("MInvCurrentCRA"), Double)
+        End Get
+        Set(ByVal value As Double)
+            HttpContext.Current.Session("MInvCurrentCRA") = value
+        End Set
+    End Property
+    Private Shared Property fb_IsTEELEdited As Boolean 'Whether the time is changed by the user in Time Input or Expense input pages
+        Get
+            Return CType(HttpContext.Current.Session("MInvIsTEELEdited"), Boolean)
+        End Get
+        Set(ByVal value As Boolean)
+            HttpContext.Current.Session("MInvIsTEELEdited") = value
+        End Set
+    End Property
 
 #End Region
 

@@ -78,17 +78,51 @@ Partial Class ManualInvoice
     Private Const MAXROWS As Integer = 200
 #End Region
     ''' <summary>
-    ''' Every Shared field below holds one value for the whole application domain. All users and
-    ''' requests of this page read and overwrite the same dates, IDs, counters and flags, so a value
-    ''' set while one invoice is built can be seen by another.
+    ''' The IDs, totals and flags below are the user's own, kept in the session from one request
+    ''' to the next. The two Shared fields are read nowhere.
     ''' </summary>
     Shared f_dtLastRefreshed As Date
-    Shared fg_TermID As Guid
-    Shared fg_CurID As Guid
+    Private Shared Property fg_TermID As Guid
+        Get
+            Return CType(HttpContext.Current.Session("MInvTermID"), Guid)
+        End Get
+        Set(ByVal value As Guid)
+            HttpContext.Current.Session("MInvTermID") = value
+        End Set
+    End Property
+    Private Shared Property fg_CurID As Guid
+        Get
+            Return CType(HttpContext.Current.Session("MInvCurID"), Guid)
+        End Get
+        Set(ByVal value As Guid)
+            HttpContext.Current.Session("MInvCurID") = value
+        End Set
+    End Property
 
-    Shared fs_CurrTaxAmt As String               'Current Tax Amount
-    Shared fs_CurrTotal As String                'Current Total Amount
-    Shared fi_CurrBSProcessed As Integer           'Last BS processed
+    Private Shared Property fs_CurrTaxAmt As String 'Current Tax Amount
+        Get
+            Return DirectCast(HttpContext.Current.Session("MInvCurrTaxAmt"), String)
+        End Get
+        Set(ByVal value As String)
+            HttpContext.Current.Session("MInvCurrTaxAmt") = value
+        End Set
+    End Property
+    Private Shared Property fs_CurrTotal As String 'Current Total Amount
+        Get
+            Return DirectCast(HttpContext.Current.Session("MInvCurrTotal"), String)
+        End Get
+        Set(ByVal value As String)
+            HttpContext.Current.Session("MInvCurrTotal") = value
+        End Set
+    End Property
+    Private Shared Property fi_CurrBSProcessed As Integer 'Last BS processed
+        Get
+            Return CType(HttpContext.Current.Session("MInvCurrBSProcessed"), Integer)
+        End Get
+        Set(ByVal value As Integer)
+            HttpContext.Current.Session("MInvCurrBSProcessed") = value
+        End Set
+    End Property
 
     Private Shared Property fs_CurrCliConID As String 'Current Client's Contract No
         Get
@@ -98,15 +132,71 @@ Partial Class ManualInvoice
             HttpContext.Current.Session("MInvCurrCliConID") = value
         End Set
     End Property
-    Shared fb_IsInvByEstimate As Boolean
-    Shared fb_IsInvByBudget As Boolean
-    Shared fb_TEDetailsClicked As Boolean
-    Shared fb_ELDetailsClicked As Boolean
-    Shared li_RetAvail As Double
-    Shared fb_DeleteJournalEntries As Boolean
-    Shared fb_WarningDisplayed As Boolean
+    Private Shared Property fb_IsInvByEstimate As Boolean
+        Get
+            Return CType(HttpContext.Current.Session("MInvIsInvByEstimate"), Boolean)
+        End Get
+        Set(ByVal value As Boolean)
+            HttpContext.Current.Session("MInvIsInvByEstimate") = value
+        End Set
+    End Property
+    Private Shared Property fb_IsInvByBudget As Boolean
+        Get
+            Return CType(HttpContext.Current.Session("MInvIsInvByBudget"), Boolean)
+        End Get
+        Set(ByVal value As Boolean)
+            HttpContext.Current.Session("MInvIsInvByBudget") = value
+        End Set
+    End Property
+    Private Shared Property fb_TEDetailsClicked As Boolean
+        Get
+            Return CType(HttpContext.Current.Session("MInvTEDetailsClicked"), Boolean)
+        End Get
+        Set(ByVal value As Boolean)
+            HttpContext.Current.Session("MInvTEDetailsClicked") = value
+        End Set
+    End Property
+    Private Shared Property fb_ELDetailsClicked As Boolean
+        Get
+            Return CType(HttpContext.Current.Session("MInvELDetailsClicked"), Boolean)
+        End Get
+        Set(ByVal value As Boolean)
+            HttpContext.Current.Session("MInvELDetailsClicked") = value
+        End Set
+    End Property
+    Private Shared Property li_RetAvail As Double
+        Get
+            Return CType(HttpContext.Current.Session("MInvRetAvail"), Double)
+        End Get
+        Set(ByVal value As Double)
+            HttpContext.Current.Session("MInvRetAvail") = value
+        End Set
+    End Property
+    Private Shared Property fb_DeleteJournalEntries As Boolean
+        Get
+            Return CType(HttpContext.Current.Session("MInvDeleteJournalEntries"), Boolean)
+        End Get
+        Set(ByVal value As Boolean)
+            HttpContext.Current.Session("MInvDeleteJournalEntries") = value
+        End Set
+    End Property
+    Private Shared Property fb_WarningDisplayed As Boolean
+        Get
+            Return CType(HttpContext.Current.Session("MInvWarningDisplayed"), Boolean)
+        End Get
+        Set(ByVal value As Boolean)
+            HttpContext.Current.Session("MInvWarningDisplayed") = value
+        End Set
+    End Property
     Shared fs_GotFocusText As String
-    Shared fs_GotFocusAmt As String
+    Private Shared Property fs_GotFocusAmt As String
+        Get
+            Return DirectCast(HttpContext.Current.Session("MInvGotFocusAmt"), String)
+        End Get
+        Set(ByVal value As String)
+            HttpContext.Current.Session("MInvGotFocusAmt") = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' Instance fields start at their defaults on every request, so this flag is False until the

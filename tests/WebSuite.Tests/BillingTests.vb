@@ -153,6 +153,25 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub AJointInvoiceKeepsItsEditsWhileAnotherUserRefreshes()
+        Using web As New WebSession(), other As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/Billing/BReview.aspx")
+            web.Submit("__EVENTTARGET", "chkJointInvoice", "__EVENTARGUMENT", "", "chkJointInvoice", "on")
+            web.Submit("__EVENTTARGET", "lnkRefresh", "__EVENTARGUMENT", "", "txtFrom", "BC1")
+            ' Here each row's Select link is followed by its joint invoice boxes.
+            Dim lo_Rows As MatchCollection = Regex.Matches(web.LastPage, "(gridBR\$ctl\d+\$ctl00)&#39;,&#39;&#39;\)"">Select<")
+            web.Submit("__EVENTTARGET", lo_Rows(0).Groups(1).Value, "__EVENTARGUMENT", "")
+            web.Submit("txtDiscount", "25")
+            web.Submit("__EVENTTARGET", lo_Rows(1).Groups(1).Value, "__EVENTARGUMENT", "")
+            Assert.Equal("0", Box(web.LastPage, "txtDiscount"))
+            OpenReview(other)
+            web.Submit("__EVENTTARGET", lo_Rows(0).Groups(1).Value, "__EVENTARGUMENT", "")
+            Assert.Equal("25", Box(web.LastPage, "txtDiscount"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ListAndProcessAProjectWhoseIDHasAnApostrophe()
         Db.Execute("INSERT INTO Client (ClientID, ClientCompany) VALUES ('BC2', 'Second client') ON CONFLICT DO NOTHING")
         Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, ClientID) VALUES ('BP''3', 'Billed three', 'Active', 'Hourly', 0, 'BC2') ON CONFLICT DO NOTHING")

@@ -70,6 +70,25 @@ Public Class ManualInvoiceTests
     End Sub
 
     <Fact>
+    Public Sub TwoUsersBuildTheirOwnInvoices()
+        Using web As New WebSession(), other As New WebSession()
+            Start(web)
+            AddLine(web, "Design", "1000")
+            Start(other)
+            AddLine(other, "Survey", "50")
+            AddLine(web, "Extra", "10")
+            Assert.Equal("$1,010.00", Box(web.LastPage, "lblTotal"))
+        End Using
+    End Sub
+
+    ''' <summary>Adds a line without tax in the grid's footer.</summary>
+    Private Shared Sub AddLine(ByVal web As WebSession, ByVal description As String, ByVal amount As String)
+        Dim footer As String = Regex.Match(web.LastPage, "name=""(grdManualInv\$ctl\d+)\$txtNewDescription""").Groups(1).Value
+        web.Submit(footer & "$txtNewDescription", description, footer & "$txtNewAmount", amount, footer & "$txtNewTaxPerc", "0",
+                   footer & "$btnInsert.x", "1", footer & "$btnInsert.y", "1")
+    End Sub
+
+    <Fact>
     Public Sub FillFromTimeAndExpense()
         Using web As New WebSession()
             Start(web)
