@@ -11,9 +11,9 @@ Partial Public Class BReview
         ' bill number comes from SelectedIndex.
         If gridBR.SelectedIndex < 0 Then Exit Sub
 
-        ' Any failing statement below, such as a bad cast or a missing column, is skipped, and
-        ' filling goes on with the next line.
-        On Error Resume Next
+        ' A failing statement below, such as a bad cast or a missing column, ends the filling and
+        ' its error is shown.
+        On Error GoTo ErrorHandler
         Dim dt As DataTable = CType(Session("dtBR"), DataTable)
         Dim aryDRow() As DataRow
 
@@ -269,6 +269,9 @@ Partial Public Class BReview
 
         End If
 
+        Exit Sub
+ErrorHandler:
+        gp_ExceptionHandler(Err.GetException())
     End Sub
 
     Private Sub fp_ClearControls()

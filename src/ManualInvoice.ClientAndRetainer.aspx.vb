@@ -23,8 +23,8 @@ Partial Public Class ManualInvoice
         Dim ld_TaxExpAmt, ld_TaxServiceAmt, ld_ExpAmt, ld_ServiceAmt As Double
 
 
-        ' Any exception is swallowed by the empty Catch, so a failure partway through leaves the
-        ' fields updated only up to that step and skips both recalculations.
+        ' Any exception is shown by the Catch, and a failure partway through leaves the fields
+        ' updated only up to that step and skips both recalculations.
         Try
             ls_TotAmt = "0"
             ls_TotPerComp = "0"
@@ -176,7 +176,7 @@ Partial Public Class ManualInvoice
 
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex)
         End Try
 
     End Sub

@@ -230,6 +230,7 @@ Partial Public Class ManualInvoice : Inherits System.Web.UI.Page
                 fb_flag = True
             End If
         Catch excp As Exception
+            gp_ExceptionHandler(excp)
         Finally
             Erase drArray
             Erase datarowArray

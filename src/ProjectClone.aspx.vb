@@ -314,7 +314,8 @@ Partial Public Class ProjectClone
 
         Catch err As Exception
             ' Any failure in the clone, including a missing source row, ends up here with the same
-            ' message.
+            ' message, after the error itself.
+            gp_ExceptionHandler(err)
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectClone), "Alert Message", "<script language=Javascript> alert('Status: Record used for Cloning is not available in the BillQuick Database. It may be deleted by another user.') </script>")
         Finally
             ' Finally runs after the Exit Sub calls above as well, so the inputs are cleared even

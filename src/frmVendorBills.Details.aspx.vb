@@ -309,7 +309,7 @@ Partial Public Class frmVendorBills
     ''' Refuses with an alert when any TimeExpense row for the bill has a TransactionID, meaning
     ''' some items were already billed. Otherwise it deletes TimeEntry and ExpenseLog rows before
     ''' the VendorBill row. The three deletes are separate statements, so an exception part-way
-    ''' leaves the earlier ones done, and the Catch swallows it.
+    ''' leaves the earlier ones done, and the Catch shows the error.
     ''' </summary>
     Protected Sub fp_DeleteVb()
         Try
@@ -375,6 +375,7 @@ Partial Public Class frmVendorBills
             End If
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
 
     End Sub

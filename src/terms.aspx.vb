@@ -325,6 +325,8 @@ Public Class Terms
                     daTemp.Update(dtTemp)
 
                 Catch ex As Exception
+                    gp_ExceptionHandler(ex)
+                    Exit Sub
                 End Try
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> window.status='Data Saved Successfully.' ; </script>")
                 WriteToEventLogFile(Session("gs_UserID").ToString(), "Terms", "New", txtTermName.Text)

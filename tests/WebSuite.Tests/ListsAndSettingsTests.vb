@@ -76,7 +76,7 @@ Public Class ListsAndSettingsTests
 
     <Fact>
     Public Sub CloneAProjectWithPhasesUnderAPhase()
-        Db.Execute("DELETE FROM Project WHERE ProjectID LIKE 'LSM:%' OR ProjectID LIKE 'LSN:%'")
+        Db.Execute("DELETE FROM Project WHERE ProjectID LIKE 'LSM:%' OR ProjectID LIKE 'LSN:%' OR ProjectID LIKE 'LSN2:%'")
         Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ParentProjectID, ProjectIsPhase) VALUES ('LSM:', 'Main', 'Main', NULL, 0), " & _
                    "('LSM:1', 'Design', 'Active', 'LSM:', -1), ('LSM:11', 'Sketches', 'Active', 'LSM:1', -1), ('LSM:12', 'Drawings', 'Active', 'LSM:1', -1)")
         Using web As New WebSession()
@@ -86,6 +86,14 @@ Public Class ListsAndSettingsTests
         End Using
         Dim design As Object = Db.Execute("SELECT ProjectID FROM Project WHERE ProjectID LIKE 'LSN:_%' AND ProjectName = 'Design' AND ParentProjectID = 'LSN:'")
         Assert.Equal(2L, Db.Execute("SELECT COUNT(*) FROM Project WHERE ProjectID LIKE 'LSN:_%' AND ParentProjectID = @p0 AND ProjectName IN ('Sketches', 'Drawings')", design))
+        ' A phase whose new ID is taken stops the clone with the database's own reason.
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('LSN2:1', 'Taken', 'Active')")
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/Project/ProjectClone.aspx")
+            web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtProjClone", "LSM:", "txtCloneCode", "LSN2", "chkClonePhase", "on")
+            Assert.Contains("<div class=""basix"">", web.LastPage)
+        End Using
     End Sub
 
     <Fact>

@@ -23,6 +23,10 @@ Public Class TermsTests
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtTermName", "Net T1", "txtGraceDays", "400")
             Assert.Contains("alert('Value Should  be between 0 to 365')", web.LastPage)
             Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM TermsTable WHERE Name = 'Net T1'"))
+            ' A term that cannot be stored is not reported as saved.
+            web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtTermName", "Net T2", "txtGraceDays", "1.5")
+            Assert.DoesNotContain("Data Saved Successfully.", web.LastPage)
+            Assert.Equal(0L, Db.Execute("SELECT COUNT(*) FROM TermsTable WHERE Name = 'Net T2'"))
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtTermName", "Net T1", "txtGraceDays", "30")
             Assert.Equal(30, Db.Execute("SELECT GraceDays FROM TermsTable WHERE Name = 'Net T1'"))
             web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtTermName", "Net T1", "txtGraceDays", "10")
