@@ -27,10 +27,10 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
     Dim daTimeEntry As OleDb.OleDbDataAdapter
     Dim daVendorBill As OleDb.OleDbDataAdapter
     ''' <summary>
-    ''' Shared, so one value serves every request and session in the application. fp_GenerateBills
-    ''' sets it, and the save paths reset it to Nothing when they finish.
+    ''' The bill id of this request's save. fp_GenerateBills sets it, and the save paths reset it
+    ''' to Nothing when they finish.
     ''' </summary>
-    Shared VendorGuid As System.Guid
+    Dim VendorGuid As System.Guid
     Dim OldVBNum
 #Region "Page Load"
 

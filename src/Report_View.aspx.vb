@@ -197,11 +197,16 @@ Partial Public Class Report_View
 #Region "Variables"
 
     ''' <summary>
-    ''' Shared, so one value serves every request and every user of this page in the application
-    ''' domain. A page number set while one session pages through a report is what any other session
-    ''' reads next.
+    ''' The page the user last went to, kept in the user's session from one request to the next.
     ''' </summary>
-    Private Shared LastPageNumber As Integer
+    Private Shared Property LastPageNumber As Integer
+        Get
+            Return CType(HttpContext.Current.Session("RV_LastPageNumber"), Integer)
+        End Get
+        Set(ByVal value As Integer)
+            HttpContext.Current.Session("RV_LastPageNumber") = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' Per-instance fields start empty on every request. Nothing here carries over between
