@@ -145,10 +145,10 @@ Partial Public Class ManualInvoice
                     If sRetained.Trim = "" Then sRetained = "0"
                     If sPercent.Trim = "" Then sPercent = "0"
 
-                    ' Retainage is added back because lblTotal already has it subtracted, so the
-                    ' percent applies to the total before retainage. For example, 10 percent with
-                    ' lblTotal 900 and retainage 30 gives 10% of 930 = 93.
-                    Dim dCalc As Decimal = Decimal.Parse((Decimal.Divide(Decimal.Parse(sPercent, System.Globalization.NumberStyles.Currency), 100) * (CDec(lblTotal.Text) + CDec(txtRetainage.Text))), System.Globalization.NumberStyles.Currency)
+                    ' The percent applies to the total before retainage, the same with or without
+                    ' the retainer applied automatically. For example, 10 percent with lines 1000,
+                    ' misc 0, discount 20 and retainer 50 gives 10% of 930 = 93.
+                    Dim dCalc As Decimal = Decimal.Parse((Decimal.Divide(Decimal.Parse(sPercent, System.Globalization.NumberStyles.Currency), 100) * CDec(li_Tot + CDbl(mskMisc.Text) - CDbl(mskDisc.Text) - CDbl(mskRetainer.Text))), System.Globalization.NumberStyles.Currency)
 
                     ' A MaxRetainageAmt of 0 means there is no cap. The cap test compares the new
                     ' amount with what remains of the max. For example, with max 80,

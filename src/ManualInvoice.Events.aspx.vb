@@ -180,7 +180,8 @@ Partial Public Class ManualInvoice
         If myTable.Rows.Count = 0 Then
             Exit Sub
         End If
-        Dim lint_row As Integer = e.Item.ItemIndex + (grdManualInv.CurrentPageIndex * grdManualInv.PageSize)
+        ' The grid shows the table's view, which a header click may have sorted.
+        Dim lint_row As Integer = myTable.Rows.IndexOf(myTable.DefaultView(e.Item.ItemIndex + (grdManualInv.CurrentPageIndex * grdManualInv.PageSize)).Row)
         myTable.Rows.RemoveAt(lint_row)
         fs_MIDescription.RemoveAt(lint_row)
         fs_ItemID.RemoveAt(lint_row)

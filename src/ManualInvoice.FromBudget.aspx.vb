@@ -97,7 +97,12 @@ Partial Class ManualInvoice
         dReader = sCmd.ExecuteReader()
 
         ' The lists are reset before any entries are added for this budget.
+        ' The client and contact IDs are kept through the reset, as AutoFill keeps them.
+        Dim pstr_TempClientID As String = fs_CurrClientID
+        Dim pstr_TempCliConID As String = fs_CurrCliConID
         fp_ResetGlobalVariables(False)
+        fs_CurrClientID = pstr_TempClientID
+        fs_CurrCliConID = pstr_TempCliConID
 
         'Assumption is that the grid is already empty
         myTable = CType(Session.Item("MInvmyTable"), DataTable)
@@ -267,9 +272,8 @@ Partial Class ManualInvoice
                     ' The effective rate folds the margin tax into the item tax. For example, 2
                     ' units at 50 with a 10 markup give 110, and tax rates of 5 and 3 give 8.8. A
                     ' margin of 10 on 118.8 adds 11.88, so the tax is 20.68 and the rate is 18.8.
-                    ' With a zero amount the double division yields NaN or Infinity rather than
-                    ' raising.
-                    dblExpTaxRate = (dblExpTaxAmt / dblExpUnits) * 100
+                    ' A zero amount gives a rate of 0.
+                    If dblExpUnits <> 0 Then dblExpTaxRate = (dblExpTaxAmt / dblExpUnits) * 100 Else dblExpTaxRate = 0
 
                     ' Calculate Percent Complete
                     dblExpTotal = (dblExpUnits + dblExpTaxAmt) * (CDbl(dReader("PercentComplete")) / 100)
@@ -333,7 +337,7 @@ Partial Class ManualInvoice
 
                     dblExpTaxAmt = dblExpTaxAmt + dblStdMargin
 
-                    dblExpTaxRate = (dblExpTaxAmt / dblExpUnits) * 100
+                    If dblExpUnits <> 0 Then dblExpTaxRate = (dblExpTaxAmt / dblExpUnits) * 100 Else dblExpTaxRate = 0
 
                     ' The total is the marked-up amount plus the tax including margin tax.
                     dblExpTot = dblExpUnits + dblExpTaxAmt

@@ -30,7 +30,12 @@ Partial Public Class ManualInvoice
         Dim dtrManualInv As OleDbDataReader
         dtrManualInv = MyInvCmd.ExecuteReader
 
+        ' The client and contact IDs are kept through the reset, as AutoFill keeps them.
+        Dim pstr_TempClientID As String = fs_CurrClientID
+        Dim pstr_TempCliConID As String = fs_CurrCliConID
         fp_ResetGlobalVariables(False)
+        fs_CurrClientID = pstr_TempClientID
+        fs_CurrCliConID = pstr_TempCliConID
 
         myTable = CType(Session("MInvmyTable"), DataTable)
         myTable.Clear()
@@ -249,6 +254,7 @@ Partial Public Class ManualInvoice
                 row2("Amount") = FormatCurrency("0", , TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
                 InvoiceItemAmounts(lngRowNum) = "0"
             End If
+            fd_MIPercentCompleteToTal(lngRowNum) = InvoiceItemAmounts(lngRowNum)
 
             row2("Taxpercent") = ""
             row2("TaxAmt") = ""

@@ -24,9 +24,9 @@ Partial Public Class ManualInvoice
             If isRowUpdate = True Then
                 If grdManualInv.EditItemIndex <> -1 Then
                     ' The grid index is relative to the current page, so the page offset is added
-                    ' to reach the table row. For example, page 2 with a page size of 10 and edit
-                    ' index 3 gives row 23.
-                    idx = grdManualInv.EditItemIndex + (grdManualInv.CurrentPageIndex * grdManualInv.PageSize)
+                    ' to reach the row of the table's view, which a header click may have sorted.
+                    ' For example, page 2 with a page size of 10 and edit index 3 gives row 23.
+                    idx = myTable.Rows.IndexOf(myTable.DefaultView(grdManualInv.EditItemIndex + (grdManualInv.CurrentPageIndex * grdManualInv.PageSize)).Row)
                 End If
             Else
                 ' The row count is taken before the row is appended, so idx equals the position

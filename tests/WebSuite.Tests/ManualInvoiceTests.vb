@@ -66,6 +66,13 @@ Public Class ManualInvoiceTests
             web.Submit("grdManualInv$ctl02$btnDel.x", "1", "grdManualInv$ctl02$btnDel.y", "1")
             Assert.Equal("$1,100.00", Box(web.LastPage, "lblTotal"))
             Assert.DoesNotContain("<td>Consulting</td>", web.LastPage)
+            ' After a sort by description the line deleted is the one clicked.
+            AddLine(web, "Survey", "50")
+            web.Submit("__EVENTTARGET", Regex.Match(web.LastPage, "__doPostBack\(&#39;([\w$]+)&#39;,&#39;&#39;\)""[^>]*>Description<").Groups(1).Value, "__EVENTARGUMENT", "")
+            web.Submit("__EVENTTARGET", Regex.Match(web.LastPage, "__doPostBack\(&#39;([\w$]+)&#39;,&#39;&#39;\)""[^>]*>Description<").Groups(1).Value, "__EVENTARGUMENT", "")
+            Dim survey As String = Regex.Match(web.LastPage, "name=""(grdManualInv\$ctl\d+)\$btnDel""(?:(?!</tr>).)*<td>Survey</td>", RegexOptions.Singleline).Groups(1).Value
+            web.Submit(survey & "$btnDel.x", "1", survey & "$btnDel.y", "1")
+            Assert.Equal("$1,100.00", Box(web.LastPage, "lblTotal"))
         End Using
     End Sub
 
@@ -103,11 +110,14 @@ Public Class ManualInvoiceTests
         Db.Execute("INSERT INTO Budget (BudgetID, BudgetGroupDesc, IsEstimate, Status) VALUES ('MIB1', 'Budget', 0, 'Active'), ('MIE1', 'Estimate', -1, 'Active') ON CONFLICT DO NOTHING")
         Db.Execute("DELETE FROM BudgetActivity WHERE BudgetID IN ('MIB1', 'MIE1')")
         Db.Execute("INSERT INTO BudgetActivity (BudgetID, ActivityID, BADescription, BAHours, BARate) VALUES ('MIB1', 'MIDRAW', 'Budgeted design', 10, 80), ('MIE1', 'MIDRAW', 'Estimated design', 5, 90)")
+        Db.Execute("DELETE FROM BudgetExpense WHERE BudgetID = 'MIB1'")
+        Db.Execute("INSERT INTO BudgetExpense (BudgetID, ExpID, BEDescription, BEUnits, BEAmt) VALUES ('MIB1', 'MIMILES', 'Not yet priced', 0, 0)")
         Db.Execute("INSERT INTO BillingScheduleDetail (BSDCounter, ProjectID, BSDBillNum, BSDDate, BSDAmount, BSDRetainerAppliedAmt, BSDPercent, calc_BSDNetBill) VALUES (gen_random_uuid(), 'MIP1', 3, @p0, 700, 0, 7, 700)", Date.Today)
         Using web As New WebSession()
             Start(web)
             web.Submit("__EVENTTARGET", "ddBudget", "__EVENTARGUMENT", "", "ddBudget", "MIB1")
             Assert.Contains("<td>Budgeted design</td>", web.LastPage)
+            Assert.DoesNotContain("NaN", web.LastPage)
             Assert.Equal("$800.00", Box(web.LastPage, "lblTotal"))
             web.Submit("__EVENTTARGET", "ddEstimate", "__EVENTARGUMENT", "", "ddEstimate", "MIE1")
             Assert.Equal("$450.00", Box(web.LastPage, "lblTotal"))
@@ -116,6 +126,7 @@ Public Class ManualInvoiceTests
             web.Submit("__EVENTTARGET", "lnkProcess", "__EVENTARGUMENT", "", "txtInv", "MIPREV1")
             web.Submit("btnYes", "Yes")
             Assert.Equal("P", Db.Execute("SELECT BSDStatus FROM BillingScheduleDetail WHERE ProjectID = 'MIP1'"))
+            Assert.Equal("MIC1", Db.Execute("SELECT ClientID FROM TransactionTable WHERE TransactionInvNum = 'MIPREV1'"))
             Start(web)
             web.Submit("__EVENTTARGET", "ddPrevInvoice", "__EVENTARGUMENT", "", "ddPrevInvoice", "MIPREV1")
             Assert.Matches(">Services</td><td[^>]*>700\.0000<", web.LastPage)
@@ -128,10 +139,13 @@ Public Class ManualInvoiceTests
         Db.Execute("INSERT INTO Budget (BudgetID, BudgetGroupDesc, IsEstimate, Status) VALUES ('MIE2', 'Estimate', -1, 'Active') ON CONFLICT DO NOTHING")
         Db.Execute("DELETE FROM BudgetExpense WHERE BudgetID = 'MIE2'")
         Db.Execute("INSERT INTO BudgetExpense (BudgetID, ExpID, BEDescription, BEUnits, BEAmt, BEMarkUp) VALUES ('MIE2', 'MIMILES', 'Travel', 2, 50, 10)")
+        Db.Execute("INSERT INTO TransactionTable (TransactionID, ProjectID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt) VALUES (gen_random_uuid(), 'MIP1', 'MIOLD', @p0, 10)", Date.Today)
         Using web As New WebSession()
             Start(web)
             web.Submit("__EVENTTARGET", "ddEstimate", "__EVENTARGUMENT", "", "ddEstimate", "MIE2")
             Assert.Equal("$110.00", Box(web.LastPage, "txtExpAmt"))
+            ' Less the 10 already billed.
+            Assert.Equal("$100.00", Box(web.LastPage, "lblTotal"))
         End Using
     End Sub
 
@@ -150,6 +164,25 @@ Public Class ManualInvoiceTests
             ' 10 percent of 300 is 30, but only 10 of the maximum 100 is left after 90 retained.
             Assert.Equal("$10.00", Box(web.LastPage, "txtRetainage"))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub RetainageKeepsItsPercentWhenTheRetainerIsAppliedAutomatically()
+        Db.Execute("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ClientID, RetainagePercent, MaxRetainageAmt) VALUES ('MIP3', 'Retained project', 'Active', 'Hourly', 'MIC1', 10, 0) ON CONFLICT DO NOTHING")
+        Db.Execute("DELETE FROM TransactionTable WHERE ProjectID = 'MIP3'")
+        Db.Execute("INSERT INTO BQSTable (ParamName, ParamValue, UserID) VALUES ('AUTOAPPLYRETAINER', '-1', '') ON CONFLICT (ParamName, UserID) DO UPDATE SET ParamValue = '-1'")
+        Try
+            Using web As New WebSession()
+                web.LogIn(User, "Pass1")
+                web.Get("/Billing/ManualInvoice.aspx")
+                web.Submit("__EVENTTARGET", "txtProjectID", "__EVENTARGUMENT", "", "txtProjectID", "MIP3")
+                AddLine(web, "Design", "1000")
+                AddLine(web, "Survey", "500")
+                Assert.Equal("$150.00", Box(web.LastPage, "txtRetainage"))
+            End Using
+        Finally
+            Db.Execute("DELETE FROM BQSTable WHERE ParamName = 'AUTOAPPLYRETAINER'")
+        End Try
     End Sub
 
     <Fact>
