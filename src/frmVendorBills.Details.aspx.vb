@@ -153,14 +153,16 @@ Partial Public Class frmVendorBills
             Dim sAddress As String
             objReader = objCommand.ExecuteReader
 
-            ' A null field leaves the control's previous value in place. If several rows match,
-            ' the last one wins.
+            ' A null date leaves the control's previous value in place, while an empty memo
+            ' clears the box. If several rows match, the last one wins.
             While objReader.Read
                 ' Appending "" turns DBNull into an empty string.
                 txtVendorID.Text = objReader("VendorID") & ""
                 sAddress = objReader("BillMemo") & ""
                 If sAddress.Length > 0 Then
                     txtMemo.Text = CRTF2Text(sAddress)
+                Else
+                    txtMemo.Text = ""
                 End If
                 txtReference.Text = objReader("BillRef") & ""
                 If IsDBNull(objReader("BillDate")) = False Then
@@ -218,12 +220,12 @@ Partial Public Class frmVendorBills
             chkdServiceOrExp.Checked = False
         End If
 
-        TxtDescription.Text = gridVendorBills.SelectedItem.Cells(5).Text
+        ' An empty bound cell renders as "&nbsp;". The description and memo cells, which may be
+        ' empty, are mapped back to an empty string.
+        TxtDescription.Text = IIf(gridVendorBills.SelectedItem.Cells(5).Text = "&nbsp;", "", gridVendorBills.SelectedItem.Cells(5).Text)
         txtUnits.Text = gridVendorBills.SelectedItem.Cells(6).Text
         txtrate.Text = gridVendorBills.SelectedItem.Cells(7).Text
         txtAmount.Text = gridVendorBills.SelectedItem.Cells(8).Text
-        ' An empty bound cell renders as "&nbsp;". Only the memo cell is mapped back to an empty
-        ' string.
         txtNewMemo.Text = IIf(gridVendorBills.SelectedItem.Cells(9).Text = "&nbsp;", "", gridVendorBills.SelectedItem.Cells(9).Text)
 
         If (CType(gridVendorBills.SelectedItem.Cells(13).FindControl("chkXtrag"), CheckBox).Checked = "True") Then

@@ -81,6 +81,24 @@ Public Class VendorBillTests
     End Sub
 
     <Fact>
+    Public Sub AnotherBillShowsItsOwnMemoAndLines()
+        Db.Execute("INSERT INTO VendorBill (VendorBillID, BillNumber, BillDate, BillDueDate, VendorID, BillMemo) VALUES (gen_random_uuid(), 'VBMEMO1', @p0, @p0, 'VBV2', 'Rush order'), (gen_random_uuid(), 'VBMEMO2', @p0, @p0, 'VBV3', '')", Date.Today)
+        Using web As New WebSession()
+            web.LogIn(User, "Pass1")
+            web.Get("/VendorBills/frmVendorBills.aspx")
+            web.Submit("__EVENTTARGET", "ViewVendorBillLink", "__EVENTARGUMENT", "")
+            web.Submit("__EVENTTARGET", "txtBillNo", "__EVENTARGUMENT", "", "txtBillNo", "VBMEMO1")
+            Assert.Matches("<textarea [^>]*name=""txtMemo""[^>]*>\s*Rush order<", web.LastPage)
+            web.Submit("__EVENTTARGET", "txtBillNo", "__EVENTARGUMENT", "", "txtBillNo", "VBMEMO2")
+            Assert.Matches("<textarea [^>]*name=""txtMemo""[^>]*>\s*<", web.LastPage)
+            ' A line saved without a description comes back empty when it is selected.
+            web.Submit("__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", "", "txtProj", "VBP", "txtActivity", "VBX", "txtUnits", "1", "txtrate", "5", "TxtDescription", "")
+            web.Submit("__EVENTTARGET", Names(web.LastPage, "gridVendorBills\$ctl\d+\$chkSelected")(0).Replace("chkSelected", "ctl00"), "__EVENTARGUMENT", "")
+            Assert.Equal("", Box(web.LastPage, "TxtDescription"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EditedLinesTakeTheBillsNewDate()
         Dim day As Date = Today.AddDays(-1)
         Using web As New WebSession()
