@@ -34,6 +34,13 @@ Public Class ManualInvoiceTests
                           "grdManualInv$ctl02$" & command & ".x", "1", "grdManualInv$ctl02$" & command & ".y", "1")
     End Function
 
+    ''' <summary>Adds a line in the grid's footer, without tax unless one is given.</summary>
+    Private Shared Sub AddLine(ByVal web As WebSession, ByVal description As String, ByVal amount As String, Optional ByVal taxPercent As String = "0")
+        Dim footer As String = Regex.Match(web.LastPage, "name=""(grdManualInv\$ctl\d+)\$txtNewDescription""").Groups(1).Value
+        web.Submit(footer & "$txtNewDescription", description, footer & "$txtNewAmount", amount, footer & "$txtNewTaxPerc", taxPercent,
+                   footer & "$btnInsert.x", "1", footer & "$btnInsert.y", "1")
+    End Sub
+
     <Fact>
     Public Sub StartAManualInvoiceForAProject()
         Using web As New WebSession()
@@ -53,9 +60,7 @@ Public Class ManualInvoiceTests
     Public Sub AddEditCancelAndDeleteLines()
         Using web As New WebSession()
             Start(web)
-            Dim footer As String = Regex.Match(web.LastPage, "name=""(grdManualInv\$ctl\d+)\$txtNewDescription""").Groups(1).Value
-            web.Submit(footer & "$txtNewDescription", "Design", footer & "$txtNewAmount", "1000", footer & "$txtNewTaxPerc", "10",
-                       footer & "$btnInsert.x", "1", footer & "$btnInsert.y", "1")
+            AddLine(web, "Design", "1000", "10")
             Assert.Equal("$1,100.00", Box(web.LastPage, "lblTotal"))
             SetFirstLine(web, "Consulting", "300")
             Assert.Equal("$1,400.00", Box(web.LastPage, "lblTotal"))
@@ -86,13 +91,6 @@ Public Class ManualInvoiceTests
             AddLine(web, "Extra", "10")
             Assert.Equal("$1,010.00", Box(web.LastPage, "lblTotal"))
         End Using
-    End Sub
-
-    ''' <summary>Adds a line without tax in the grid's footer.</summary>
-    Private Shared Sub AddLine(ByVal web As WebSession, ByVal description As String, ByVal amount As String)
-        Dim footer As String = Regex.Match(web.LastPage, "name=""(grdManualInv\$ctl\d+)\$txtNewDescription""").Groups(1).Value
-        web.Submit(footer & "$txtNewDescription", description, footer & "$txtNewAmount", amount, footer & "$txtNewTaxPerc", "0",
-                   footer & "$btnInsert.x", "1", footer & "$btnInsert.y", "1")
     End Sub
 
     <Fact>
@@ -158,9 +156,7 @@ Public Class ManualInvoiceTests
             web.LogIn(User, "Pass1")
             web.Get("/Billing/ManualInvoice.aspx")
             web.Submit("__EVENTTARGET", "txtProjectID", "__EVENTARGUMENT", "", "txtProjectID", "MIP2")
-            Dim footer As String = Regex.Match(web.LastPage, "name=""(grdManualInv\$ctl\d+)\$txtNewDescription""").Groups(1).Value
-            web.Submit(footer & "$txtNewDescription", "Design", footer & "$txtNewAmount", "300",
-                       footer & "$btnInsert.x", "1", footer & "$btnInsert.y", "1")
+            AddLine(web, "Design", "300")
             ' 10 percent of 300 is 30, but only 10 of the maximum 100 is left after 90 retained.
             Assert.Equal("$10.00", Box(web.LastPage, "txtRetainage"))
         End Using
